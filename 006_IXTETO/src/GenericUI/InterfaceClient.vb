@@ -1,0 +1,10 @@
+Imports IXTETO.Element
+Imports IXTETO.general
+Imports IXTETO.GenericUI.ViewManagement
+Imports IXTETO.calc
+
+
+Namespace GenericUI
+
+
+End Namespace

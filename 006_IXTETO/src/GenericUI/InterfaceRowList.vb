@@ -1,0 +1,3 @@
+Namespace GenericUI
+
+End Namespace

@@ -1,0 +1,5 @@
+Namespace UI_DataDesign
+Partial Friend Class CBluePrint
+
+End Class
+End Namespace

@@ -1,0 +1,8 @@
+Namespace UI_Page
+    ''' <summary>
+    ''' A single bit; zero means no flags but has no name.
+    ''' </summary>
+    Friend Enum EParaLayoutFlags
+        ColSplitsVisible = &H1
+    End Enum
+End Namespace

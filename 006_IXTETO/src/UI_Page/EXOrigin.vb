@@ -1,0 +1,12 @@
+Namespace UI_Page
+    ''' <summary>
+    ''' Middle sits at 2 here and in EYOrigin, keeping the two in step.
+    ''' </summary>
+    Enum EXOrigin
+        Left
+        LeftMargin
+        Middle
+        RightMargin
+        Right
+    End Enum
+End Namespace

@@ -1,0 +1,13 @@
+Namespace UI_Properties
+    ''' <summary>
+    ''' No member is zero; a value with no flags set has no name.
+    ''' </summary>
+    <Flags()> _
+    Friend Enum EPropWinFlags
+        AutoUpdateTarget = &H1
+        TableStyle = &H2
+        HideTitle = &H4
+        ContinuousWholeObjectCheck = &H8
+        ObjectCreationMode = &H10
+    End Enum
+End Namespace

@@ -1,0 +1,47 @@
+Namespace UI_Shortcuts
+
+''' <summary>
+''' Local shortcuts live in the local display manager folder. Adds and deletes change that folder,
+''' and Update_try rebuilds the nodes from it.
+''' </summary>
+Friend Class CTreeNode_L_Parent_Local
+    Inherits CTreeNode_L_Parent
+    Public Overrides Function ClearLocations_val() As Boolean
+        DeleteAllLocations(Reports.EGlobality.Local)
+    End Function
+
+    Public Overrides Function AddShortCut(ByVal eiidTarget As Element.CEIID) As Boolean
+        Return AddLocationToDatabase(eiidTarget, Reports.EGlobality.Local)
+    End Function
+
+    Friend Overrides ReadOnly Property p_sType() As String
+        Get
+            Return "Local"
+        End Get
+    End Property
+
+    Sub New(ByVal store As Store.CStore, ByVal locationtreeParent As CTreeView_LocationTree)
+        MyBase.new(store, locationtreeParent)
+        Me.Text = "Local Shortcuts"
+
+    End Sub
+
+    Public Overrides Function Update_try(ByVal ua As calc.CUpdateArgs) As general.ETryOpenResult
+        UpdateLocationSubList(Reports.EGlobality.Local)
+        Return general.ETryOpenResult.OK
+    End Function
+
+    Public Overrides Sub DeleteLocation(ByVal sLocationName As String)
+
+        Me.DeleteLocation(sLocationName, Reports.EGlobality.Local)
+
+    End Sub
+
+    Public Overrides Sub NewLocation(ByVal eiidTarget As Element.CEIID)
+        AddLocationToDatabase(eiidTarget, Reports.EGlobality.Local)
+    End Sub
+
+End Class
+
+
+End Namespace

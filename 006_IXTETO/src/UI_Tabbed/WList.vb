@@ -1,0 +1,8 @@
+Namespace UI_Tabbed
+  ''' <summary>
+  ''' Declares no members.
+  ''' </summary>
+  Friend Class WList
+
+  End Class
+End Namespace

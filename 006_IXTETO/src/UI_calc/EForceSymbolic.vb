@@ -1,0 +1,9 @@
+Namespace UI_calc
+    ''' <summary>
+    ''' Yes is 0, so an unset value reads as Yes.
+    ''' </summary>
+    Friend Enum EForceSymbolic
+        Yes
+        No
+    End Enum
+End Namespace

@@ -1,0 +1,10 @@
+Namespace general
+    ''' <summary>
+    ''' None is 0 and the default.
+    ''' </summary>
+    Friend Enum EMousePressState
+        None
+        DownOn
+        DownOff
+    End Enum
+End Namespace

@@ -1,0 +1,11 @@
+Namespace test
+
+Module SerializationTest
+	''' <summary>
+	''' The body is empty, so calling it does nothing.
+	''' </summary>
+	Public Sub MMain()
+	End Sub
+End Module
+
+End Namespace
