@@ -71,7 +71,7 @@ namespace CmdMessaging
             if (br.ReadBoolean())
             {
                 int size = ((int)(br.BaseStream.Length - br.BaseStream.Position));
-                byte[] buffer = new byte[(size + 1)];
+                byte[] buffer = new byte[size];
                 br.Read(buffer, 0, size);
                 this.m_buffer = buffer;
             }
@@ -159,6 +159,7 @@ namespace CmdMessaging
         }
     }
     
+    [Microsoft.VisualBasic.CompilerServices.StandardModule()]
     public sealed class modReceiver
     {
         
@@ -377,6 +378,7 @@ namespace CmdMessaging
         }
     }
     
+    [Microsoft.VisualBasic.CompilerServices.StandardModule()]
     public sealed class CmdMessaging
     {
         

@@ -197,8 +197,8 @@ Partial Class WCheckError
     End Sub
     Friend WithEvents Panel1 As System.Windows.Forms.Panel
     Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
-    Friend WithEvents c_CheckState1 As TestScript.WCheckState
-    Friend WithEvents c_CheckState2 As TestScript.WCheckState
+    Friend WithEvents c_CheckState1 As Global.TestScript.WCheckState
+    Friend WithEvents c_CheckState2 As Global.TestScript.WCheckState
     Friend WithEvents c_btnYes As System.Windows.Forms.Button
     Friend WithEvents c_tbnNo As System.Windows.Forms.Button
     Friend WithEvents c_lbMsg As System.Windows.Forms.Label

@@ -21,6 +21,12 @@ Public Enum EArrangement
     Quarters = 1
     ShortWide = 2
     TallThin = 3
+    Corner = 1
+    TopLeft = 1
+    Bar = 2
+    Wide = 2
+    Vertical = 3
+    Narrow = 3
 
 End Enum
 

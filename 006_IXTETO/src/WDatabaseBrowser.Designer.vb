@@ -19,6 +19,8 @@ Friend Partial Class WDatabaseBrowser
     Friend WithEvents Label2 As New IXTETO.general.CLabel()
     Friend WithEvents GroupBox3 As New IXTETO.UI_General.CGroupBox()
 
+    Private components As System.ComponentModel.IContainer
+
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso Not (components Is Nothing) Then
             components.Dispose()

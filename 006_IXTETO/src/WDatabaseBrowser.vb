@@ -4,6 +4,8 @@ Imports IXTETO.Storage
 
 Friend Partial Class WDatabaseBrowser ' Functions
     Public Event Event_SettingsChanged As IXTETO.general.EventType_NoArgs
+    Private Const k_sRegkey_PreviousDbLocators As String = "PreviousDbLocators"
+    Private Const k_sRegkey_PreviousGrandPaths As String = "PreviousGrandPaths"
 
     Public Overrides Sub SetWinName(ByVal sWinName As String)
         MyBase.SetWinName(sWinName)

@@ -40,7 +40,11 @@ Public Module mod_Act_Shared
 
         '  Setup the scope path, and connect to it
         oScope = New ManagementScope("\\" & My.Computer.Name & "\root\cimv2")
-        oScope.Connect()
+        Try
+            oScope.Connect()
+        Catch ex As NotImplementedException
+            Return ""   ' no WMI on this machine (Mono): the part stays empty, as when nothing is found
+        End Try
 
         '  Setup the querying object
         oQuer = New ObjectQuery("SELECT * FROM " & sDeviceQuery)

@@ -20,10 +20,10 @@ Namespace My
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("http://www.vendor.example/brabevik/service.asmx")>  _
-        Public ReadOnly Property CustomActions_com_torritia_www_Service() As String
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8085/Service.asmx")>  _
+        Public ReadOnly Property IXTETO_com_torritia_www_Service() As String
             Get
-                Return CType(Me("CustomActions_com_torritia_www_Service"),String)
+                Return CType(Me("IXTETO_com_torritia_www_Service"),String)
             End Get
         End Property
     End Class

@@ -34,7 +34,11 @@ Public Module mod_Act_Shared
 
 
         scope = New ManagementScope("\\" & My.Computer.Name & "\root\cimv2")
-        scope.Connect()
+        Try
+            scope.Connect()
+        Catch ex As NotImplementedException
+            Return ""   ' no WMI on this machine (Mono): the part stays empty, as when nothing is found
+        End Try
         query = New ObjectQuery("SELECT * FROM " & sDeviceQuery)
         searcher = New ManagementObjectSearcher(scope, query)
         coll = searcher.Get()

@@ -219,7 +219,7 @@ Namespace Datagrid
             Return c_pnlGrid.AddFloaterButton(sText, colorFace, iWidth, sToolTip)
         End Function
 
-        Public Sub AddLine(ByVal sHelp As String) Implements IMyControl.AddLine
+        Public Sub AddLine(ByVal sHelp As String)
             c_pnlGrid.AddLine(sHelp)
         End Sub
 
@@ -905,7 +905,7 @@ Namespace Datagrid
         ''' The default is CALayout.p_BorderStyleDefault.
         ''' </summary>
         ''' <remarks></remarks>
-        Public Property p_BorderStyle() As System.Windows.Forms.BorderStyle
+        Public Property p_BorderStyle() As System.Windows.Forms.BorderStyle Implements IXTETO.UI_General.IMyControl.p_BorderStyle
             Get
                 Return MyBase.p_BorderStyle
             End Get

@@ -374,7 +374,7 @@ Namespace Datagrid
 
         'property activity
         Protected Overridable Sub OnNavigate(ByVal NavType As IXTETO.UI_General.ENavType)
-            RaiseEvent Event_Navigate(Me, New IXTETO.UI_General.CEventArgs_Navigate(NavType))
+            RaiseEvent Event_Navigate(Me, New IXTETO.UI_General.CEventArgs_Navigate(NavType, IXTETO.UI_General.ENavSource.NonSpecific))
         End Sub
         Private m_bActive As Boolean = False
         Public ReadOnly Property p_bIsActive() As Boolean
@@ -385,7 +385,7 @@ Namespace Datagrid
         ''' <summary>
         ''' Column comes first, then row. A missing row yields Nothing rather than an error.
         ''' </summary>
-        Default Public ReadOnly Property p_Item(ByVal iCol As Integer, ByVal iRow As Integer) As CItem
+        Public ReadOnly Property p_Item(ByVal iCol As Integer, ByVal iRow As Integer) As CItem
             Get
                 Dim r As CRow = p_Row(iRow)
                 If r Is Nothing Then
@@ -755,7 +755,7 @@ Namespace Datagrid
         Protected Overridable Sub OnCmdManagerReposatoryChanged()
         End Sub
 #Region "ICmdHandler"
-        Private m_CmdManager_Reposatory As IXTETO.UI_Commands.CCmdManager_Repository
+        Friend m_CmdManager_Reposatory As IXTETO.UI_Commands.CCmdManager_Repository
         Public Overridable Sub SetCmdManamgerReposotory(ByVal cmr As IXTETO.UI_Commands.CCmdManager_Repository) Implements IXTETO.UI_General.ICmdRepositor.SetCmdManamgerReposotory
             m_CmdManager_Reposatory = cmr
             Me.OnCmdManagerReposatoryChanged()
@@ -803,10 +803,10 @@ Namespace Datagrid
         End Function
 
         Protected Overridable Sub OnUnableToContinue(ByVal e As EventArgs)
-            RaiseEvent Event_UnableToContinue(Me, e)
+            RaiseEvent Event_UnableToContinue(Me)
         End Sub
 
-        Public ReadOnly Property GetControl() As System.Windows.Forms.Control Implements IXTETO.UI_General.IMyControl.GetControl
+        Public ReadOnly Property GetControl() As System.Windows.Forms.Control
             Get
                 Return Me
             End Get

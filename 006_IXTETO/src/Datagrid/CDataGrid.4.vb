@@ -531,7 +531,7 @@ Partial Friend MustInherit Class CDataGrid
 		End If
 	End Sub
 
-	Private Sub c_pnlRowHeaders_SelectionDragged(ByVal sender As Object, ByVal e As CEventArgs_GridSelectionDrag)
+	Private Sub c_pnlRowHeaders_SelectionDragged(ByVal sender As Object, ByVal e As CEventArgs_GridSelectionDrag) Handles c_pnlRowHeaders.Event_SelectionDragged
 		Dim slSelUpdate As Integer
 		Dim bOkOnCurrent As Boolean
 		Dim bExtendSelection As Boolean

@@ -81,7 +81,7 @@ Partial Friend MustInherit Class CDataGrid
         Dim col As CColumn
         Dim nSup As Integer
         nSup = Me.SuspendDisplayUpdates()
-        col = Me.get_p_Col(sidPermanent)
+        col = Me.p_Col(sidPermanent)
         If Not col Is Nothing Then
             ClearSelections()
             If Not Me.c_ColFilters Is Nothing Then Me.c_ColFilters.RemoveColumn(sidPermanent)
@@ -91,7 +91,7 @@ Partial Friend MustInherit Class CDataGrid
         Me.ResumeDisplayUpdates(nSup, IXTETO.general.EResumeAtZeroPolicy.IfMissed)
     End Sub
     Friend Sub DeleteColumn(ByVal iCol As Integer)
-        Dim col As CColumn = Me.get_p_Col(iCol)
+        Dim col As CColumn = Me.p_Col(iCol)
         If Not col Is Nothing Then Me.DeleteColumn(col.p_sidPermanent)
     End Sub
     Friend Sub SetRowLabel_Ignores(ByVal iRow As Integer, ByVal sLabel As String)
@@ -199,7 +199,7 @@ Partial Friend MustInherit Class CDataGrid
         ' Written through colHdr.m_ind, the index the header panel actually assigned, after the
         ' renderers have been ensured.
         Dim tor As general.ETryOpenResult = Me.c_pnlColHeaders.SetCellValue_Try(0, colHdr.m_ind, col.p_sHeader)
-        gAssert(tor = general.ETryOpenResult.OK, "")
+        general.gAssert(tor = general.ETryOpenResult.OK, "")
         Me.c_pnlColHeaders.Reformat()
         Me.c_pnlGrid.AddColumn(col, index)
 
@@ -589,7 +589,7 @@ Partial Friend MustInherit Class CDataGrid
         End Get
     End Property
     Friend Sub EnsureColInView(ByVal iCol As Integer)
-        Dim col As CColumn = Me.get_p_Col(iCol)
+        Dim col As CColumn = Me.p_Col(iCol)
         If Not col Is Nothing Then
             ' Scrolls only when the movable columns are wider than the unfrozen display and the
             ' column is not frozen. A column hidden under the frozen area is aligned by its left
@@ -619,7 +619,7 @@ Partial Friend MustInherit Class CDataGrid
     Friend Overridable Sub Event_EditFinished()
     End Sub
     Friend Sub EnsureRowInView(ByVal iRow As Integer)
-        Dim row As CRow = Me.get_p_Row(iRow)
+        Dim row As CRow = Me.p_Row(iRow)
         If Not row Is Nothing Then Me.EnsureRowInView(row)
     End Sub
     Friend Sub EnsureRowInView(ByVal row As CRow)
@@ -635,28 +635,28 @@ Partial Friend MustInherit Class CDataGrid
         End If
     End Sub
     Friend Sub EnsureCellInView(ByVal iCol As Integer, ByVal iRow As Integer)
-        Dim Item As CItem = Me.get_p_Item(iCol, iRow)
-        Dim col As CColumn = Me.get_p_Col(iCol)
-        Dim row As CRow = Me.get_p_Row(iRow)
+        Dim Item As CItem = Me.p_Item(iCol, iRow)
+        Dim col As CColumn = Me.p_Col(iCol)
+        Dim row As CRow = Me.p_Row(iRow)
         If Not Item Is Nothing And Not col Is Nothing And Not row Is Nothing Then
             Me.EnsureRowInView(row)
             Me.EnsureColInView(iCol)
         End If
     End Sub
 
-    Private Sub WDataGrid_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub WDataGrid_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
         Me.RefactorDisplay()
         Me.Update()
     End Sub
 
 
-    Private Sub c_vscrl_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub c_vscrl_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_vscrl.ValueChanged
         If Not Me.c_pnlGrid Is Nothing Then
             Me.RefactorDisplay()
             Me.FlushDisplayUpdates()
         End If
     End Sub
-    Private Sub c_hscrl_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub c_hscrl_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_hscrl.ValueChanged
         If Not Me.c_pnlGrid Is Nothing Then
             Me.RefactorDisplay()
             Me.FlushDisplayUpdates()
@@ -664,10 +664,10 @@ Partial Friend MustInherit Class CDataGrid
     End Sub
     Protected Overridable Sub Event_DoubleClick(ByVal GridPanel As EGridPanel, ByVal e As CEventArgs_Item)
     End Sub
-    Private Sub c_pnlColHeaders_Event_DoubleClickOnItem(ByVal sender As Object, ByVal e As CEventArgs_Item)
+    Private Sub c_pnlColHeaders_Event_DoubleClickOnItem(ByVal sender As Object, ByVal e As CEventArgs_Item) Handles c_pnlColHeaders.Event_DoubleClickOnItem
         Me.Event_DoubleClick(EGridPanel.ColHeader, e)
     End Sub
-    Private Sub c_pnlColHeaders_SelectionDragged(ByVal sender As Object, ByVal e As CEventArgs_GridSelectionDrag)
+    Private Sub c_pnlColHeaders_SelectionDragged(ByVal sender As Object, ByVal e As CEventArgs_GridSelectionDrag) Handles c_pnlColHeaders.Event_SelectionDragged
         Me.SetSelectedCols(e.m_zColsSelected)
         Me.m_iSelectionBase = -1
     End Sub
@@ -683,7 +683,7 @@ Partial Friend MustInherit Class CDataGrid
     End Function
     Friend Function IsValidColIndex(ByVal iCol As Integer) As Boolean
         ' Minimized columns count as valid indexes.
-        Return iCol >= 0 And iCol < Me.get_p_iNumColumns(EIncludeMinimzed.Yes)
+        Return iCol >= 0 And iCol < Me.p_iNumColumns(EIncludeMinimzed.Yes)
     End Function
     Friend Function IsValidCellCoord(ByVal iCol As Integer, ByVal iRow As Integer) As Boolean
         Return Me.IsValidRowIndex(iRow) And Me.IsValidColIndex(iCol)
@@ -807,26 +807,26 @@ Partial Friend MustInherit Class CDataGrid
         End Set
     End Property
 
-    Private Sub c_pnlGrid_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub c_pnlGrid_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles c_pnlGrid.DragDrop
         ' Drag coordinates are in screen space and must be converted to panel client space before
         ' the cell lookup.
         Dim ptClient As Point = Me.c_pnlGrid.PointToClient(New Point(e.X, e.Y))
         Dim cell As datagrid.CCellAddress = Me.c_pnlGrid.DataCellFromLocalPoint(ptClient.X, ptClient.Y)
         Me.Event_DragDrop(cell.m_iRow, e)
     End Sub
-    Private Sub c_pnlRowHeaders_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub c_pnlRowHeaders_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles c_pnlRowHeaders.DragDrop
         Dim ptClient As Point = Me.c_pnlRowHeaders.PointToClient(New Point(e.X, e.Y))
         Dim cell As datagrid.CCellAddress = Me.c_pnlRowHeaders.DataCellFromLocalPoint(ptClient.X, ptClient.Y)
         Me.Event_DragDrop(cell.m_iRow, e)
     End Sub
     Protected Overridable Sub Event_DragDrop(ByVal iRow As Integer, ByVal e As System.Windows.Forms.DragEventArgs)
     End Sub
-    Private Sub c_pnlRowHeaders_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub c_pnlRowHeaders_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles c_pnlRowHeaders.DragOver
         Dim ptClient As Point = Me.c_pnlRowHeaders.PointToClient(New Point(e.X, e.Y))
         Dim cell As datagrid.CCellAddress = Me.c_pnlRowHeaders.DataCellFromLocalPoint(ptClient.X, ptClient.Y)
         Me.Event_DragOver(cell.m_iRow, e)
     End Sub
-    Private Sub c_pnlGrid_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs)
+    Private Sub c_pnlGrid_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles c_pnlGrid.DragOver
         Dim ptClient As Point = Me.c_pnlGrid.PointToClient(New Point(e.X, e.Y))
         Dim cell As datagrid.CCellAddress = Me.c_pnlGrid.DataCellFromLocalPoint(ptClient.X, ptClient.Y)
         Me.Event_DragOver(cell.m_iRow, e)
@@ -834,7 +834,7 @@ Partial Friend MustInherit Class CDataGrid
     Protected Overridable Sub Event_DragOver(ByVal iRow As Integer, ByVal e As System.Windows.Forms.DragEventArgs)
     End Sub
 
-    Private Sub c_pnlGrid_Event_DoubleClickOnItem(ByVal sender As Object, ByVal e As CEventArgs_Item)
+    Private Sub c_pnlGrid_Event_DoubleClickOnItem(ByVal sender As Object, ByVal e As CEventArgs_Item) Handles c_pnlGrid.Event_DoubleClickOnItem
         Me.Event_DoubleClick(EGridPanel.Main, e)
     End Sub
     Public Overridable Function SuspendCmdReview() As Integer
@@ -842,7 +842,7 @@ Partial Friend MustInherit Class CDataGrid
     End Function
     Public Overridable Sub ResumeCmdReview(ByVal isl As Integer)
     End Sub
-    Private Sub c_pnlGrid_SelectionDragged(ByVal sender As Object, ByVal e As CEventArgs_GridSelectionDrag)
+    Private Sub c_pnlGrid_SelectionDragged(ByVal sender As Object, ByVal e As CEventArgs_GridSelectionDrag) Handles c_pnlGrid.Event_SelectionDragged
         Dim nSup As Integer = Me.SuspendCmdReview
         Dim bToggleSelection As Boolean = (System.Windows.Forms.Control.ModifierKeys And System.Windows.Forms.Keys.Control) <> 0
         Dim bBlockSelection As Boolean = (System.Windows.Forms.Control.ModifierKeys And System.Windows.Forms.Keys.Shift) <> 0
@@ -897,7 +897,7 @@ Partial Friend MustInherit Class CDataGrid
             End Select
             iColAt = e.m_iColAt
             Select Case iColAt
-                Case -1 : iColAt = Me.get_p_iNumColumns(EIncludeMinimzed.Yes) - 1
+                Case -1 : iColAt = Me.p_iNumColumns(EIncludeMinimzed.Yes) - 1
                 Case -2 : iColAt = 0
             End Select
             ' The anchors only grow, so the block always keeps the original block or cell and adds
@@ -931,7 +931,7 @@ Partial Friend MustInherit Class CDataGrid
             AndAlso e.m_mea.button = Windows.Forms.MouseButtons.Left Then
             ' On release over a non-minimized cell, a cell edit is tried. The single-cell block is
             ' selected only when the edit does not start.
-            If Not Me.get_p_Col(iColLeftAnch).p_bIsMinized Then
+            If Not Me.p_Col(iColLeftAnch).p_bIsMinized Then
                 If Not Me.StartCellEdit(iColLeftAnch, iRowTopAnch) Then
                     Me.SetSelectedBlock(iColLeftAnch, iRowTopAnch, iColRightAnch - iColLeftAnch + 1, iRowBotAnch - iRowTopAnch + 1)
                 End If

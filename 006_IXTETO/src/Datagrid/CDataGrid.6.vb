@@ -41,7 +41,7 @@ Namespace Datagrid
         ''' The new grid column width is copied to the matching column header. Only this direction
         ''' also refactors the layout.
         ''' </summary>
-        Private Sub c_pnlGrid_ColumnResized(ByVal sender As Object, ByVal e As datagrid.CEventArgs_ColumnResized)
+        Private Sub c_pnlGrid_ColumnResized(ByVal sender As Object, ByVal e As datagrid.CEventArgs_ColumnResized) Handles c_pnlGrid.Event_ColumnResized
             c_pnlColHeaders.SetColumnWidth(e.m_sCol, c_pnlGrid.p_col(e.m_sCol)(CColumn.EWidthType.Actual))
             RefactorDisplay()
         End Sub
@@ -119,11 +119,11 @@ Namespace Datagrid
         ''' <summary>
         ''' The reverse direction only copies the width back to the grid.
         ''' </summary>
-        Private Sub c_pnlColHeaders_ColumnResized(ByVal sender As Object, ByVal e As datagrid.CEventArgs_ColumnResized)
+        Private Sub c_pnlColHeaders_ColumnResized(ByVal sender As Object, ByVal e As datagrid.CEventArgs_ColumnResized) Handles c_pnlColHeaders.Event_ColumnResized
             c_pnlGrid.SetColumnWidth(e.m_sCol, c_pnlColHeaders.p_col(e.m_sCol)(CColumn.EWidthType.Actual))
         End Sub
 
-        Private Sub c_pnlGrid_DataRectChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_pnlGrid_DataRectChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_pnlGrid.Event_DataRectChanged
             RefactorDisplay()
         End Sub
 
@@ -192,7 +192,7 @@ Namespace Datagrid
         ''' The layout is refactored and the whole control repainted only when the header data
         ''' height actually changed.
         ''' </summary>
-        Private Sub c_pnlColHeaders_Event_RowContentsHeightChanged(ByVal sender As Object, ByVal e As CEventArgs_RowContentsHeightChanged)
+        Private Sub c_pnlColHeaders_Event_RowContentsHeightChanged(ByVal sender As Object, ByVal e As CEventArgs_RowContentsHeightChanged) Handles c_pnlColHeaders.Event_RowContentsHeightChanged
             Dim wid As Integer
             wid = c_pnlColHeaders.p_iDataHeight
             c_pnlColHeaders.SetRowVisibleHeight(0, e.m_iContentsHeight, EForceHeightRedo.Yes)
@@ -202,29 +202,29 @@ Namespace Datagrid
             End If
         End Sub
 
-        Private Sub c_pnlGrid_Event_RowContentsHeightChanged(ByVal sender As Object, ByVal e As CEventArgs_RowContentsHeightChanged)
+        Private Sub c_pnlGrid_Event_RowContentsHeightChanged(ByVal sender As Object, ByVal e As CEventArgs_RowContentsHeightChanged) Handles c_pnlGrid.Event_RowContentsHeightChanged
             EqualizeRowHeights(c_pnlGrid, e)
         End Sub
 
-        Private Sub c_pnlRowHeaders_Event_RowContentsHeightChanged(ByVal sender As Object, ByVal e As CEventArgs_RowContentsHeightChanged)
+        Private Sub c_pnlRowHeaders_Event_RowContentsHeightChanged(ByVal sender As Object, ByVal e As CEventArgs_RowContentsHeightChanged) Handles c_pnlRowHeaders.Event_RowContentsHeightChanged
             EqualizeRowHeights(c_pnlRowHeaders, e)
         End Sub
 
-        Private Sub c_pnlGrid_CellValueChanged(ByVal sender As Object, ByVal e As CEventArgs_GridSelectionDrag)
+        Private Sub c_pnlGrid_CellValueChanged(ByVal sender As Object, ByVal e As CEventArgs_GridSelectionDrag) Handles c_pnlGrid.CellValueChanged
             OnCellValueChanged(e)
         End Sub
 
-        Private Sub c_pnlGrid_VallidatingCellEdit(ByVal sender As Object, ByVal e As CEventArgs_GridSelectionDrag)
+        Private Sub c_pnlGrid_VallidatingCellEdit(ByVal sender As Object, ByVal e As CEventArgs_GridSelectionDrag) Handles c_pnlGrid.VallidatingCellEdit
             OnVallidatingCellEdit(e)
         End Sub
 
-        Private Sub c_pnlGrid_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Private Sub c_pnlGrid_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles c_pnlGrid.MouseDown
         End Sub
 
-        Private Sub c_pnlColHeaders_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Private Sub c_pnlColHeaders_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles c_pnlColHeaders.MouseDown
         End Sub
 
-        Private Sub c_pnlRowHeaders_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Private Sub c_pnlRowHeaders_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles c_pnlRowHeaders.MouseDown
         End Sub
 
         Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -250,7 +250,7 @@ Namespace Datagrid
             End Select
         End Sub
 
-        Private Sub WDataGrid_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Private Sub WDataGrid_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
             gAssert(FocusOn(Me), "")
         End Sub
 
@@ -463,7 +463,7 @@ Namespace Datagrid
         ''' toggles Down and Up, with None becoming Down. Any other sorted column keeps its
         ''' direction but is moved to the newest position.
         ''' </summary>
-        Private Sub c_pnlColHeaders_Event_SortChanged(ByVal sender As Object, ByVal e As datagrid.CEventArgs_ColEvents)
+        Private Sub c_pnlColHeaders_Event_SortChanged(ByVal sender As Object, ByVal e As datagrid.CEventArgs_ColEvents) Handles c_pnlColHeaders.Event_SortChanged
             Dim isl As Integer
             Dim sidPerm As String
             Dim SortDirection As ESortDirection
@@ -606,7 +606,7 @@ Namespace Datagrid
         Protected Overridable Function GetEditControl_Val(ByVal iRow As Integer, ByVal sCol As String) As IEditable
         End Function
 
-        Private Sub c_pnlGrid_Event_EditRequested_Val(ByVal sender As Object, ByVal e As datagrid.CEventArgs_EditRequested)
+        Private Sub c_pnlGrid_Event_EditRequested_Val(ByVal sender As Object, ByVal e As datagrid.CEventArgs_EditRequested) Handles c_pnlGrid.Event_EditRequested
             e.m_MyEditControl = GetEditControl_Val(e.m_iRow, e.m_sKey)
         End Sub
 
@@ -642,7 +642,7 @@ Namespace Datagrid
             OnLink(New general.CEventArgs_Link(e.m_sLink))
         End Sub
 
-        Protected Sub c_pnlGrid_Event_LinkRequested(ByVal sender As Object, ByVal e As datagrid.CEventArgs_LinkRequested)
+        Protected Sub c_pnlGrid_Event_LinkRequested(ByVal sender As Object, ByVal e As datagrid.CEventArgs_LinkRequested) Handles c_pnlGrid.Event_LinkRequested
             Event_LinkRequested(e)
         End Sub
 
@@ -745,7 +745,7 @@ Namespace Datagrid
                     c_pnlRowHeaders.SetColumnWidth(0, iWidth)
                     ' The row-header panel is sized to the column's preferred apparent width plus
                     ' one pixel, and the layout is then refactored to use the new panel edge.
-                    c_pnlRowHeaders.Width = col.m_preferred_width(CColumn.EWidthType.Aparrant) + 1
+                    c_pnlRowHeaders.Width = col(CColumn.EWidthType.Aparrant) + 1
                     RefactorDisplay()
                 End If
             Else
@@ -757,14 +757,14 @@ Namespace Datagrid
             c_pnlRowHeaders.ResumeDisplayUpdates(EResumeAtZeroPolicy.Allways)
         End Sub
 
-        Private Sub c_pnlGrid_Event_ColumnWidthResize(ByVal sender As Object, ByVal e As CEventArgs_ColumnWidthResize)
+        Private Sub c_pnlGrid_Event_ColumnWidthResize(ByVal sender As Object, ByVal e As CEventArgs_ColumnWidthResize) Handles c_pnlGrid.Event_ColumnWidthResize
             ColumnResizing(e, EGrid.Grid)
         End Sub
 
         ''' <summary>
         ''' Header drags resize grid columns, so they take the grid path.
         ''' </summary>
-        Private Sub c_pnlColHeaders_Event_ColumnWidthResize(ByVal sender As Object, ByVal e As CEventArgs_ColumnWidthResize)
+        Private Sub c_pnlColHeaders_Event_ColumnWidthResize(ByVal sender As Object, ByVal e As CEventArgs_ColumnWidthResize) Handles c_pnlColHeaders.Event_ColumnWidthResize
             ColumnResizing(e, EGrid.Grid)
         End Sub
 
@@ -772,7 +772,7 @@ Namespace Datagrid
         ''' Row-header drags also raise the finish event and repaint the whole control in every
         ''' phase.
         ''' </summary>
-        Private Sub c_pnlRowHeaders_Event_ColumnWidthResize(ByVal sender As Object, ByVal e As CEventArgs_ColumnWidthResize)
+        Private Sub c_pnlRowHeaders_Event_ColumnWidthResize(ByVal sender As Object, ByVal e As CEventArgs_ColumnWidthResize) Handles c_pnlRowHeaders.Event_ColumnWidthResize
             ColumnResizing(e, EGrid.RowHeader)
             If e.m_ColumnWidthResizePhase = EDragResizePhase.Finish Then
                 Event_RowHeaderResizeFinished()
@@ -780,7 +780,7 @@ Namespace Datagrid
             Invalidate()
         End Sub
 
-        Private Sub c_pnlRowHeaders_Event_RowHeightResize(ByVal sender As Object, ByVal e As CEventArgs_RowHeightResize)
+        Private Sub c_pnlRowHeaders_Event_RowHeightResize(ByVal sender As Object, ByVal e As CEventArgs_RowHeightResize) Handles c_pnlRowHeaders.Event_RowHeightResize
             RowResizing(e)
         End Sub
 
@@ -927,31 +927,31 @@ Namespace Datagrid
         Public Sub ReinstateProtectedValue() Implements IMyControl.ReinstateProtectedValue
         End Sub
 
-        Public Overridable Overloads Sub Event_GotOverallFocus() Implements IMyControl.Event_GotOverallFocus
+        Public Overridable Overloads Sub Event_GotOverallFocus()
         End Sub
 
-        Public Overridable Overloads Sub Event_LostOverallFocus() Implements IMyControl.Event_LostOverallFocus
+        Public Overridable Overloads Sub Event_LostOverallFocus()
         End Sub
 
         ''' <summary>
         ''' Got-focus fires only when the count goes from 0 to 1, and lost-focus only when it goes
         ''' from 1 to 0. Increments and decrements must be paired.
         ''' </summary>
-        Friend Sub IncOverallFocusCount() Implements IMyControl.IncOverallFocusCount
+        Friend Sub IncOverallFocusCount()
             m_iOverallFocusCount += 1
             If m_iOverallFocusCount = 1 Then
                 Event_GotOverallFocus()
             End If
         End Sub
 
-        Friend Sub DecOverallFocusCount() Implements IMyControl.DecOverallFocusCount
+        Friend Sub DecOverallFocusCount()
             m_iOverallFocusCount -= 1
             If m_iOverallFocusCount = 0 Then
                 Event_LostOverallFocus()
             End If
         End Sub
 
-        Friend ReadOnly Property p_bOverallFocus() As Boolean Implements IMyControl.p_bOverallFocus
+        Friend ReadOnly Property p_bOverallFocus() As Boolean
             Get
                 p_bOverallFocus = m_iOverallFocusCount > 0
             End Get
@@ -971,7 +971,6 @@ Namespace Datagrid
             End Get
         End Property
 
-        Public Event Event_Navigate As UI_General.EventType_Navigate Implements IMyControl.Event_Navigate
     End Class
 
 End Namespace

@@ -12,18 +12,18 @@ Namespace Datagrid
         Inherits CSelectable
         Implements UI_Commands.ICmdHandler, IXTETO.UI_General.IMyControl, IXTETO.general.IPrintable
 
-        Friend Event Event_CalculationInvalidated As IXTETO.UI_General.EventType_CalculationInvalidated
+        Friend Event Event_CalculationInvalidated As IXTETO.UI_General.EventType_CalculationInvalidated Implements IXTETO.UI_General.IMyControl.Event_CalculationInvalidated
 
-        Public Event Event_CalculationInvalidated1(ByVal sender As Object, ByVal e As IXTETO.UI_General.CEventArgs_Calculation)
+        Public Event Event_CalculationInvalidated1 As IXTETO.UI_General.EventType_CalculationInvalidated
 
-        Private Sub c_pnlRowHeaders_Event_DoubleClickOnItem(ByVal sender As Object, ByVal e As CEventArgs_Item)
+        Private Sub c_pnlRowHeaders_Event_DoubleClickOnItem(ByVal sender As Object, ByVal e As CEventArgs_Item) Handles c_pnlRowHeaders.Event_DoubleClickOnItem
             Event_DoubleClick(EGridPanel.RowHeader, e)
         End Sub
 
         Public Sub Event_MissedRecalc()
         End Sub
 
-        Public ReadOnly Property p_sWinName() As String
+        Public ReadOnly Property p_sWinName() As String Implements UI_Commands.ICmdHandler.p_sWinName
             Get
                 Return MyBase.p_sWinName
             End Get
@@ -69,12 +69,12 @@ Namespace Datagrid
         End Sub
 
 #Region "check status tree"
-        ReadOnly Property p_sCheckStateText() As String
+        ReadOnly Property p_sCheckStateText() As String Implements IXTETO.UI_General.IMyControl.p_sCheckStateText
             Get
                 Return "CDataGrid " & Me.p_iNumRows.ToString & " " & Me.p_iNumRows.ToString
             End Get
         End Property
-        ReadOnly Property p_bIsOkToUpdate() As Boolean
+        ReadOnly Property p_bIsOkToUpdate() As Boolean Implements IXTETO.UI_General.IMyControl.p_bIsOkToUpdate
             Get
                 Return True
             End Get
@@ -82,7 +82,7 @@ Namespace Datagrid
         End Property
 #End Region
 
-        Public Property p_sTypedFormat() As String
+        Public Property p_sTypedFormat() As String Implements IXTETO.UI_General.IMyControl.p_sTypedFormat
             Get
                 Return m_sTypedFormat
             End Get
@@ -152,7 +152,7 @@ Namespace Datagrid
         ''' <summary>
         ''' The subclass hook runs only while p_bIsEntered is True.
         ''' </summary>
-        Private Sub c_contextmenu_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+        Private Sub c_contextmenu_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles c_contextmenu.Opening
             If p_bIsEntered Then
                 Event_ContextMenuOpening()
             End If
@@ -237,7 +237,7 @@ Namespace Datagrid
         ''' Shadows hides the base member by name, so code holding a base-typed reference does not
         ''' reach this property.
         ''' </summary>
-        Public Shadows Property p_font() As System.Drawing.Font
+        Public Shadows Property p_font() As System.Drawing.Font Implements IXTETO.UI_General.IMyControl.p_font
             Get
                 Return Me.Font
             End Get
@@ -259,7 +259,7 @@ Namespace Datagrid
         End Sub
 
         Dim m_context As Object
-        Public Property p_EditContext() As Object
+        Public Property p_EditContext() As Object Implements IXTETO.UI_General.IMyControl.p_EditContext
             Get
                 Return Me.m_context
             End Get
@@ -286,7 +286,7 @@ Namespace Datagrid
 
     Partial Friend Class CDataGrid
         Public Class CPrintableRow
-            Private m_row As CRow
+            Friend m_row As CRow
             Friend m_iHeight As Integer
 
             Public Sub New(ByVal row As CRow, ByVal iHeight As Integer)

@@ -8,8 +8,8 @@ Partial Friend MustInherit Class CDataGrid
     Implements IXTETO.UI_Commands.ICmdHandler
 
 
-    Public Shadows Event Event_EditValueChanged As IXTETO.general.EventType_NoArgs
-    Public Shadows Event Event_QueryText As IXTETO.UI_General.EventType_QueryText
+    Public Shadows Event Event_EditValueChanged As IXTETO.general.EventType_NoArgs Implements IXTETO.UI_General.IMyControl.Event_EditValueChanged
+    Public Shadows Event Event_QueryText As IXTETO.UI_General.EventType_QueryText Implements IXTETO.UI_General.IMyControl.Event_QueryText
     Public Event Event_ToolBarChanging As IXTETO.UI_Commands.EventType_ToolBarAction
     Protected WithEvents c_contextmenu As IXTETO.UI_Commands.CContextMenuStrip
     Public Event CellValueChanged As CellValueChangedHandler
@@ -22,9 +22,9 @@ Partial Friend MustInherit Class CDataGrid
     Private WithEvents c_pnlRowHeaders As WGrid_RowHeader
     Private WithEvents c_pnlColHeaders As WGrid
 
-    Public Shadows Event Event_PreferredHeightChanged As IXTETO.general.EventType_NoArgs
-    Public Shadows Event EditFinsihed As IXTETO.UI_General.EventType_EditFinished
-    Public Shadows Event EditStarted As IXTETO.general.EventType_NoArgs
+    Public Shadows Event Event_PreferredHeightChanged As IXTETO.general.EventType_NoArgs Implements IXTETO.UI_General.IMyControl.Event_PreferredHeightChanged
+    Public Shadows Event EditFinsihed As IXTETO.UI_General.EventType_EditFinished Implements IXTETO.UI_General.IMyControl.EditFinsihed
+    Public Shadows Event EditStarted As IXTETO.general.EventType_NoArgs Implements IXTETO.UI_General.IMyControl.EditStarted
 
     Friend WithEvents c_hscrl As IXTETO.UI_General.CHScrollBar
     Friend WithEvents c_vscrl As IXTETO.UI_General.CVScrollBar

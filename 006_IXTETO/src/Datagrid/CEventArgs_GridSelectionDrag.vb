@@ -200,6 +200,12 @@ End Class
 
 Friend Class CPrintRedoArgs
   Friend m_iRowAt As Integer = 0
+  ''' <summary>
+  ''' SetCritera starts the walk at row 0; it is passed as the first argument of New.
+  ''' </summary>
+  Friend Enum EInitType
+    SetCritera = 0
+  End Enum
   Friend m_iPrintRow As Integer = 0
   ''' <summary>
   ''' Copies the position only; the page-finished flag is left alone, unlike Copy.
@@ -698,7 +704,7 @@ Partial Friend Class CRow : Implements IXTETO.general.IResizeRequestor
         Dim item As CItem = Me.p_Item(icol)
         item.EnsureRenderer()
         item.EnsureRenderValueUptoDate()
-        iColHeight = item.p_iPreferredHeight(RecalcNow)
+        iColHeight = item.p_iPreferredHieght(RecalcNow)
         If iMaxHeight < iColHeight Then iMaxHeight = iColHeight
       Next
       Return iMaxHeight

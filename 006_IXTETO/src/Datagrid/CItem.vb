@@ -40,7 +40,7 @@ Partial Friend MustInherit Class CItem 'represents the contents of one cell
             ' Reading this reformats the value and may signal a display update. It returns ""
             ' until the panel has graphics, or when there is no renderer.
             If Not m_colParent.m_pnl.m_graphics Is Nothing Then
-                EnsureRenderValueUptoDate(m_colParent.m_pnl.m_graphics, m_colParent.m_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant))
+                EnsureRenderValueUptoDate(m_colParent.m_pnl.m_graphics, m_colParent.p_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant))
                 If Not m_renderer Is Nothing Then
                     Return m_renderer.GetSingleLineStraightTextVersion
 
@@ -95,8 +95,8 @@ Partial Friend MustInherit Class CItem 'represents the contents of one cell
         p.Y = p.Y - m_rowParent.m_gridParent.p_iDataTopLeftY
     End Sub
     Friend Function GetSize(ByRef s As Size) As Size
-        s.Width = m_colParent.m_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant)
-        s.Height = m_rowParent.m_iHeight()
+        s.Width = m_colParent.p_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant)
+        s.Height = m_rowParent.m_iHeight
         Return s
     End Function
 
@@ -154,7 +154,7 @@ Partial Friend MustInherit Class CItem 'represents the contents of one cell
             ' Same behaviour as p_StringDisplayValue: reformats on read, and returns "" without
             ' panel graphics or a renderer.
             If Not m_colParent.m_pnl.m_graphics Is Nothing Then
-                EnsureRenderValueUptoDate(m_colParent.m_pnl.m_graphics, m_colParent.m_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant))
+                EnsureRenderValueUptoDate(m_colParent.m_pnl.m_graphics, m_colParent.p_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant))
                 If Not m_renderer Is Nothing Then
                     Return m_renderer.GetSingleLineStraightTextVersion()
                 End If
@@ -200,7 +200,7 @@ Partial Friend MustInherit Class CItem 'represents the contents of one cell
                 ' Recalculates only when asked and the panel, its graphics and render info all
                 ' exist. Otherwise the renderer's last height is used.
                 If RecalcNow = ERecalcNow.Yes And Not m_colParent.m_pnl Is Nothing And Not m_renderer Is Nothing AndAlso (Not m_colParent.m_pnl.m_graphics Is Nothing And Not m_colParent.m_pnl.p_RenderInfo Is Nothing) Then
-                    m_renderer.CalculatePreferedHeight(m_colParent.m_pnl.m_graphics, m_colParent.m_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant), m_colParent.m_pnl.p_RenderInfo)
+                    m_renderer.CalculatePreferedHeight(m_colParent.m_pnl.m_graphics, m_colParent.p_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant), m_colParent.m_pnl.p_RenderInfo)
                 End If
                 ' Example: renderer height 16 plus top/bottom margins 2 and 2 gives 20. A
                 ' minimized column or a missing renderer gives 0.
@@ -241,7 +241,7 @@ Partial Friend MustInherit Class CItem 'represents the contents of one cell
     '   Calculate Data to dispaly on screen
     '------------------------------------------------------------------------------
     Public Sub EnsureRenderValueUptoDate()
-        EnsureRenderValueUptoDate(m_colParent.m_pnl.m_graphics, m_colParent.m_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant))
+        EnsureRenderValueUptoDate(m_colParent.m_pnl.m_graphics, m_colParent.p_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant))
     End Sub
     Public Overridable Function ShouldRenderableBeUpdated() As Boolean
         Return True

@@ -40,14 +40,14 @@ Partial Friend Class WGrid
     Private m_iRowIndexUpdateSupensionCounter As Integer = 0
     Private g_iGrabHandle As Integer = 3
     Private m_bReadonly As Boolean = False
-    Private m_aRows As New List(Of CRow)
+    Friend m_aRows As New List(Of CRow)
     Private m_iDisplayUpdateSupensionCounter As Integer = 0
     Private m_bWholeScreenInvalidationMissed As Boolean = False
-    Private m_zColumns As New Collection
+    Friend m_zColumns As New Collection
     Private m_DefaultColBkColor As Color = Color.White
     Private m_flags As Integer = 0
-    Private m_iCellLeftMargin As Integer = 1
-    Private m_iCellRightMargin As Integer = 1
+    Friend m_iCellLeftMargin As Integer = 1
+    Friend m_iCellRightMargin As Integer = 1
     Private m_iRowEdit As Integer = -1
     Private m_colorGrid As Color = Color.Black
     Private m_SortButtonBackColor As Color = BackColor
@@ -64,16 +64,16 @@ Partial Friend Class WGrid
     Private m_iFloaterBtnRow As Integer = -1
     Private m_iiRow As Integer = -1
     Private m_iiRowAlternate As Integer = -1
-    Private m_bAutoSizeRows As Boolean = False
-    Private m_bRowHeightsDraggable As Boolean = True
-    Private m_iFrozenRight As Integer = 0
-    Private m_iMoveableDataWidth As Integer = 0
+    Friend m_bAutoSizeRows As Boolean = False
+    Friend m_bRowHeightsDraggable As Boolean = True
+    Friend m_iFrozenRight As Integer = 0
+    Friend m_iMoveableDataWidth As Integer = 0
     Private m_iRightMostRender As Integer = 0
     Private m_iLowestRender As Integer = 0
     Private m_icolSpot As Integer = -1
     Private m_rowSpot As CRow = Nothing
     Private m_sHintId As String = ""
-    Private m_bChangingRowVisibility As Boolean = False
+    Friend m_bChangingRowVisibility As Boolean = False
     Private m_zCarrierRows As New Collection
     Private m_bToolTipVisible As Boolean = False
     Private m_bScreenUpdateMissed As Boolean = False
@@ -3403,10 +3403,10 @@ Partial Friend Class WGrid
                 ' only in column 0, using the alternate image for rows marked with
                 ' m_bAlternateIcon.
                 If (cS.m_ind = m_icolSpot) And row Is m_rowSpot And Not m_imgSpot Is Nothing Then
-                    g.DrawImage(m_imgSpot, pt.X + ((cS(CColumn.EWidthType.Aparrant) - m_imgSpot.Width) / 2), pt.Y + ((row.m_iHeight - m_imgSpot.Height) / 2), m_imgSpot.Width, m_imgSpot.Height)
+                    g.DrawImage(m_imgSpot, pt.X + ((cS(CColumn.EWidthType.Aparrant) - m_imgSpot.Width) / 2!), pt.Y + ((row.m_iHeight - m_imgSpot.Height) / 2!), m_imgSpot.Width, m_imgSpot.Height)
                 End If
                 If cS.m_ind = 0 And Not imgRenderNow Is Nothing Then
-                    g.DrawImage(imgRenderNow, pt.X + ((cS(CColumn.EWidthType.Aparrant) - imgRenderNow.Width) / 2), pt.Y + ((row.m_iHeight - imgRenderNow.Height) / 2), imgRenderNow.Width, imgRenderNow.Height)
+                    g.DrawImage(imgRenderNow, pt.X + ((cS(CColumn.EWidthType.Aparrant) - imgRenderNow.Width) / 2!), pt.Y + ((row.m_iHeight - imgRenderNow.Height) / 2!), imgRenderNow.Width, imgRenderNow.Height)
                 End If
                 iLeftPos = cS.p_iRight
             Next

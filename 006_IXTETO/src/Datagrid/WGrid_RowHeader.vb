@@ -45,7 +45,7 @@ Friend Class WGrid_RowHeader
             Dim btnX As New UI_General.CBtn_SmallClose
             ' The button is named only when the grid itself has a name.
             If p_sWinName IsNot Nothing Then CType(btnX, CBtn).SetWinName(MakeCloserWinName(ro.p_index))
-            AddRider(irow, btnX, p_col(0), WGrid.ESetHeight.IfBigger)
+            AddRider(irow, btnX, p_col(0), ESetHeight.IfBigger)
         End If
     End Sub
     Private Function MakeCloserWinName(ByVal iRow As Integer) As String

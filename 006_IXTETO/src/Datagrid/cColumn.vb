@@ -15,7 +15,7 @@ Namespace Datagrid
 ''' Header button for one column. The sort level picks the bitmap list, and the sort state picks the
 ''' image within it.
 ''' </summary>
-Public Class CBtn_Sort
+Friend Class CBtn_Sort
     Inherits IXTETO.general.CBtn10
 
     ''' <summary>
@@ -195,7 +195,7 @@ Friend Class CColumn
         Get
             ' Uses the apparent width, so a minimized column has its right edge equal to its left.
             ' Example: left 100 and width 65 give 165; minimized, it gives 100.
-            Return (m_iRenderedLeft + p_iWidth)
+            Return (m_iRenderedLeft + p_iWidth(EWidthType.Aparrant))
         End Get
     End Property
 
@@ -844,7 +844,7 @@ Friend Class CColumn
     End Property
 
     ' get/set width of column (implemented in derived types only)
-    Public Property p_iWidth(Optional ByVal WidthType As EWidthType = EWidthType.Aparrant) As Integer
+    Default Public Property p_iWidth(ByVal WidthType As EWidthType) As Integer
         Get
             ' if we are minimized, then we have no real width
             If p_bIsMinized And (WidthType = EWidthType.Aparrant) Then Return 0
@@ -882,7 +882,7 @@ Friend Class CColumn
 
         ' A sorter is created only when the descriptor has the Header_Sort flag. Otherwise
         ' m_btnSorter stays Nothing.
-        If gIsSet(m_columndesc.m_flags, CColDesc.EColFlags.Header_Sort) Then
+        If gIsSet(m_columndesc.m_flags, EColDescFlags.SortButton) Then
             'Name the column's sorter (if the column has a sorter) 
             m_btnSorter = New CBtn_Sort
 
@@ -907,6 +907,7 @@ Friend Class CColumn
 #Region "Edit, Movements and navigation"
 
     Friend m_ind As Integer
+    Friend m_tag As Object
 
     ' a cell can have a edit control in it if it is being edited.All of these fields hold copies of the information needed to know if that control is present
     ' that way if we think we have one, but we do not, it can be detected and cleared before it gets used.If the dimensions of the control do not match that of the cell, it is chnaged
@@ -926,7 +927,7 @@ Friend Class CColumn
     End Enum
 
     Friend Enum EWidthType
-        Current
+        Actual
         Aparrant
     End Enum
 

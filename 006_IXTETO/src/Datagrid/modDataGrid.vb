@@ -20,6 +20,9 @@ Friend Module modDataGrid
     Friend g_bmlGrid_0 As New IXTETO.general.CBitmapList(3)
     Friend g_bmlGrid_1 As New IXTETO.general.CBitmapList(3)
     Friend g_bmlGrid_2 As New IXTETO.general.CBitmapList(3)
+    Friend g_DragSelect As CDragSelectData
+    Friend g_ColResize As CColDragResizeDataObject
+    Friend g_RowResize As CRowDragResizeDataObject
 #End Region ' Variabes
     Public g_flagDragSelectRows As Int32 = 1
     Public g_flagDragSelecCols As Int32 = 1
@@ -29,22 +32,22 @@ Friend Module modDataGrid
     ''' which leaves the module unusable.
     ''' </summary>
     Sub New()
-        g_bmlGrid_0.AddBitmapFromFile(g_iSortButtonImg_Blank, general.modGeneral.g_sIconPath & "\SortBlank.ico")
-        g_bmlGrid_0.AddBitmapFromFile(g_iSortButtonImg_Down, general.modGeneral.g_sIconPath & "\SortDown.ico")
-        g_bmlGrid_0.AddBitmapFromFile(g_iSortButtonImg_Up, general.modGeneral.g_sIconPath & "\SortUp.ico")
+        g_bmlGrid_0.AddBitmapFromFile(g_iSortButtonImg_Blank, general.modGeneral.g_sIconPath & "/SortBlank.ico")
+        g_bmlGrid_0.AddBitmapFromFile(g_iSortButtonImg_Down, general.modGeneral.g_sIconPath & "/SortDown.ico")
+        g_bmlGrid_0.AddBitmapFromFile(g_iSortButtonImg_Up, general.modGeneral.g_sIconPath & "/SortUp.ico")
 
-        g_bmlGrid_1.AddBitmapFromFile(g_iSortButtonImg_Blank, general.modGeneral.g_sIconPath & "\SortBlank.ico")
-        g_bmlGrid_1.AddBitmapFromFile(g_iSortButtonImg_Down, general.modGeneral.g_sIconPath & "\SortDown2.ico")
-        g_bmlGrid_1.AddBitmapFromFile(g_iSortButtonImg_Up, general.modGeneral.g_sIconPath & "\SortUp2.ico")
+        g_bmlGrid_1.AddBitmapFromFile(g_iSortButtonImg_Blank, general.modGeneral.g_sIconPath & "/SortBlank.ico")
+        g_bmlGrid_1.AddBitmapFromFile(g_iSortButtonImg_Down, general.modGeneral.g_sIconPath & "/SortDown2.ico")
+        g_bmlGrid_1.AddBitmapFromFile(g_iSortButtonImg_Up, general.modGeneral.g_sIconPath & "/SortUp2.ico")
 
-        g_bmlGrid_2.AddBitmapFromFile(g_iSortButtonImg_Blank, general.modGeneral.g_sIconPath & "\SortBlank.ico")
-        g_bmlGrid_2.AddBitmapFromFile(g_iSortButtonImg_Down, general.modGeneral.g_sIconPath & "\SortDown3.ico")
-        g_bmlGrid_2.AddBitmapFromFile(g_iSortButtonImg_Up, general.modGeneral.g_sIconPath & "\SortUp3.ico")
+        g_bmlGrid_2.AddBitmapFromFile(g_iSortButtonImg_Blank, general.modGeneral.g_sIconPath & "/SortBlank.ico")
+        g_bmlGrid_2.AddBitmapFromFile(g_iSortButtonImg_Down, general.modGeneral.g_sIconPath & "/SortDown3.ico")
+        g_bmlGrid_2.AddBitmapFromFile(g_iSortButtonImg_Up, general.modGeneral.g_sIconPath & "/SortUp3.ico")
 
         g_imagelist_elementgrid = New ImageList()
         ' Zero because the filter icon is the only image added to the list.
         g_imgind_elementgrid_filter = 0
-        g_imagelist_elementgrid.Images.Add(Image.FromFile(general.modGeneral.g_sIconPath & "\Filter_Active.ico"))
+        g_imagelist_elementgrid.Images.Add(Image.FromFile(general.modGeneral.g_sIconPath & "/Filter_Active.ico"))
     End Sub
 
     Friend g_imagelist_elementgrid As ImageList

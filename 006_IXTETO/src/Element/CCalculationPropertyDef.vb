@@ -21,13 +21,13 @@ Friend Class CCalculationPropertyDef
 		End Get
 	End Property
 	
-	Public Shadows ReadOnly Property p_sTypedFormat() As String
+	Public Shadows ReadOnly Property p_sTypedFormat() As String Implements IXTETO.calc.IPropDef.p_sTypedFormat
 		Get
 			p_sTypedFormat = MyBase.p_sTypedFormat
 		End Get
 	End Property
 	
-	Public ReadOnly Property p_Flags() As IXTETO.calc.EPropDefFlags
+	Public ReadOnly Property p_Flags() As IXTETO.calc.EPropDefFlags Implements IXTETO.calc.IPropDef.p_Flags
 		Get
 			' All three visible flags are always set. The hidden flags are added on top of them,
 			' not in place of them.
@@ -64,7 +64,7 @@ Friend Class CCalculationPropertyDef
 	End Function
 	
 	
-	Friend ReadOnly Property p_dt() As IXTETO.calc.EDataType
+	Friend ReadOnly Property p_dt() As IXTETO.calc.EDataType Implements IXTETO.calc.IPropDef.p_dt
 		Get
 			Dim dt As IXTETO.calc.CDataType
 			Dim sError As String
@@ -83,13 +83,13 @@ Friend Class CCalculationPropertyDef
 		End Get
 	End Property
 	
-	Public ReadOnly Property p_id() As Integer
+	Public ReadOnly Property p_id() As Integer Implements IXTETO.calc.IPropDef.p_id
 		Get
 			p_id = m_idPropDef
 		End Get
 	End Property
 	
-	Public ReadOnly Property p_imgindIcon() As Integer
+	Public ReadOnly Property p_imgindIcon() As Integer Implements IXTETO.calc.IPropDef.p_imgindIcon
 		Get
 			' The term's return type is worked out again on every read.
 			Select Case Me.p_dt
@@ -107,7 +107,7 @@ Friend Class CCalculationPropertyDef
 	
 	
 	
-	Friend ReadOnly Property p_RefObjDef() As IXTETO.calc.IObjDef
+	Friend ReadOnly Property p_RefObjDef() As IXTETO.calc.IObjDef Implements IXTETO.calc.IPropDef.p_RefObjDef
 		Get
 			Dim dt As IXTETO.calc.CDataType
 			
@@ -125,20 +125,20 @@ Friend Class CCalculationPropertyDef
 	End Property
 	
 	
-	Public ReadOnly Property p_sHint() As String
+	Public ReadOnly Property p_sHint() As String Implements IXTETO.calc.IPropDef.p_sHint
 		Get
 			p_sHint = m_sHint
 		End Get
 	End Property
 	
 	
-	Public ReadOnly Property p_sName() As String
+	Public ReadOnly Property p_sName() As String Implements IXTETO.calc.IPropDef.p_sName
 		Get
 			p_sName = m_sName
 		End Get
 	End Property
 	
-	Friend ReadOnly Property p_type() As IXTETO.calc.EPropType
+	Friend ReadOnly Property p_type() As IXTETO.calc.EPropType Implements IXTETO.calc.IPropDef.p_type
 		Get
 			Dim dt As IXTETO.calc.EDataType
 			
@@ -156,13 +156,13 @@ Friend Class CCalculationPropertyDef
 		m_bInvallid = True
 	End Sub
 	
-	Public ReadOnly Property p_Term() As IXTETO.calc.CTerm
+	Public ReadOnly Property p_Term() As IXTETO.calc.CTerm Implements IXTETO.calc.IPropDef.p_Term
 		Get
 			p_Term = m_term
 		End Get
 	End Property
 	
-	Public ReadOnly Property p_sMarker() As String
+	Public ReadOnly Property p_sMarker() As String Implements IXTETO.calc.IPropDef.p_sMarker
 		Get
 			p_sMarker = m_sMarker
 		End Get

@@ -71,7 +71,7 @@ Friend Class CEIID
     '------------------------------------------------------------------------------------------------------------------------------------------------
 
     'ObjRef
-    Friend ReadOnly Property p_objGhost() As calc.IObj
+    Friend ReadOnly Property p_objGhost() As calc.IObj Implements IXTETO.calc.IObj.p_objGhost
         Get
             Return Me.p_eiidAparant
         End Get
@@ -1034,7 +1034,7 @@ Friend Class CEIID
     End Sub
 
 #Region "Calc IObj"
-    Friend ReadOnly Property p_ObjDef() As IObjDef
+    Friend ReadOnly Property p_ObjDef() As IObjDef Implements IXTETO.calc.IObj.p_ObjDef
         Get
             gAssert(m_et IsNot Nothing)
             Return m_et
@@ -1163,7 +1163,7 @@ Friend Class CEIID
         Return EnsureOccupied_try()
     End Function
 
-    Public ReadOnly Property p_sInstanceTitle() As String
+    Public ReadOnly Property p_sInstanceTitle() As String Implements IXTETO.calc.IObj.p_sInstanceTitle
         Get
             If Me.p_bIsOccupied Then
                 Return Me.p_sReference
@@ -1173,7 +1173,7 @@ Friend Class CEIID
         End Get
     End Property
 
-    Public ReadOnly Property p_sUniqueKey() As String
+    Public ReadOnly Property p_sUniqueKey() As String Implements IXTETO.calc.IObj.p_sUniqueKey
         Get
             Return Me.p_sLocalInstKey
         End Get

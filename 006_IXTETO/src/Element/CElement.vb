@@ -459,7 +459,7 @@ Namespace Element
       ''' <summary>
       ''' Default property: e() tests AnyCommitted; e(flags) tests any of the given bits.
       ''' </summary>
-      Default Public ReadOnly Property p_bIsCommitted(Optional ByVal ElementFlags As EElementFlags = EElementFlags.AnyCommitted) As Boolean
+      Default Public ReadOnly Property p_Flag(ByVal ElementFlags As EElementFlags) As Boolean
          Get
             Return Me.IsElementFlagValuesSet(ElementFlags)
          End Get

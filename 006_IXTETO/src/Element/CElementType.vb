@@ -311,7 +311,7 @@ Namespace Element
 
                 cpd.m_sMarker = cpdi.m_sMarker
                 cpd.m_sHint = cpdi.m_sHint
-                cpd.p_sTypedFormat = cpdi.p_sTypedFormat
+                CType(cpd, CCalculationPropertyDesc).p_sTypedFormat = cpdi.p_sTypedFormat
                 cpd.m_FieldDefFlags = cpdi.m_FieldDefFlags
                 cpd.SetTerm(cpdi.m_term)
                 cpd.m_fdiCache = cpdi.m_fdiCache
@@ -477,6 +477,24 @@ Namespace Element
             Next
         End Sub
 
+        ''' <summary>
+        ''' The fields, then the calculated properties.
+        ''' </summary>
+        Private Sub AddPropDefs_Data_Calc(ByVal zPropDefs As Collection)
+            For Each pd As calc.IPropDef In p_zFieldDefs
+                zPropDefs.Add(pd)
+            Next
+            For Each pd As calc.IPropDef In p_zCalcPropDefs
+                zPropDefs.Add(pd)
+            Next
+        End Sub
+
+        Friend ReadOnly Property p_zCalcPropDefs() As Collection
+            Get
+                Return m_ElementTypeDef.P_zCalcPropertyDefs
+            End Get
+        End Property
+
         Public ReadOnly Property p_zPropDefs_Data_Calc() As Collection
             Get
                 p_zPropDefs_Data_Calc = New Collection
@@ -503,7 +521,7 @@ Namespace Element
             zPropDefs.Add(Me.p_pdParentList)
         End Sub
 
-        Public ReadOnly Property p_zPropDefs() As Collection
+        Public ReadOnly Property p_zPropDefs() As Collection Implements calc.IObjDef.p_zPropDefs
             Get
                 ' The order is data and calculated properties, Id under the key "Id", active
                 ' parent properties, and then the parent list.
@@ -528,7 +546,25 @@ Namespace Element
         '-------------------------------------------------------------------------
         'METHODS & PROPERTIES THAT IMPLEMENT THE IObjDef
         '-------------------------------------------------------------------------
-        Private ReadOnly Property IObjDef_PropDefFromId(ByVal fid As Integer) As IPropDef Implements calc.IObjDef.p_PropertyDef
+        Friend ReadOnly Property p_Prop(ByVal fid As Integer) As IPropDef
+            Get
+                Return IObjDef_PropDefFromId(fid)
+            End Get
+        End Property
+
+        Friend ReadOnly Property p_Prop(ByVal sName As String) As IPropDef
+            Get
+                Return IObjDef_PropDefFromName(sName)
+            End Get
+        End Property
+
+        Friend ReadOnly Property p_propdefpath_Identity() As IPropDef
+            Get
+                Return m_propdefIndex
+            End Get
+        End Property
+
+        Private ReadOnly Property IObjDef_PropDefFromId(ByVal fid As Integer) As IPropDef Implements calc.IObjDef.p_Prop
             Get
                 ' The lookup order is fields first, then the fixed Id and ParentList ids, then
                 ' calculated and parent properties. A field with either fixed id would hide them.
@@ -551,7 +587,7 @@ Namespace Element
         End Property
 
 
-        Private ReadOnly Property IObjDef_PropDefFromName(ByVal sName As String) As IPropDef Implements calc.IObjDef.p_PropertyDef
+        Private ReadOnly Property IObjDef_PropDefFromName(ByVal sName As String) As IPropDef Implements calc.IObjDef.p_Prop
             Get
                 ' The name is matched in lowercase. The order is fields, Id, ParentList, parent
                 ' properties and then calculated properties, so parent properties come before
@@ -1776,7 +1812,7 @@ Namespace Element
         'PUBLIC PROPERTIES (that readonly, and have no side effects)
         '---------------------------------------------------------------------------
         ' Name of the field.
-        Public ReadOnly Property p_sName() As String
+        Public ReadOnly Property p_sName() As String Implements calc.IObjDef.p_sName
             Get
                 Return m_sName
             End Get
@@ -1787,7 +1823,7 @@ Namespace Element
         ' This is the equivallent of the BO in the Lotus Notes
         ' This is the only globally defined object.
         ' All others are universally local, purely defined in the context of the element.
-        Public ReadOnly Property p_id() As Long Implements calc.IObjDef.p_uId
+        Public ReadOnly Property p_id() As Long Implements calc.IObjDef.p_id
             Get
                 Return m_uid
             End Get
@@ -1815,7 +1851,7 @@ Namespace Element
             End Get
         End Property
 
-        Friend ReadOnly Property p_odGhost() As calc.IObjDef
+        Friend ReadOnly Property p_odGhost() As calc.IObjDef Implements calc.IObjDef.p_odGhost
             Get
                 Return Me
             End Get

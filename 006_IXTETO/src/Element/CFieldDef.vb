@@ -164,7 +164,7 @@ Friend Class CFieldDef
         End Get
     End Property
 
-    Public ReadOnly Property p_term() As IXTETO.calc.CTerm
+    Public ReadOnly Property p_term() As IXTETO.calc.CTerm Implements IXTETO.calc.IPropDef.p_term
         Get
             Return Nothing
         End Get
@@ -216,7 +216,7 @@ Friend Class CFieldDef
     Friend Sub SetFieldDefFlags(ByVal FieldDefFlags As FFieldDefFlags)
         m_fielddesc.m_FieldDefFlags = FieldDefFlags
     End Sub
-    Public ReadOnly Property p_sTypedFormat() As String
+    Public ReadOnly Property p_sTypedFormat() As String Implements IXTETO.calc.IPropDef.p_sTypedFormat
         Get
             Return m_fielddesc.m_sTypedFormat
         End Get
@@ -243,7 +243,7 @@ Friend Class CFieldDef
         End Get
     End Property
 
-    Friend ReadOnly Property p_Flags() As IXTETO.calc.EPropDefFlags
+    Friend ReadOnly Property p_Flags() As IXTETO.calc.EPropDefFlags Implements IXTETO.calc.IPropDef.p_Flags
         Get
 
             Dim eFlags As IXTETO.calc.EPropDefFlags = IXTETO.calc.EPropDefFlags.None
@@ -282,7 +282,7 @@ Friend Class CFieldDef
     Friend Sub SetEtdContainer(ByVal etdContainer As CElementTypeDef)
         m_etdParent = etdContainer
     End Sub
-    Public ReadOnly Property p_imgindIcon() As Integer
+    Public ReadOnly Property p_imgindIcon() As Integer Implements IXTETO.calc.IPropDef.p_imgindIcon
         Get
             Select Case m_fielddesc.m_edt
                 Case IXTETO.calc.EDataType.AggReference, IXTETO.calc.EDataType.Obj, IXTETO.calc.EDataType.CompRefSolo
@@ -314,7 +314,7 @@ Friend Class CFieldDef
     Friend ReadOnly Property p_ent() As CEnumType
         Get
             If p_dt = IXTETO.calc.EDataType.Enumeration Then
-                Return m_etdParent.p_db.m_DataDictionary.m_tbldediEnums(m_fielddesc.m_uidEnum)
+                Return m_etdParent.p_db.m_DataDictionary.p_EnumType(m_fielddesc.m_uidEnum)
             End If
             Return Nothing
         End Get
@@ -651,12 +651,12 @@ Friend Class CFieldDef
             Return iRecSize
         End Get
     End Property
-    Friend ReadOnly Property p_type() As calc.EPropType
+    Friend ReadOnly Property p_type() As calc.EPropType Implements IXTETO.calc.IPropDef.p_type
         Get
             Return m_fielddesc.p_PropType
         End Get
     End Property
-    Friend ReadOnly Property p_dt() As IXTETO.calc.EDataType
+    Friend ReadOnly Property p_dt() As IXTETO.calc.EDataType Implements IXTETO.calc.IPropDef.p_dt
         Get
             Return m_fielddesc.m_edt
         End Get
@@ -666,7 +666,7 @@ Friend Class CFieldDef
     ''' Checks m_uidRefElementType, not the meta reference, so a ref list with only a meta reference
     ''' yields Nothing.
     ''' </summary>
-    Friend ReadOnly Property p_RefObjDef() As IXTETO.calc.IObjDef
+    Friend ReadOnly Property p_RefObjDef() As IXTETO.calc.IObjDef Implements IXTETO.calc.IPropDef.p_RefObjDef
         Get
             If m_uidRefElementType <> 0 Then
                 Return p_etAparantRefType
@@ -685,12 +685,12 @@ Friend Class CFieldDef
         End Set
     End Property
 
-    Public ReadOnly Property p_sName() As String
+    Public ReadOnly Property p_sName() As String Implements IXTETO.calc.IPropDef.p_sName
         Get
             Return m_sName
         End Get
     End Property
-    Public ReadOnly Property p_id() As Integer
+    Public ReadOnly Property p_id() As Integer Implements IXTETO.calc.IPropDef.p_id
         Get
             Return m_fid
         End Get

@@ -11,13 +11,13 @@ Namespace Element
         Friend m_bActive As Boolean = False
 
 
-        Public ReadOnly Property p_sTypedFormat() As String
+        Public ReadOnly Property p_sTypedFormat() As String Implements IXTETO.calc.IPropDef.p_sTypedFormat
             Get
                 Return ""
             End Get
         End Property
 
-        Friend Overridable ReadOnly Property p_Flags() As IXTETO.calc.EPropDefFlags
+        Friend Overridable ReadOnly Property p_Flags() As IXTETO.calc.EPropDefFlags Implements IXTETO.calc.IPropDef.p_Flags
             Get
                 Return IXTETO.calc.EPropDefFlags.ParentProp
             End Get
@@ -28,7 +28,7 @@ Namespace Element
             Return True ' we only store this one for a legal parent-child releation
         End Function
 
-        Public Overridable ReadOnly Property p_imgindIcon() As Integer
+        Public Overridable ReadOnly Property p_imgindIcon() As Integer Implements IXTETO.calc.IPropDef.p_imgindIcon
             Get
                 Return iImagesIndexes.iRow
             End Get
@@ -37,7 +37,7 @@ Namespace Element
             Return New calc.CDataType(calc.EDataType.Obj, Me.m_uidEtContainer)
         End Function
 
-        Public ReadOnly Property p_dt() As calc.EDataType
+        Public ReadOnly Property p_dt() As calc.EDataType Implements IXTETO.calc.IPropDef.p_dt
             Get
                 Return calc.EDataType.Obj
             End Get
@@ -48,36 +48,36 @@ Namespace Element
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public ReadOnly Property p_id() As Integer
+        Public ReadOnly Property p_id() As Integer Implements IXTETO.calc.IPropDef.p_id
             Get
                 Return m_idPropDef
             End Get
         End Property
 
-        Public Overridable ReadOnly Property p_sName() As String
+        Public Overridable ReadOnly Property p_sName() As String Implements IXTETO.calc.IPropDef.p_sName
             Get
                 Return ""
             End Get
         End Property
 
-        Public ReadOnly Property p_type() As calc.EPropType
+        Public ReadOnly Property p_type() As calc.EPropType Implements IXTETO.calc.IPropDef.p_type
             Get
                 Return calc.EPropType.ObjRef
             End Get
         End Property
 
 
-        Public Overridable ReadOnly Property p_sHint() As String
+        Public Overridable ReadOnly Property p_sHint() As String Implements IXTETO.calc.IPropDef.p_sHint
             Get
                 Return ""
             End Get
         End Property
-        Public ReadOnly Property p_term() As IXTETO.calc.CTerm
+        Public ReadOnly Property p_term() As IXTETO.calc.CTerm Implements IXTETO.calc.IPropDef.p_term
             Get
                 Return Nothing
             End Get
         End Property
-        Public ReadOnly Property p_sMarker() As String
+        Public ReadOnly Property p_sMarker() As String Implements IXTETO.calc.IPropDef.p_sMarker
             Get
                 ' The marker is whatever p_sName returns, so it follows subclass overrides of the
                 ' name.
@@ -85,7 +85,7 @@ Namespace Element
             End Get
         End Property
 
-        Public MustOverride ReadOnly Property p_RefObjDef() As calc.IObjDef
+        Public MustOverride ReadOnly Property p_RefObjDef() As calc.IObjDef Implements IXTETO.calc.IPropDef.p_RefObjDef
 
         Friend Overridable Sub WriteToBw_io(ByVal bw As System.IO.BinaryWriter)
             ' The field order (Int64, Int32, Boolean) must match the BinaryReader constructor and

@@ -601,14 +601,14 @@ Friend MustInherit Class CSession_Disk
     ''' </summary>
     Protected Function GetElementTypeFileFullPath(ByVal uidElementType As Long) As String
 
-        Return m_StorageFile.p_sFileSide(p_iActiveSide) & Str(uidElementType) & general.modGeneral.g_kstrElementTypeFilesExt
+        Return m_StorageFile.m_sPathSide(p_iActiveSide) & Str(uidElementType) & general.modGeneral.g_kstrElementTypeFilesExt
     End Function
     ''' <summary>
     ''' Unlike the path helpers above, this takes an explicit side instead of the active one.
     ''' </summary>
     Public Function GetPathSide(ByVal iSide As Integer) As String
 
-        Return m_StorageFile.p_sFileSide(iSide)
+        Return m_StorageFile.m_sPathSide(iSide)
     End Function
     Public Overloads Function GetElementFileHeaderAccessor_io(ByVal uidEt As Long) As general.CAccessor
 

@@ -57,6 +57,7 @@ Namespace Element
     ''' </summary>
     Friend Interface ITryer
         Function Execute_try(ByVal db As CDataBase) As IXTETO.general.ETryOpenResult
+        Default ReadOnly Property p_bIsVallid(ByVal db As CDataBase) As Boolean
     End Interface
 
 End Namespace

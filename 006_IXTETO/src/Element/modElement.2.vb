@@ -557,6 +557,18 @@ Friend Module modElement
         Return IsDataformatOnClipboard(GetType(CBufer_ElementImgList).ToString)
     End Function
 
+    Friend gnLogLevelRecFile As ell = ell.Verbose
+
+    ''' <summary>
+    ''' Cuts the string at its first Nothing character, so "ab" & ChrW(0) & ChrW(0) gives "ab".
+    ''' </summary>
+    Friend Function EnsureEndWithNothing(ByVal s As String) As String
+        If s Is Nothing Then Return ""
+        Dim i As Integer = s.IndexOf(ChrW(0))
+        If i >= 0 Then Return s.Substring(0, i)
+        Return s
+    End Function
+
 End Module
 
 End Namespace

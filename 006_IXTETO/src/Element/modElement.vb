@@ -210,7 +210,7 @@ Public Class CFieldDesc
 	Public Function IsDataCompatibleWith(ByVal fdesc As CFieldDesc) As Boolean
 		Dim b As Boolean
 
-		b = m_edt <> fdesc.m_edt
+		b = m_edt = fdesc.m_edt
 		b = b And (m_uidRefElementType = fdesc.m_uidRefElementType)
 		b = b And (m_iFixedDataLen = fdesc.m_iFixedDataLen)
 		b = b And (m_uidEnum = fdesc.m_uidEnum)
@@ -580,7 +580,7 @@ Friend Class CEnumType
 	' need this for EnumProperty val to actual Enum value converson
 	Friend Function MakeEnumVal(ByVal sVal As String) As CEnum
 		Dim ev As CEnum
-		Dim evd As CEnumVal = Me.EnumVal(sVal)
+		Dim evd As CEnumVal = Me.p_Val(sVal)
 		' When sVal names no value the function falls through and returns Nothing.
 		If Not evd Is Nothing Then
 			ev = New CEnum(m_uid, evd.m_iVAl)

@@ -14,12 +14,22 @@ Namespace GenericUI
         Inherits UI_Page.CMargined
         Implements UI_General.IEditable
 
+        Protected m_context As Object
+        Protected m_iFixedHeight As Integer
+        Protected m_MyControlFlags As UI_General.EMyControlFlags
+        Protected m_bFinishing As Boolean
+        Protected m_iPreferredHeight As Integer
+        Protected m_bActive As Boolean
+        Protected m_sTypedFormat As String = ""
+        Protected m_CmdManagerRepository As CCmdManager_Repository
+        Protected m_valueOld As Object
+
         Public Event Event_PreferredHeightChanged As IXTETO.general.EventType_NoArgs Implements UI_General.IEditable.Event_PreferredHeightChanged
 
         Public Event Event_EditValueChanged As IXTETO.general.EventType_NoArgs Implements UI_General.IEditable.Event_EditValueChanged
 
 
-        Private Event EditFinished As UI_General.EventType_EditFinished Implements UI_General.IEditable.EditFinsihed
+        Public Event EditFinished As UI_General.EventType_EditFinished Implements UI_General.IEditable.EditFinsihed
 
 
         Public Event EditStarted As IXTETO.general.EventType_NoArgs Implements UI_General.IEditable.EditStarted
@@ -29,7 +39,7 @@ Namespace GenericUI
         Public Event Event_Navigate As UI_General.EventType_Navigate Implements UI_General.IEditable.Event_Navigate
 
 
-        Public ReadOnly Property m_bCommitOutChanges() As Boolean Implements UI_General.IEditable.m_bCommitOutChanges
+        Public ReadOnly Property m_bCommitOutChanges() As Boolean
             Get
                 ' Changes are committed unless the DoNotCommit bit is set.
                 Return (m_MyControlFlags And UI_General.EMyControlFlags.DoNotCommit) = 0
@@ -46,7 +56,7 @@ Namespace GenericUI
             End Set
         End Property
 
-        Public Property p_iFixedHeight() As Integer Implements UI_General.IEditable.p_iFixedHeight
+        Public Property p_iFixedHeight() As Integer
             Get
                 Return m_iFixedHeight
             End Get
@@ -106,7 +116,7 @@ Namespace GenericUI
             End Get
         End Property
 
-        Public Overloads Property p_BorderStyle() As System.Windows.Forms.BorderStyle
+        Friend Overrides Property p_BorderStyle() As System.Windows.Forms.BorderStyle Implements UI_General.IEditable.p_BorderStyle
             Get
                 Return MyBase.p_BorderStyle
             End Get
@@ -299,6 +309,39 @@ Namespace GenericUI
         Public Overridable Function Update_try(ByVal ua As IXTETO.calc.CUpdateArgs) As general.ETryOpenResult Implements UI_General.IEditable.Update_try
             Return general.ETryOpenResult.OK
         End Function
+
+        Public Overridable Sub Test_Validate(ByVal ua As IXTETO.calc.CUpdateArgs) Implements IXTETO.general.IUpdateBubbleConsumer.Test_Validate
+        End Sub
+
+        Public Overridable Sub ClearHost() Implements UI_General.IEditable.ClearHost
+        End Sub
+
+        Public Overridable Sub ProtectCurrentValue() Implements UI_General.IEditable.ProtectCurrentValue
+        End Sub
+
+        Public Overridable Sub ReinstateProtectedValue() Implements UI_General.IEditable.ReinstateProtectedValue
+        End Sub
+
+        Public Overridable ReadOnly Property p_controlFocusTarget() As System.Windows.Forms.Control Implements UI_General.IEditable.p_controlFocusTarget
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public Overridable ReadOnly Property p_sCheckStateText() As String Implements UI_General.IEditable.p_sCheckStateText
+            Get
+                Return Text
+            End Get
+        End Property
+
+        Public Overridable Property p_font() As System.Drawing.Font Implements UI_General.IEditable.p_font
+            Get
+                Return Font
+            End Get
+            Set(ByVal Value As System.Drawing.Font)
+                Font = Value
+            End Set
+        End Property
 
     End Class
 

@@ -10,6 +10,10 @@ Namespace GenericUI
         Inherits CEditControl_BoundRef
         Implements IXTETO.general.IFocusable
         Private WithEvents m_mycontrol As IXTETO.UI_General.IMyControl
+        Private m_formatter As CFormatter
+        Private m_FieldSize As IXTETO.general.EFormatterSize
+        Private m_bBubleUpdatesSuspended As Boolean
+        Private m_ProtectedEditValue As Object
 
 
         Public Overrides Sub ClearHost()
@@ -443,9 +447,16 @@ Namespace GenericUI
     Friend MustInherit Class CEditControl_Bindable
         Inherits CEditControl_Store
         Implements IXTETO.UI_General.IBindableEditControl
+        Protected m_fieldHost As IXTETO.Element.IField
         Public Sub New(ByVal store As IXTETO.Store.CStore, ByVal bs As BorderStyle)
             MyBase.New(store, bs)
         End Sub
+
+        Public Overridable ReadOnly Property p_sTypeName() As String
+            Get
+                Return ""
+            End Get
+        End Property
 
         Friend Overridable Function UpdateDesign_try(ByVal ua As IXTETO.calc.CUpdateArgs, ByRef Changed As IXTETO.UI_Page.EChanged) As IXTETO.general.ETryOpenResult
             UpdateDesign_try = IXTETO.general.ETryOpenResult.OK
@@ -573,6 +584,10 @@ Namespace GenericUI
     Friend MustInherit Class CMyControl
         Inherits CEditControl
         Implements IXTETO.UI_General.IMyControl
+        Protected m_ProtectedValue As Object
+
+        Protected Overridable Sub DoSetValue(ByVal value As Object)
+        End Sub
 
         Friend Overridable Function UpdateDesign_try(ByVal ua As IXTETO.calc.CUpdateArgs, ByRef Changed As IXTETO.UI_Page.EChanged) As IXTETO.general.ETryOpenResult Implements IXTETO.UI_General.IMyControl.UpdateDesign_try
             Return IXTETO.general.ETryOpenResult.OK

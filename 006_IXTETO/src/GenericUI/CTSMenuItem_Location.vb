@@ -10,6 +10,7 @@ Namespace GenericUI
 Friend Class CTSMenuItem_Location
     Inherits CTSMenuItem
     Private m_location As CLocation
+    Private m_main As WMain
     Public Sub Clear()
         m_location = Nothing
     End Sub

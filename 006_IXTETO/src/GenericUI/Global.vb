@@ -59,6 +59,19 @@ Module [Global]
 	Friend k_colorDefaultGrid As System.Drawing.Color = System.Drawing.Color.FromArgb(255, CType(230, Byte), CType(230, Byte), CType(255, Byte))
 	Friend k_colorWaspArange As System.Drawing.Color = System.Drawing.Color.FromArgb(255, CType(246, Byte), CType(206, Byte), CType(131, Byte))
 
+	Friend g_wMain As WMain
+
+	Friend Const k_sRegkey_PreviousConnections As String = "PreviousConnections"
+	Friend Const k_sTemplateExtension As String = "dwt"
+	Friend Const k_sTutorUserName As String = "Tutor"
+
+	''' <summary>
+	''' The tutorial files and their templates ship in this folder beside the program.
+	''' </summary>
+	Friend Function g_sTotorialsPath() As String
+		Return general.PubGen.g_AppData.StartupPath & "\Tutorials"
+	End Function
+
 	Friend g_sAppName As String = "IXTETO"
 
 	Friend g_sDefaultDBFile As String = "C:\MyDataBase"

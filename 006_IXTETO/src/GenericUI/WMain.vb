@@ -27,11 +27,11 @@ Namespace GenericUI
         Private m_cmTools As UI_Commands.CCmdManager
         Private m_cmHelp As UI_Commands.CCmdManager
         Private m_cmFind As UI_Commands.CCmdManager
-        Private m_BackUpManager As backup.CBackupManager_Local
-        Private m_FeedbackInstrumentation As RegVerLib.CFeedbackInstrumentation
+        Friend m_BackUpManager As backup.CBackupManager_Local
+        Friend m_FeedbackInstrumentation As RegVerLib.CFeedbackInstrumentation
         Private m_PageSetings As System.Drawing.Printing.PageSettings
-        Private m_bTestVallidationEnabled As Boolean = False
-        Private m_bAutoGargbageCycleEnabled As Boolean = True
+        Friend m_bTestVallidationEnabled As Boolean = False
+        Friend m_bAutoGargbageCycleEnabled As Boolean = True
         Friend m_iNumDocsCreated As Integer = 0
 
         Private m_EditMode As UI_General.EEditMode = UI_General.EEditMode.Normal
@@ -114,7 +114,7 @@ Namespace GenericUI
 
         Public Sub New()
 
-            Me.Icon = New Drawing.Icon(g_sIconPath() & "\Main.ico")
+            Me.Icon = New Drawing.Icon(g_sIconPath() & "/Main.ico")
 
             RegVerLib.modRegistry.g_RegVerLibReg.SetAppName(g_sAppName)
             m_FeedbackInstrumentation = New RegVerLib.CFeedbackInstrumentation(1, "BrabeVik", 1, "2.0.1")
@@ -765,9 +765,9 @@ Namespace GenericUI
             m_cmHelp.aAddCommand("About Brabevik", CInt(ECmdsHelp.About), -1, UI_Commands.ECmdType.Click, Keys.None, "")
 
             cm = New UI_Commands.CCmdManager(modGenericUI.g_ilViews, "SubTable", "Table", GetType(Store.ECmdsSubTable))
-            cm.aAddCommand("New Table", CInt(Store.ECmdsSubTable.cinc_NewNonVirtualTable), modGenericUI.g_iImg_Table_new, UI_Commands.ECmdType.Click, Keys.None, "")
-            cm.aAddCommand("Table Properties", CInt(Store.ECmdsSubTable.cinc_TableProperties), modGenericUI.g_iImg_Table_Properties, UI_Commands.ECmdType.Click, Keys.Control Or Keys.P, "")
-            cm.aAddCommand("Delete Table", CInt(Store.ECmdsSubTable.DeleteTable), modGenericUI.g_iImg_Table_Delete, UI_Commands.ECmdType.Click, Keys.None, "")
+            cm.aAddCommand("New Table", CInt(Store.ECmdsSubTable.AddNew), modGenericUI.g_iImg_Table_new, UI_Commands.ECmdType.Click, Keys.None, "")
+            cm.aAddCommand("Table Properties", CInt(Store.ECmdsSubTable.Properties), modGenericUI.g_iImg_Table_Properties, UI_Commands.ECmdType.Click, Keys.Control Or Keys.P, "")
+            cm.aAddCommand("Delete Table", CInt(Store.ECmdsSubTable.Delete), modGenericUI.g_iImg_Table_Delete, UI_Commands.ECmdType.Click, Keys.None, "")
 
             m_CmdManager_Reposatory.RegisterCmdManager(m_cmSystem, "")
             m_CmdManager_Reposatory.RegisterCmdManager(m_cmTools, "")
@@ -853,9 +853,9 @@ Namespace GenericUI
 
             If Me.m_cmView2 IsNot Nothing Then
 
-                m_cmView2.SetCmdEnableState(CInt(UI_DataDesign.ECmdsView.Normal), Me.p_bFullyConnected)
-                m_cmView2.SetCmdEnableState(CInt(UI_DataDesign.ECmdsView.View), Me.p_bFullyConnected)
-                m_cmView2.SetCmdEnableState(CInt(UI_DataDesign.ECmdsView.StorageNEdit), Me.p_bFullyConnected)
+                m_cmView2.SetCmdEnableState(CInt(ECmds_View.ViewMode_data), Me.p_bFullyConnected)
+                m_cmView2.SetCmdEnableState(CInt(ECmds_View.ViewMode_view), Me.p_bFullyConnected)
+                m_cmView2.SetCmdEnableState(CInt(ECmds_View.ViewMode_storage), Me.p_bFullyConnected)
 
                 SetEditModeToggles()
             End If
@@ -867,6 +867,42 @@ Namespace GenericUI
                 Return g_store.p_AttachState
             End Get
         End Property
+
+        ''' <summary>
+        ''' MRU1 to MRU10 are the recent-connection items 1 to 10; no other command uses that range.
+        ''' </summary>
+        Friend Enum EOnRight
+            Yes
+            No
+        End Enum
+
+        Friend Enum ECmdsSystem
+            MRU1 = 1
+            MRU2
+            MRU3
+            MRU4
+            MRU5
+            MRU6
+            MRU7
+            MRU8
+            MRU9
+            MRU10
+            cinc_ConnectToDisk
+            ConnectToNet
+            HelpLinkConnectiontoExisting
+            cinc_DisconnectFromDatabase
+            NewDatabase
+            NewDatabaseOnNet
+            HelpLinkCreateNewDatabase
+            SaveTemplate
+            UpdateTemplate
+            MergeTemplate
+            HelpLink_Templates
+            PageSetup
+            Print
+            PrintPreview
+            Quit
+        End Enum
 
         Friend Enum ECmdsTools
             Refresh
@@ -935,7 +971,7 @@ Namespace GenericUI
 
         End Sub
 
-        Public ReadOnly Property p_sWinName() As String
+        Public ReadOnly Property p_sWinName() As String Implements UI_Commands.ICmdHandler.p_sWinName
             Get
                 Return m_sWinName
             End Get
@@ -2452,9 +2488,9 @@ Namespace GenericUI
         Public Sub SetEditModeToggles()
 
             If m_cmView2 IsNot Nothing Then
-                m_cmView2(CInt(UI_DataDesign.ECmdsView.Normal)) = m_EditMode = EEditMode.Normal
-                m_cmView2(CInt(UI_DataDesign.ECmdsView.View)) = m_EditMode = EEditMode.View
-                m_cmView2(CInt(UI_DataDesign.ECmdsView.StorageNEdit)) = m_EditMode = EEditMode.StorageAndView
+                m_cmView2(CInt(ECmds_View.ViewMode_data)) = m_EditMode = EEditMode.Normal
+                m_cmView2(CInt(ECmds_View.ViewMode_view)) = m_EditMode = EEditMode.View
+                m_cmView2(CInt(ECmds_View.ViewMode_storage)) = m_EditMode = EEditMode.StorageAndView
             End If
 
         End Sub
@@ -2472,11 +2508,11 @@ Namespace GenericUI
 
                         Select Case CmdId
 
-                            Case UI_DataDesign.ECmdsView.Normal
+                            Case ECmds_View.ViewMode_data
                                 Me.Cmd_SetEditMode(EEditMode.Normal)
-                            Case UI_DataDesign.ECmdsView.View
+                            Case ECmds_View.ViewMode_view
                                 Me.Cmd_SetEditMode(EEditMode.View)
-                            Case UI_DataDesign.ECmdsView.StorageNEdit
+                            Case ECmds_View.ViewMode_storage
                                 Me.Cmd_SetEditMode(EEditMode.StorageAndView)
 
                         End Select
@@ -3167,7 +3203,7 @@ Namespace GenericUI
 
             End Function
 
-            Friend ReadOnly Property p_bIsVallid(ByVal db As Element.CDataBase) As Boolean
+            Friend ReadOnly Property p_bIsVallid(ByVal db As Element.CDataBase) As Boolean Implements Element.ITryer.p_bIsVallid
                 Get
                     ' Validity depends only on a full connection. The database argument is not
                     ' consulted.

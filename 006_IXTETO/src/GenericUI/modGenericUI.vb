@@ -123,115 +123,115 @@ Namespace GenericUI
             g_ilViews = New ImageList()
 
             [Global].g_iImgIndex_FilterCols = 0
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ColFilters.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ColFilters.ico"))
             [Global].g_iImgIndex_FilterTerm = 1
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\TermFilter.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/TermFilter.ico"))
             [Global].g_iImgIndex_EditFilterTerm = 2
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\EditTermFilter.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/EditTermFilter.ico"))
             [Global].g_iImgIndex_Refilter = 3
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\RedoFilters.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/RedoFilters.ico"))
             [Global].g_iImgIndex_ColumnHide = 4
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ColumnHide.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ColumnHide.ico"))
             [Global].g_iImgIndex_ColumnLeft = 5
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ColumnLeft.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ColumnLeft.ico"))
             [Global].g_iImgIndex_ColumnRight = 6
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ColumnRight.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ColumnRight.ico"))
             [Global].g_iImgIndex_Resort = 7
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\SortReapply.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/SortReapply.ico"))
             [Global].g_iImgIndex_ViewNew = 8
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ViewNew.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ViewNew.ico"))
             [Global].g_iImgIndex_ViewUpdate = 9
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ViewUpdate.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ViewUpdate.ico"))
             [Global].g_iImgIndex_ViewReaply = 10
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ViewReaply.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ViewReaply.ico"))
             [Global].g_iImgIndex_ViewDelete = 11
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ViewDelete.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ViewDelete.ico"))
             UI_Clause.modClause.g_iImgIndex_ClauseNew_FieldDef = 12
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ClauseNew_FieldDef.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ClauseNew_FieldDef.ico"))
             UI_Clause.modClause.g_iImgIndex_ClauseDelete = 13
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ClauseDelete.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ClauseDelete.ico"))
             UI_Clause.modClause.g_iImgIndex_ClauseUp = 14
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ClauseUp.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ClauseUp.ico"))
             UI_Clause.modClause.g_iImgIndex_ClauseDown = 15
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ClauseDown.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ClauseDown.ico"))
             modRow.g_iImgIndex_RowDelete = 16
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\RowDelete.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/RowDelete.ico"))
             modRow.g_iImgIndex_RowNew = 17
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\RowNew.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/RowNew.ico"))
             modRow.g_iImgIndex_RowUp = 18
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\RowUp.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/RowUp.ico"))
             modRow.g_iImgIndex_RowDown = 19
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\RowDown.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/RowDown.ico"))
             UI_Clause.modClause.g_iImgIndex_ClauseProperties = 20
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ClauseProperties.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ClauseProperties.ico"))
             [Global].g_iImgIndex_ColumnNew_FieldDef = 21
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\columnnew_FieldDef.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/columnnew_FieldDef.ico"))
             [Global].g_iImgIndex_ColumnProperties = 22
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\columnProperties.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/columnProperties.ico"))
             modRow.g_iImgIndex_RowProperties = 23
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\RowProperties.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/RowProperties.ico"))
             [Global].g_iImgIndex_EditElementType = 24
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\EditElementType.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/EditElementType.ico"))
             modEdit.g_ImdIndex_Edit_Cut = 25
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\Cut.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/Cut.ico"))
             modEdit.g_ImdIndex_Edit_Copy = 26
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\Copy.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/Copy.ico"))
             modEdit.g_ImdIndex_Edit_Paste = 27
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\Paste.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/Paste.ico"))
             g_iImg_ElementInsert = 28
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ElementNew.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ElementNew.ico"))
             g_iImg_ElementDelete = 29
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ElementDelete.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ElementDelete.ico"))
             g_iImg_ElementInsertFromDisk = 30
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ElementFromDisk.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ElementFromDisk.ico"))
             g_iImg_ElementCopyToDisk = 31
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ElementToDisk.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ElementToDisk.ico"))
             g_iImg_ElementBrowseTo = 32
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\MetaRef.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/MetaRef.ico"))
             g_iImg_ElementAddToLocationsMenu = 33
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ElementAddToLocation.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ElementAddToLocation.ico"))
             g_iImg_ElementAddToScratch = 34
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ElementAddToScratch.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ElementAddToScratch.ico"))
             g_imgINSERT_BLANK = 35
             ' Loads the same file as index 28 into a separate slot, so g_iImg_ElementInsert and
             ' g_imgINSERT_BLANK both point at a valid image.
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ElementNew.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ElementNew.ico"))
             g_imgINSERT_FROM_DISK = 36
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ElementNew_FromDisk.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ElementNew_FromDisk.ico"))
             [Global].g_iImgIndex_SortProperties = 37
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\SortProperties.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/SortProperties.ico"))
             [Global].g_iImgIndex_ClearSorts = 38
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\SortClear.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/SortClear.ico"))
             g_iImgIndex_List = 39
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\foldersmall.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/foldersmall.ico"))
             g_iImgIndex_Refresh = 40
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\Refresh.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/Refresh.ico"))
             g_iImgIndex_AutoRecalc = 41
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\AutoRecalc.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/AutoRecalc.ico"))
             [Global].g_iImgIndex_Find = 42
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\Find.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/Find.ico"))
             [Global].g_iImgIndex_FindNext = 43
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\FindNext.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/FindNext.ico"))
             UI_Clause.modClause.g_iImgIndex_ClauseNew_SubList = 44
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ClauseNew_Sublist.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ClauseNew_Sublist.ico"))
             UI_Clause.modClause.g_iImgIndex_ClauseNew_V_Calc = 45
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ClauseNew_V_Calc.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ClauseNew_V_Calc.ico"))
             UI_Clause.modClause.g_iImgIndex_ClauseNew_V_List = 46
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\ClauseNew_V_List.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/ClauseNew_V_List.ico"))
             [Global].g_iImgIndex_ColumnNew_V_Calc = 47
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\columnnew_V_Calc.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/columnnew_V_Calc.ico"))
             g_iImgIndex_Propeties = 48
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\properties.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/properties.ico"))
             g_iImg_ElementAddDataField = 49
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\Type_AddDataField.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/Type_AddDataField.ico"))
             g_iImg_ElementAddSublist = 50
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\Type_AddSublist.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/Type_AddSublist.ico"))
             g_iImg_Table_new = 51
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\Table_new.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/Table_new.ico"))
             g_iImg_Table_Properties = 52
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\Table_Properties.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/Table_Properties.ico"))
             g_iImg_Table_Delete = 53
-            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "\Table_Delete.ico"))
+            g_ilViews.Images.Add(Image.FromFile(g_sIconPath() & "/Table_Delete.ico"))
         End Sub
 
         ''' <summary>
@@ -400,7 +400,7 @@ Namespace GenericUI
                 ' the field is already flagged read-only. Either condition alone makes the control
                 ' read-only. When pdBound is Nothing, no permission check is made and the mode
                 ' stays read-write.
-                If Not (pdBound.p_Flags And EPropDefFlags.OnlyRead) = 0 Or Not store.AffirmWritePermissions(UI_User.EUserPermissions.Data, Store.CStore.EReviewWithUser.No) Then
+                If Not (pdBound.p_Flags And EPropDefFlags.OnlyRead) = 0 Or Not store.AffirmWritePermissions(UI_User.EUserPermissions.Data, IXTETO.Store.CStore.EReviewWithUser.No) Then
                     eam = EAccessMode.AccessReadOnly
                 End If
 

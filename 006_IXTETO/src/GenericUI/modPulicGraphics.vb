@@ -15,10 +15,10 @@ Public Module modPulicGraphics
 	''' file throws.
 	''' </summary>
 	Public Function GetServerActiveIcon() As drawing.Icon
-        Return New Drawing.Icon(g_sIconPath() & "\ServerActive.ico")
+        Return New Drawing.Icon(g_sIconPath() & "/ServerActive.ico")
     End Function
     Public Function GetServerInactiveIcon() As drawing.Icon
-        Return New Drawing.Icon(g_sIconPath() & "\ServerInactive.ico")
+        Return New Drawing.Icon(g_sIconPath() & "/ServerInactive.ico")
     End Function
 End Module
 End Namespace

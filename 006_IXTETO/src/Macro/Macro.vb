@@ -404,7 +404,7 @@ Namespace Macro
                     Return True
             End Select
         End Function
-        Friend Sub AddActorAct(ByVal swinActor As String, ByVal idAct As String, ByVal bAckRequired As Boolean, Optional ByVal arg As CActArg = Nothing)
+        Friend Sub AddActorAct(ByVal swinActor As String, ByVal idAct As String, ByVal bAckRequired As Boolean, ByVal arg As CActArg)
 
             ' An empty actor name records nothing and leaves the cache untouched.
             If swinActor = "" Then Exit Sub

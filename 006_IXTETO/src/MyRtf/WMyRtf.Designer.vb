@@ -1,5 +1,5 @@
 Namespace MyRtf
-Partial Public Class WMyRtf
+Partial Friend Class WMyRtf
 
 #Region "Dispose"
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -11,7 +11,7 @@ Imports System.Drawing.Drawing2D
 
 
 Namespace MyRtf
-Partial Public Class WMyRtf
+Partial Friend Class WMyRtf
     Inherits CMargined
 
 #Region "CONSTRUCTION  and  CONSTRUCTION HELPERS"
@@ -441,8 +441,8 @@ Partial Public Class WMyRtf
         '--------------
         Dim cm As CCmdManager = p_cmRecordings
         If Not (cm Is Nothing) Then
-            cm.SetCmdEnableState(CRecord_Undo.e_Undo, m_RecordCenter.p_bUndoAvailable)
-            cm.SetCmdEnableState(CRecord_Redo.e_Redo, m_RecordCenter.p_bRedoAvailable)
+            cm.SetCmdEnableState(ECmdsRecords.Undo, m_RecordCenter.p_bUndoAvailable)
+            cm.SetCmdEnableState(ECmdsRecords.Redo, m_RecordCenter.p_bRedoAvailable)
         End If
 
         '--------------
@@ -450,8 +450,8 @@ Partial Public Class WMyRtf
         '--------------
         cm = p_cmView
         If Not (cm Is Nothing) Then
-            cm.SetCmdEnableState(CCmd_Zoom.e_ZoomIn, bEnabled)
-            cm.SetCmdEnableState(CCmd_Zoom.e_ZoomOut, bEnabled)
+            cm.SetCmdEnableState(ECmdsView.ZoomIn, bEnabled)
+            cm.SetCmdEnableState(ECmdsView.ZoomOut, bEnabled)
         End If
     End Sub
 

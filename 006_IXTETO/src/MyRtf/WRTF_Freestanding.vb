@@ -25,6 +25,7 @@ Private WithEvents c_btnOK As New CButton
 Private WithEvents c_btnCancel as New CButton
 Private m_sWinName As String = ""
 Private m_fHost As IXTETO.Element.CField
+Private m_main As IXTETO.GenericUI.WMain
 Private WithEvents c_rtf As CEditControl_BoundRef_DocText
 
 Public ReadOnly Property p_store As IXTETO.Store.CStore

@@ -167,7 +167,7 @@ Friend Class CBlock_Checkbox
         End Get
     End Property
 
-    Public ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Rectangle, ByVal scAt As System.Drawing.Point) As System.Windows.Forms.Cursor
+    Public ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Rectangle, ByVal scAt As System.Drawing.Point) As System.Windows.Forms.Cursor Implements IBlock.p_MouseOverCursor
         Get
             Return Cursors.Hand
         End Get

@@ -122,7 +122,7 @@ Friend Class CBlock_Tab
         End Get
     End Property
 
-    Public ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Rectangle, ByVal scAt As System.Drawing.Point) As System.Windows.Forms.Cursor
+    Public ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Rectangle, ByVal scAt As System.Drawing.Point) As System.Windows.Forms.Cursor Implements IBlock.p_MouseOverCursor
         Get
             Return Cursors.Default
         End Get

@@ -16,7 +16,7 @@ Friend Class CSelectionRecord_Object
     ''' The tree is cleared first so no old selection or caret survives. An empty caret key skips
     ''' caret placement and only the range is restored.
     ''' </summary>
-    Public Sub Apply(ByVal tree As IXTETO.MyRtf_NodeView.CTree)
+    Public Sub Apply(ByVal tree As IXTETO.MyRtf_NodeView.CTree) Implements ISelectionRecord.Apply
         tree.ClearSelectionAndCaret()
         If m_skeyCaretAt <> "" Then
             tree.SetCharacterEntryLocationFromKeyAndOe(m_skeyCaretAt, m_oeCaretAt, CNode.EFavor.Right)
@@ -58,7 +58,7 @@ Friend Class CSelectionRecord_Content
     ''' The stored endpoints are applied as given. An empty caret key leaves only the range
     ''' restored.
     ''' </summary>
-    Public Sub Apply(ByVal tree As IXTETO.MyRtf_NodeView.CTree)
+    Public Sub Apply(ByVal tree As IXTETO.MyRtf_NodeView.CTree) Implements ISelectionRecord.Apply
         tree.ClearSelectionAndCaret()
         If m_skeyCaretAt <> "" Then
             tree.SetCharacterEntryLocationFromKeyAndCe(m_skeyCaretAt, m_ceCaretAt)
@@ -85,7 +85,7 @@ Friend Class CSelectionRecord_None
 
     Public Sub New()
     End Sub
-    Public Sub Apply(ByVal tree As IXTETO.MyRtf_NodeView.CTree)
+    Public Sub Apply(ByVal tree As IXTETO.MyRtf_NodeView.CTree) Implements ISelectionRecord.Apply
         tree.ClearSelectionAndCaret()
     End Sub
     Public ReadOnly Property p_type() As ESelRecType Implements ISelectionRecord.p_type
@@ -106,7 +106,7 @@ Friend Class CSelectionRecord_ExactAt
     ''' <summary>
     ''' Leaves a caret with no range and scrolls its note into view.
     ''' </summary>
-    Public Sub Apply(ByVal tree As CTree)
+    Public Sub Apply(ByVal tree As CTree) Implements ISelectionRecord.Apply
         tree.ClearSelectionAndCaret()
         tree.SetCharacterEntryLocationFromKeyAndCe(m_skeyNoteKeyFocussed, m_ceFocussed)
         tree.EnsureNodeVisible(m_skeyNoteKeyFocussed)
@@ -396,7 +396,7 @@ End Class
 Partial Friend Class CRecord_InsertChar
     Implements IXTETO.central.IRecord
 
-    Private m_NoteRoot As IXTETO.Myrtf_NoteTree.INodelistContainer = Nothing
+    Private m_NoteRoot As INodelistContainer = Nothing
     Private m_keyNoteAt As String = ""
     Private m_charInsert As Object = Nothing
     Private m_ceInsertAt As Integer = 0
@@ -404,7 +404,7 @@ Partial Friend Class CRecord_InsertChar
     Public Sub ApplySelRecAfter() Implements IRecord.ApplySelRecAfter
         Me.SetSelect(1)
     End Sub
-    Public Sub New(ByVal NoteRoot As IXTETO.Myrtf_NoteTree.INodelistContainer, ByVal treeEdit As CTree, ByVal skeyAt As String, ByVal ceAt As Integer, ByVal charInsert As Char)
+    Public Sub New(ByVal NoteRoot As INodelistContainer, ByVal treeEdit As CTree, ByVal skeyAt As String, ByVal ceAt As Integer, ByVal charInsert As Char)
         Me.Init(NoteRoot, treeEdit, skeyAt, ceAt, charInsert)
     End Sub
     ''' <summary>
@@ -444,7 +444,7 @@ Partial Friend Class CRecord_InsertChar
     ''' <summary>
     ''' The character is held as Object, and it is handed to InsertObject as is.
     ''' </summary>
-    Public Sub Init(ByVal NoteRoot As IXTETO.Myrtf_NoteTree.INodelistContainer, ByVal treeEdit As CTree, ByVal skeyAt As String, ByVal ceAt As Integer, ByVal charInsert As Object)
+    Public Sub Init(ByVal NoteRoot As INodelistContainer, ByVal treeEdit As CTree, ByVal skeyAt As String, ByVal ceAt As Integer, ByVal charInsert As Object)
         Me.m_NoteRoot = NoteRoot
         Me.m_treeEdit = treeEdit
         Me.m_keyNoteAt = skeyAt

@@ -1350,6 +1350,7 @@ Namespace MyRtf_NodeView
         Private m_scdLeft As Integer
         Private m_scHeadHeight As Integer = 0                ' headheight
         Friend m_noteBoundTo As CNote
+        Private m_treeParent As CTree
 
 
         ''' <summary>

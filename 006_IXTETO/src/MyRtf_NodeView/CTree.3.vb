@@ -407,7 +407,7 @@ Partial Class CTree
                             zstackMover As Collection(Of CMover) = New Collection(Of CMover)
 
                         If Not bAtLeastOneSelectionRecordInPair Then
-                            rnb.CreatDelSel(IXTETO.Myrtf_NoteTree.EDelTraverseMode.Pre, noteFirst, noteLast, zstackMover, rstackDeletions, 0)
+                            rnb.CreatDelSel(IXTETO.Myrtf_NoteTree.EDelTraverseMode.Pre, noteFirst, noteLast, zstackMover, rstackDeletions, 0, 0, False)
                         End If
 
                         Dim skeyNodeOrigin As String = ""

@@ -438,9 +438,9 @@ Partial Friend Class CTree
                             m_Selection.EnsureIncludesNodes(m_nodeDownOn.p_index, iNode, m_znsbOriginal)
                         End If
                     Else
-                        If m_ndNodeHandleSelectionStart Is Nothing = False Then
+                        If m_ndPrimeStart Is Nothing = False Then
 
-                            m_Selection.EnsureIncludesNodes(m_ndNodeHandleSelectionStart.p_index, iNode)
+                            m_Selection.EnsureIncludesNodes(m_ndPrimeStart.p_index, iNode)
                         End If
                     End If
 

@@ -122,7 +122,7 @@ Partial Class CTree
       p_rectVisible = rect
    End Sub
    '-----------------------------------------------------------------------------------------
-   Private Sub c_hscroll_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+   Private Sub c_hscroll_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_hscroll.ValueChanged
       ' The offset is the negative of the scroll value: a value of 50 draws the content 50 pixels
       ' higher. Update paints right away instead of waiting for the next paint message.
       m_ptDataOffset.X = -c_hscroll.Value
@@ -130,7 +130,7 @@ Partial Class CTree
       Update()
    End Sub
    '-----------------------------------------------------------------------------------------
-   Private Sub c_vscroll_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+   Private Sub c_vscroll_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_vscroll.ValueChanged
       m_ptDataOffset.Y = -c_vscroll.Value
       ' Vertical scrolling moves the caret's place on screen, so it is placed again before
       ' painting.
@@ -192,7 +192,7 @@ Partial Class CTree
    '-----------------------------------------------------------------------------------------
    'INodelistContainer implentation:
    '-----------------------------------------------------------------------------------------
-   Public ReadOnly Property p_treeParent() As CTree
+   Public ReadOnly Property p_treeParent() As CTree Implements INodelistContainer.p_treeParent
       Get
          Return Me
       End Get
@@ -284,7 +284,7 @@ Partial Class CTree
       ' first sibling group.
       Select Case GetSelectionType()
          Case CTree.ESelType.Insertion
-            nt = m_nodeCaretAt.m_noteBoundTo
+            nt = p_nodeCaretAt.m_noteBoundTo
          Case CTree.ESelType.Content, CTree.ESelType.Nodes
             Dim zng As Collections.ObjectModel.Collection(Of Myrtf_NoteTree.CNoteGroup) = m_Selection.GetSiblingNoteGroups(Me)
             If Not (zng Is Nothing) AndAlso zng.Count > 0 Then

@@ -30,14 +30,14 @@ Partial Friend Class CTree
 
 #Region " children passthroughs "
 #Region "Passthourh H"
-    Private WithEvents c_hscroll As HScrollBar
+    Private WithEvents c_hscroll As New HScrollBar
 #End Region
 #Region "passthrough V"
-	Private WithEvents c_vscroll As VScrollBar
+	Private WithEvents c_vscroll As New VScrollBar
 #End Region
 #Region "passthrough suspender"
 
-	Private WithEvents m_suspender As CSuspender
+	Private WithEvents m_suspender As New CSuspender
 #End Region
 #End Region
 

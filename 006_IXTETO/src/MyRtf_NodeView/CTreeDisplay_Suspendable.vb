@@ -37,7 +37,7 @@ Partial Class CTree
 #Region "Suspendable"
 
     ' Set with the ultimate resume
-    Private Sub m_suspender_Event_DoSuspendedAction(sender As Object, e As EventArgs)
+    Private Sub m_suspender_Event_DoSuspendedAction(sender As Object, e As EventArgs) Handles m_suspender.Event_DoSuspendedAction
         ' Runs when the suspender raises its deferred action, and rebuilds the whole layout before
         ' repainting.
         Me.Reformat()   ' Might be able to use post format sometimes...

@@ -26,6 +26,7 @@ Namespace MyRtf_NodeView
         Function GetIndentSlowly() As Integer
         ReadOnly Property p_skeySoleReqiredNode() As String 'When populated the node containing the note loading this "required" will locked so that the children can freely load and unload.
         Property p_bIsVallid() As Boolean
+        ReadOnly Property p_treeParent() As CTree
     End Interface
 
     Friend Interface INodeParent
@@ -45,6 +46,7 @@ Namespace MyRtf_NodeView
 
     Friend Interface ISelectionRecord
         ReadOnly Property p_type() As ESelRecType
+        Sub Apply(ByVal tree As CTree)
     End Interface
 
     Friend Interface IBlock
@@ -89,6 +91,7 @@ Namespace MyRtf_NodeView
         Function OnMouseDown(ByVal e As MouseEventArgs, ByVal MouseArgs As IXTETO.MyRtf_NoteTree.CMouseArgs) As IMouseCaptor
         Function OnDblClik(ByVal MouseArgs As IXTETO.MyRtf_NoteTree.CMouseArgs) As Boolean
         ReadOnly Property p_scDrop() As Integer 'Used to calculate the max drop amongst the blocks on a line.
+        Default ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Rectangle, ByVal scAt As Point) As System.Windows.Forms.Cursor
         ReadOnly Property p_scBottom() As Integer 'Summing the max drop and height gives you the bottom of the block relative to the line-top.
         '=======================================================================================================
         'End-Mouse

@@ -243,6 +243,16 @@ Namespace MyRtf_NodeView
         Friend m_scdrBlock As Rectangle
         Friend m_scsrBlock As Rectangle
 
+        Sub New(ByVal node As CNode, ByVal beHit As Int32, ByVal ActualBlockHit As EActualBlockHit, ByVal scdrBlock As Rectangle)
+            m_node = node
+            m_beHit = beHit
+            m_ActualBlockHit = ActualBlockHit
+            m_scdrBlock = scdrBlock
+            m_ceHit = node.BeToCe(beHit, m_blkHit)
+            If m_blkHit IsNot Nothing Then m_cHit = m_blkHit.p_contentBound
+            If node.p_treeParent IsNot Nothing Then m_scsrBlock = node.p_treeParent.DrectToCrect(scdrBlock) Else m_scsrBlock = scdrBlock
+        End Sub
+
 
     End Class
 

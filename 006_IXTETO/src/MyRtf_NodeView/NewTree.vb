@@ -256,13 +256,13 @@ Friend Class CSelection
                     Dim nsAt As CNode
                     Dim j As Integer
                     For j = nbs.m_indexTop To nbs.m_indexBottom
-                        nsAt = m_rnSelectParent.Node(j)
+                        nsAt = m_rnSelectParent.item(j)
                         If nsAt IsNot Nothing Then _
                             ng.m_znOn.Add(nsAt.m_noteBoundTo)
                     Next
 
                     For j = nbs.m_indexBottom + 1 To i
-                        nsAt = m_rnSelectParent.Node(j)
+                        nsAt = m_rnSelectParent.item(j)
                         If nsAt IsNot Nothing Then _
                             ng.m_znAfter.Add(nsAt.m_noteBoundTo)
                     Next
@@ -405,6 +405,13 @@ Friend Class CRenderInfo
     Friend m_bBottomLineWasRendered As Boolean = False
     Sub NullInit()
     End Sub
+    Sub New(ByVal g As System.Drawing.Graphics, ByVal SelectionTraverse As CSelectionTraverse, ByVal DisplayStyle As IXTETO.UI_General.EDisplayStyle)
+        MyBase.New()
+        m_graphics = g
+        m_scsClip = System.Drawing.Rectangle.Round(g.ClipBounds)
+        m_SelectionTraverse = SelectionTraverse
+        m_DisplayStyle = DisplayStyle
+    End Sub
     ''' <summary>
     ''' Copies every field except m_SubListOccupied, which starts again at No.
     ''' </summary>
@@ -496,6 +503,7 @@ End Class
 '========================================================================================
 Friend Class CAddBlockArgs
     Friend m_nodeTarget As CNode
+    Friend m_tree As CTree
     Friend m_fNetScaledDefault As modRtf.CFont
     Friend m_NextBlockIsFirstOnLine As EFirstOnLine
     Friend m_scWidth As Double
@@ -633,7 +641,7 @@ Friend Class CBlock_Text
     ''' Not part of IBlock, and the rectangle and point are ignored.
     ''' </summary>
     Overridable ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As System.Drawing.Rectangle, _
-        ByVal scAt As System.Drawing.Point) As System.Windows.Forms.Cursor
+        ByVal scAt As System.Drawing.Point) As System.Windows.Forms.Cursor Implements IBlock.p_MouseOverCursor
         Get
             Return m_Text.p_MouseOverCursor
         End Get

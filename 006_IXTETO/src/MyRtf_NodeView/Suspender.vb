@@ -220,7 +220,7 @@ Partial Friend Class CRecord_Focus
     Select Case UpdateAndSel
       Case central.ERecActions.Select, central.ERecActions.UpdateAndSelect
         ApplySelRecAfter()
-      Case central.ERecActions.UpdateOnly
+      Case central.ERecActions.Update
 
     End Select
 
@@ -231,7 +231,7 @@ Partial Friend Class CRecord_Focus
     Select Case UpdateAndSel
       Case central.ERecActions.Select, central.ERecActions.UpdateAndSelect
         If m_selrecBefore IsNot Nothing Then CObj(m_selrecBefore).Apply(m_tree)
-      Case central.ERecActions.UpdateOnly
+      Case central.ERecActions.Update
 
     End Select
   End Sub
@@ -538,7 +538,7 @@ Friend Class CSelectionRecord_Nodes
 
   End Sub
 
-  Public Sub Apply(ByVal tree As CTree)
+  Public Sub Apply(ByVal tree As CTree) Implements ISelectionRecord.Apply
     ' Clearing first makes the restored selection replace the current one instead of adding to it.
     tree.ClearSelectionAndCaret()
 

@@ -109,7 +109,10 @@ Friend Class CContent_Picture
         m_size = size
     End Sub
 
-    Public Sub ServiceUserPropertyEditRequest(ByVal treeEdit As CTree)
+    Public Sub New()
+    End Sub
+
+    Public Sub ServiceUserPropertyEditRequest(ByVal treeEdit As CTree) Implements Myrtf_NoteTree.IContent.ServiceUserPropertyEditRequest
     End Sub
     Public ReadOnly Property p_bPropertiesDlgAvailable() As Boolean Implements Myrtf_NoteTree.IContent.p_bPropertiesDlgAvailable
         Get
@@ -159,7 +162,7 @@ Friend Class CContent_Picture
     Private Function DeleteObject1(ByVal exactAt As Int32) As Myrtf_NoteTree.EDeleteContent Implements Myrtf_NoteTree.IContent.DeleteObject
         Return DeleteObject(exactAt)
     End Function
-    Public ReadOnly Property p_ContentType() As Myrtf_NoteTree.EContentType
+    Public ReadOnly Property p_ContentType() As Myrtf_NoteTree.EContentType Implements Myrtf_NoteTree.IContent.p_ContentType
         Get
             Return EContentType.Picture
         End Get
@@ -416,7 +419,7 @@ Friend Class CBlock_Picture
         End If
         Return EPicHndlBit.Body   'might want to test other handle directions
     End Function
-    Public ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Drawing.Rectangle, ByVal scAt As Point) As Cursor
+    Public ReadOnly Property p_MouseOverCursor(ByVal scsBlockRect As Drawing.Rectangle, ByVal scAt As Point) As Cursor Implements IXTETO.MyRtf_NodeView.IBlock.p_MouseOverCursor
         Get
             Select Case GetHandleBit(scsBlockRect, scAt)
                 Case EPicHndlBit.Bottom

@@ -532,14 +532,14 @@ Friend Class CNote
   Public ReadOnly Property p_notePrevious() As CNote
     Get
       Dim Ind As Integer = Me.p_index
-      If Ind > 0 Then Return Me.p_rnParent(Ind - 1)
+      If Ind > 0 Then Return Me.p_rnParent.Note(Ind - 1)
       Return Nothing
     End Get
   End Property
   Public ReadOnly Property p_noteNext() As CNote
     Get
       Dim ind As Integer = Me.p_index
-      If ind < Me.p_rnParent.Count - 1 Then Return Me.p_rnParent(ind + 1)
+      If ind < Me.p_rnParent.Count - 1 Then Return Me.p_rnParent.Note(ind + 1)
       Return Nothing
     End Get
   End Property
@@ -667,7 +667,7 @@ Friend Class CNote
     If br.ReadInt32 <> 776770001 Then Return Nothing 'NoteContentTypeCheck code
     Select Case br.ReadInt32()
       Case CInt(EContentType.Text) : c = New CContent_Text()
-      Case CInt(EContentType.CheckBox) : c = New CContent_CheckBox
+      Case CInt(EContentType.Check) : c = New CContent_CheckBox
       Case CInt(EContentType.URL) : c = New CContent_URL
       Case CInt(EContentType.Picture) : c = New CContent_Picture
       Case CInt(EContentType.Clip) : c = New CContent_Clip()

@@ -11,7 +11,7 @@ Namespace Myrtf_NoteTree
     Friend Class CContent_Tab
         Implements IContent
 
-        Public Sub ServiceUserPropertyEditRequest(ByVal treeEdit As CTree)
+        Public Sub ServiceUserPropertyEditRequest(ByVal treeEdit As CTree) Implements IContent.ServiceUserPropertyEditRequest
         End Sub
 
         Public ReadOnly Property p_bPropertiesDlgAvailable() As Boolean Implements IContent.p_bPropertiesDlgAvailable
@@ -72,7 +72,7 @@ Namespace Myrtf_NoteTree
         Public Sub WriteToBw_io(ByVal bw As System.IO.BinaryWriter) Implements IContent.WriteToBw_io
         End Sub
 
-        Public ReadOnly Property p_ContentType() As EContentType
+        Public ReadOnly Property p_ContentType() As EContentType Implements IContent.p_ContentType
             Get
                 Return EContentType.Tab
             End Get
@@ -146,7 +146,7 @@ Namespace Myrtf_NoteTree
 
         Friend m_bState As Boolean = False
 
-        Public Sub ServiceUserPropertyEditRequest(ByVal treeEdit As CTree)
+        Public Sub ServiceUserPropertyEditRequest(ByVal treeEdit As CTree) Implements IContent.ServiceUserPropertyEditRequest
         End Sub
 
         Public ReadOnly Property p_bPropertiesDlgAvailable() As Boolean Implements IContent.p_bPropertiesDlgAvailable
@@ -233,7 +233,7 @@ Namespace Myrtf_NoteTree
             bw.Write(m_bState)
         End Sub
 
-        Public ReadOnly Property p_ContentType() As EContentType
+        Public ReadOnly Property p_ContentType() As EContentType Implements IContent.p_ContentType
             Get
                 Return EContentType.Check
             End Get
@@ -450,7 +450,7 @@ Namespace Myrtf_NoteTree
         End Function
 
 
-        Public Overridable Sub ServiceUserPropertyEditRequest(ByVal treeEdit As CTree)
+        Public Overridable Sub ServiceUserPropertyEditRequest(ByVal treeEdit As CTree) Implements IContent.ServiceUserPropertyEditRequest
         End Sub
 
         Public Overridable ReadOnly Property p_MouseOverCursor() As System.Windows.Forms.Cursor
@@ -640,7 +640,7 @@ Namespace Myrtf_NoteTree
         End Sub
 
 
-        Friend Overridable ReadOnly Property p_ContentType() As EContentType
+        Friend Overridable ReadOnly Property p_ContentType() As EContentType Implements IContent.p_ContentType
             Get
                 Return EContentType.Text
             End Get

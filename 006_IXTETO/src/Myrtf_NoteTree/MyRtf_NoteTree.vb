@@ -86,6 +86,8 @@ Namespace Myrtf_NoteTree
         ''' </summary>
         Function InsertionPermission(ByVal eAt As Integer, ByVal InsertionType As EInsertionType, ByRef fd As IXTETO.modRtf.CFontDesc) As EInsertionPermission
         ReadOnly Property p_bPropertiesDlgAvailable() As Boolean
+        ReadOnly Property p_ContentType() As EContentType
+        Sub ServiceUserPropertyEditRequest(ByVal treeEdit As IXTETO.MyRtf_NodeView.CTree)
     End Interface
 
 

@@ -95,7 +95,7 @@ Namespace Properties
         Function GetSubList() As Collection
         Function GetRef() As IRelational
         Function GetRefType() As ERefType
-        Function p_Color(ByVal ColorType As EColorType) As Color
+        ReadOnly Property p_Color(ByVal ColorType As EColorType) As Color
         Function AddNewSub(ByVal sAddPropmpt As String, ByVal formParent As Form) As String
         Sub DeleteSub(ByVal sName As String, ByVal formParent As Form)
         Function RelationalFlags() As ERelationalFlags

@@ -369,7 +369,7 @@ Namespace Parser
 					syntaxErrorTarget.SyntaxError(m_symbol.m_iStart, "Row reference/list has no explicit type '" & m_symbol.m_sWord & "'")
 					Return Nothing
 				End If
-				Dim propdef2 As calc.IPropDef = objdef.p_item(m_symbol.m_sWord)
+				Dim propdef2 As calc.IPropDef = objdef.p_Prop(m_symbol.m_sWord)
 				If propdef2 Is Nothing Then
 					syntaxErrorTarget.SyntaxError(m_symbol.m_iStart, "Symbol '" & m_symbol.m_sWord & "' does not exist in '" & objdef.p_sName & "'")
 					Return Nothing
@@ -382,7 +382,7 @@ Namespace Parser
 				'The field is standard
 				'There are no more words.
 
-				If pc.m_dtContext.m_dt = calc.EDataType.Obj And Not calc.gIsDTSet(propdef2.p_dt, calc.EDataType.Object) Then
+				If pc.m_dtContext.m_dt = calc.EDataType.Obj And Not calc.gIsDTSet(propdef2.p_dt, calc.EDataType.Obj Or calc.EDataType.ObjCollection Or calc.EDataType.AggReference Or calc.EDataType.CompRefSolo Or calc.EDataType.CompRefCol) Then
 					term = New calc.CTermDotField(pc.m_env, termRolling, objdef.p_id, propdef2.p_id)
 				Else
 					Dim flatlist As New calc.CFlatListDef(pc.m_env, objdef.p_id)
@@ -431,7 +431,7 @@ Namespace Parser
 									syntaxErrorTarget.SyntaxError(m_symbol.m_iStart, "Row reference/list has no explicit type '" & m_symbol.m_sWord & "'")
 									Return Nothing
 								End If
-								propdef2 = objdef.p_item(rpw.m_symbol.m_sWord)
+								propdef2 = objdef.p_Prop(rpw.m_symbol.m_sWord)
 								If propdef2 Is Nothing Then
 									syntaxErrorTarget.SyntaxError(m_symbol.m_iStart, "'" & rpw.m_symbol.m_sWord & "' is not a member of'" & objdef.p_sName & "'")
 									Return Nothing

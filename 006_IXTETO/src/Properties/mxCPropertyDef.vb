@@ -23,7 +23,7 @@ Friend Class CPropertyDef
     Friend ReadOnly Property p_bHideDuringCreation() As Boolean
         Get
             ' True when the AvailableForAMinishellFoProp flag bit is set.
-            Return General.gIsSet(CInt(m_PropertyFlags), EPropertyFlags.AvailableForAMinishellFoProp)
+            Return General.gIsSet(CInt(m_PropertyFlags), EPropertyFlags.HiddenAtCreation)
         End Get
     End Property
 

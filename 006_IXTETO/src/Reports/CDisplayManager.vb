@@ -310,7 +310,7 @@ If [try] = EtryOpenResult.NoReadableSession Then
 	gstop
 	Return EOpenResult.GeneralFailure
 End If
-dim eUpdate as IXTETO.Element.CElement = fView.get_p_ChildElement_Unsafe(viewUpdate.m_sName)
+dim eUpdate as IXTETO.Element.CElement = fView.p_ChildElement_Unsafe(viewUpdate.m_sName)
 gAssert(eUpdate IsNot Nothing)
 If eUpdate IsNot Nothing Then
 	UpdateView_AW = UpdateView_AW(viewUpdate, eUpdate)

@@ -158,8 +158,8 @@ Class CDisplayManagerFolder
                         If m_eiidDisplayManagerFolder.p_bIsOccupied Then
                             Dim eLocation As CElement = m_eiidDisplayManagerFolder.p_e.CreateNewChildElement_AW(m_store.p_etLocation, "Locations", -999)
                             If eLocation IsNot Nothing Then
-                                eLocation.set_p_fval_str("Name", sName)
-                                eLocation.set_p_fval_str("Address", sTreeAddress)
+                                eLocation.p_fval_str("Name") = sName
+                                eLocation.p_fval_str("Address") = sTreeAddress
                             Else
                                 tor = ETryOpenResult.GeneralFailure
                                 sMsg = "Unknown problem."
@@ -307,7 +307,7 @@ Class CDisplayManagerFolder
             Dim etManagerType As CElementType = m_store.p_etDisplayManager
             Dim eManager As CElement = m_eiidDisplayManagerFolder.p_e.CreateNewChildElement_AW(etManagerType, "managers", -999)
             If eManager IsNot Nothing Then
-                eManager.set_p_fval_str("idElementType", etContext.m_uid.ToString)
+                eManager.p_fval_str("idElementType") = etContext.m_uid.ToString
                 dm = New CDisplayManager(m_store, m_Globality)
                 If dm.Init(eManager.p_Eiid) Then
                     m_zDisplayManagers.Add(dm, dm.p_skey)

@@ -74,7 +74,7 @@ Friend Class CConnection_ToClient_Socket : Inherits CConnection_ToClient
     ''' inactivity. The ByRef outputs are set only when Enable is returned, and callers must ignore
     ''' them otherwise.
     ''' </summary>
-    Function GetInactivyStatus_mu(ByRef datetimeLastMustBeActivStarted As Date, ByRef timespanDelay As TimeSpan) As CConnection_ToClient.EEnableState
+    Function GetInactivyStatus_mu(ByRef datetimeLastMustBeActivStarted As Date, ByRef timespanDelay As TimeSpan) As EEnableState
 
         GetInactivyStatus_mu = EEnableState.Dissable
         m_mutextMustBeActive.WaitOne()
@@ -97,7 +97,7 @@ Friend Class CConnection_ToClient_Socket : Inherits CConnection_ToClient
         End Get
     End Property
 
-    Public Overrides ReadOnly Property p_Conneciton() As IXTETO.general.IConnection
+    Public Overrides ReadOnly Property p_Conneciton() As IConnection
         Get
             Return m_SequenceConnection
         End Get

@@ -236,7 +236,7 @@ Module modComs
             SafeJoin = True
         Catch eThreadState As ThreadStateException
         Catch eThreadInterupt As ThreadInterruptedException
-        Catch eSecurity As Security.SecurityException
+        Catch eSecurity As System.Security.SecurityException
         End Try
     End Function
 End Module

@@ -42,7 +42,7 @@ Namespace Store
             gStop()
         End Sub
 
-        Public Function Validate_AR(ByVal tat As ETransactionActionType, ByVal store As CStore) As calc.CResult Implements IAction.Validate_AR
+        Public Function Validate_AR(ByVal tat As ETransactionActionType, ByVal store As CStore) As CResult Implements IAction.Validate_AR
             If (m_termPoplator Is Nothing) Or (m_eiidContext Is Nothing) Or (m_fdTarget Is Nothing) Or (m_tParent Is Nothing) Then Return New CResult(eNRC.Err)
             If Not m_fdTarget.p_bIsVallid() Then Return New CResult(eNRC.Err)
 
@@ -115,7 +115,7 @@ Namespace Store
 
             For Each eiidToAdd As CEIID In colEiidNewAdditions
                 eiNew = New CElementImg(m_fdTarget.p_etRefType)
-                fiRac = eiNew.p_fi(1676565665)
+                fiRac = eiNew.p_fimg(1676565665)
                 ' If the new image has no such field, this addition is skipped without any error.
                 If fiRac IsNot Nothing Then
                     fiRac.SetAgrRef(eiidToAdd)
@@ -229,9 +229,9 @@ Namespace Store
                                         Dim colRet As New Collection
                                         Dim eiImg As New CElementImg(etRefType)
                                         Dim fiX, fiy, fi As CFieldImg
-                                        fiX = eiImg.p_fi(.m_fidXref)
-                                        fiy = eiImg.p_fi(.m_fidYref)
-                                        fi = eiImg.p_fi(.m_fidCell)
+                                        fiX = eiImg.p_fimg(.m_fidXref)
+                                        fiy = eiImg.p_fimg(.m_fidYref)
+                                        fi = eiImg.p_fimg(.m_fidCell)
                                         If (Not fiX Is Nothing) And (Not fiy Is Nothing) And (Not fi Is Nothing) Then
                                             fiX.SetAgrRef(m_NewContent.m_sparse_eiidX)
                                             fiy.SetAgrRef(m_NewContent.m_sparse_eiidY)
@@ -264,7 +264,7 @@ Namespace Store
         ''' <summary>
         ''' Always OK, because the checks in p_bIsVallid run inside ResolveToAction_AR.
         ''' </summary>
-        Public Function Validate_AR(ByVal tat As ETransactionActionType, ByVal store As CStore) As calc.CResult Implements IAction.Validate_AR
+        Public Function Validate_AR(ByVal tat As ETransactionActionType, ByVal store As CStore) As CResult Implements IAction.Validate_AR
             Return New CResult(eNRC.OK)
         End Function
     End Class
@@ -432,7 +432,7 @@ Namespace Store
             ' Undo removes the element without a management review.
             TakeElementOut_AssumeWrite(Nothing)
         End Sub
-        Public Function Validate_AR(ByVal tat As ETransactionActionType, ByVal store As CStore) As calc.CResult Implements IAction.Validate_AR
+        Public Function Validate_AR(ByVal tat As ETransactionActionType, ByVal store As CStore) As CResult Implements IAction.Validate_AR
             ' Parent validation runs first. Do and redo then check that the element can be put
             ' back, and undo checks that it can be taken out.
             Dim res As CResult = ParentValidation_AR()
@@ -499,10 +499,10 @@ Namespace Store
                 End With
             End If
         End Sub
-        Public Function Validate_AR(ByVal tat As ETransactionActionType, ByVal store As CStore) As calc.CResult Implements IAction.Validate_AR
+        Public Function Validate_AR(ByVal tat As ETransactionActionType, ByVal store As CStore) As CResult Implements IAction.Validate_AR
             If (m_fiSource Is Nothing) Or (m_fiDestination Is Nothing) Then Return New CResult("Can not change row data base may have been changed by another user.")
 
-            Dim res As New calc.CResult
+            Dim res As New CResult
             Dim eiidTarget As CEIID = m_eiidimgTarget.GetHost(m_tParent.m_dbs)
             If IsEiidEmptyOrNothing(eiidTarget) Then Return New CResult("Can not change row because it does not exist.")
             If eiidTarget.EnsureOccupied_try(Nothing, Nothing) <> ETryOpenResult.OK Then Return New CResult("Can not change row because it does not exist.")

@@ -111,7 +111,7 @@ Namespace Store
          Catch ex As Exception
             iVal = 0
          End Try
-         evv = m_ent.values.p_EA_iVal(iVal)
+         evv = m_ent.p_Val(iVal)
          If evv Is Nothing Then
             objectRet = ""
          Else

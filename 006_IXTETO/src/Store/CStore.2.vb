@@ -169,7 +169,7 @@ Partial Friend Class CStore
                     If m_bGlobalRecalculationMissed Then
                         ToR = OnRecalculate_try(ua)
                     End If
-                Case EGlobalRecalculationResumeAtZeroPolicy.None
+                Case EGlobalRecalculationResumeAtZeroPolicy.Never
 
             End Select
         End If
@@ -375,7 +375,7 @@ Partial Friend Class CStore
         End If
     End Function
 #End Region
-    Public ReadOnly Property p_sWinName() As String
+    Public ReadOnly Property p_sWinName() As String Implements UI_Commands.ICmdHandler.p_sWinName
         Get
             Return m_sWinName
         End Get
@@ -444,7 +444,7 @@ Partial Friend Class CStore
     ''' <summary>
     ''' Never returns Nothing: without a user manager, an empty Collection is returned.
     ''' </summary>
-    Default Public ReadOnly Property p_zUsers(ByVal ActivationRequirements As EActivationRequirements) As Collection
+    Default Public ReadOnly Property p_User(ByVal ActivationRequirements As EActivationRequirements) As Collection
 
         Get
             If m_UserManager IsNot Nothing Then

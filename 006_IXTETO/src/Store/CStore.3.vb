@@ -504,7 +504,7 @@ Partial Friend Class CStore
             t.AddAction_ChangeFields(eiidHost, fimg)
             ' The transaction's NRC is mapped onto EOpenResult. Any code not listed becomes
             ' GeneralFailure.
-            Select Case Transaction_Commit_Att_Vali(t).p_NRC
+            Select Case Transaction_Commit_Att_Vali(t, Element.EVolume.Load, "").p_NRC
                 Case eNRC.OK
                     res = general.EOpenResult.OK
                 Case eNRC.DataBaseDisconnected

@@ -209,11 +209,6 @@ Partial Friend Class CStore
 #End Region
 #Region "Types"
 #Region "Enum Types"
-    Public ReadOnly Property p_EnumType(sEnumType As String) As Element.CEnumType
-        Get
-            Return m_dbs.GetEnumType(sEnumType)
-        End Get
-    End Property
 
 #End Region
 #Region "Element Types"

@@ -351,7 +351,7 @@ Namespace Store
                 Dim ddImg As New CDataDictionaryImg(p_dd, m_dbs)
                 Dim bModified As Boolean = False
                 Dim fdImg As CEnumTypeId_Img
-                fdImg = ddImg.FieldDefByFid(gc_idFieldDef_User_Name)
+                fdImg = ddImg.p_EnumTypeDefImg(k_uidUserEnum)
 
                 Dim s As String
                 Dim ev As CEnumVal
@@ -386,7 +386,7 @@ Namespace Store
                     Next
                 End If
                 If bModified Then
-                    EnsureUserEnums_val = p_db.ChangeDataDesign_val(ddImg, CDataBase.EWithValidation.No)
+                    EnsureUserEnums_val = p_db.ChangeDataDesign_val(ddImg, CDataBase.EWithValidation.No, "")
                     If EnsureUserEnums_val = EOpenResult.GeneralFailure Then
                         ' A GeneralFailure from the design change is reported as OK. Only other
                         ' results, such as a disconnect, reach the caller.

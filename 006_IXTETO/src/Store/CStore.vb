@@ -117,7 +117,7 @@ Namespace Store
                 Dim eiid_UserManager = p_eiidUserManager
                 Return eiid_UserManager IsNot Nothing AndAlso _
                   eiid_UserManager.p_bIsOccupied AndAlso _
-                  eiid_UserManager.p_e.get_p_fval_bool("AllowNewUsersAtLogon")
+                  eiid_UserManager.p_e.p_fval_bool("AllowNewUsersAtLogon")
             End Get
         End Property
 
@@ -197,6 +197,7 @@ Namespace Store
         End Property
 
 #Region "Windows Handling"
+        Friend m_main As WMain
         Friend Sub SetMain(main As WMain)
             m_main = main
         End Sub

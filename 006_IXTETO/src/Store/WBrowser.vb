@@ -8,7 +8,7 @@ Namespace Store
         'Managed By Nodes.
         Private m_etSelectable As Element.CElementType
         Private m_eiidSelected As Element.CEIID
-        Private m_rcldSelected As Nodo.CNodeCollectionOneLayerDeep
+        Friend m_rcldSelected As CRecursiveCompListDef
 
         Public Event Event_SelectionChanged As general.EventType_NoArgs
         Public Event Event_Disconnected As general.EventType_NoArgs

@@ -251,10 +251,6 @@ Partial Friend Class CStore
     End Enum
 
 
-    Public Enum ELicenceState
-        ReadWrite
-        OnlyRead
-    End Enum
 
     Friend Enum EViewRegistryType
         None
@@ -364,7 +360,6 @@ Partial Friend Class CStore
 
     End Class
 
-    Friend Delegate Sub Event_ScratchRequestEventHandler(ByVal sender As Object, ByVal e As IXTETO.UI_Shortcuts.CEventArgs_ScratchRequest)
     Friend Delegate Sub Event_WithdrawFromStorageEventHandler()
 
 End Class

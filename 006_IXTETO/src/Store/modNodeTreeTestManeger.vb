@@ -104,6 +104,7 @@ End Namespace
 Namespace UI_NodeTree
     Partial Friend Class CEvantArgs_InsituEditPageCreated
         Inherits System.EventArgs
+        Friend m_pageInsitu As WPage_Paras
 
         Sub New(ByVal pageInsitu As WPage_Paras)
             m_pageInsitu = pageInsitu
@@ -662,7 +663,7 @@ Namespace UI_NodeTree
             etUORoot.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("ListOf_B", EDataType.CompRefCol, etNT_B), 0))
             etUORoot.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("ListOf_Any", EDataType.CompRefCol, CType(0, Long)), 0))
 
-            ddi.ApplyChanges_Att_Vali(store, dd, EVolume.DataDesign, General.EErrorDisplayedToUser.No)
+            ddi.ApplyChanges_Att_Vali(store, dd, EVolume.Quiet, General.EErrorDisplayedToUser.No)
 
         End Sub
 
@@ -693,7 +694,7 @@ Namespace UI_NodeTree
             etNT_D.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("SoloOf_A", EDataType.CompRefSolo, etNT_A), 0))
             etNT_D.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("SoloOf_A2", EDataType.CompRefSolo, etNT_A), 0))
 
-            ddi.ApplyChanges_Att_Vali(store, dd, EVolume.DataDesign, General.EErrorDisplayedToUser.No)
+            ddi.ApplyChanges_Att_Vali(store, dd, EVolume.Quiet, General.EErrorDisplayedToUser.No)
 
         End Sub
     End Module

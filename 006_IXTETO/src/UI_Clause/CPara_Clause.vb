@@ -56,6 +56,10 @@ Namespace UI_Clause
     ''' The marker is the paragraph label itself. Writing it goes through SetLabel, so there is no
     ''' separate stored marker.
     ''' </summary>
+    Public MustOverride ReadOnly Property p_sPropertyName() As String
+    Friend MustOverride ReadOnly Property p_ParaClauseType() As EParaClause_Type
+    Public MustOverride Sub ClearHost()
+    Friend MustOverride Function DoSetHost_Try(ByVal ua As IXTETO.calc.CUpdateArgs, ByVal SetHostMode As IXTETO.GenericUI.ESetHostMode) As IXTETO.general.ETryOpenResult
     Public Property p_sPropertyMarker() As String
       Get
         Return p_sLabel
@@ -225,7 +229,7 @@ Namespace UI_Clause
         Return False
       End Get
     End Property
-    Public Overridable ReadOnly Property p_pdHardBoundChild() As IXTETO.calc.IPropDef Implements IXTETO.calc.IPropDef.p_pdHardBoundChild
+    Public Overridable ReadOnly Property p_pdHardBoundChild() As IXTETO.calc.IPropDef
       Get
         Return p_fdHardBoundChild
       End Get
@@ -368,7 +372,7 @@ Namespace UI_Clause
       If Not fb Is Nothing AndAlso Not fb.m_bfrSelected Is Nothing Then
         Dim sName As String = ""
         If fb.m_bfrSelected.m_rcld Is Nothing Then
-          sName = fb.m_bfrSelected.p_sTerminalFieldName(IXTETO.GenericUI.ViewManagement.CBoundFieldRep.EWithAdornemnts.No)
+          sName = fb.m_bfrSelected.m_sName(IXTETO.GenericUI.ViewManagement.CBoundFieldRep.EWithAdornemnts.No)
         Else
           sName = fb.m_bfrSelected.m_rcld.p_sDisplayPath("_", "_R")
         End If
@@ -428,17 +432,17 @@ Namespace UI_Clause
         Return Nothing
       End Get
     End Property
-    Public Overridable Function GetPropertyValue_try(ByRef value As Object, ByVal ua As IXTETO.calc.CUpdateArgs) As IXTETO.general.ETryOpenResult Implements IXTETO.calc.IPropDef.GetPropertyValue_try
+    Public Overridable Function GetPropertyValue_try(ByRef value As Object, ByVal ua As IXTETO.calc.CUpdateArgs) As IXTETO.general.ETryOpenResult
       IXTETO.general.modGeneral.gStop()
     End Function
-    Friend Overridable ReadOnly Property p_PropDefRepresemtation() As IXTETO.calc.IPropDef Implements IXTETO.calc.IPropDef.p_PropDefRepresemtation
+    Friend Overridable ReadOnly Property p_PropDefRepresemtation() As IXTETO.calc.IPropDef
       Get
         Return Nothing
       End Get
     End Property
 
 
-    Friend Overridable ReadOnly Property p_ObjDef() As IXTETO.calc.IObjDef Implements IXTETO.calc.IPropDef.p_ObjDef
+    Friend Overridable ReadOnly Property p_ObjDef() As IXTETO.calc.IObjDef
       Get
         Return Nothing
       End Get
@@ -588,10 +592,13 @@ Namespace UI_Clause
       IXTETO.general.modGeneral.gStop()
       Return Nothing
     End Function
-    Public ReadOnly Property p_sHint() As String Implements IXTETO.calc.IPropDef.p_sHint
+    Public Property p_sHint() As String Implements IXTETO.calc.IPropDef.p_sHint
       Get
         Return MyBase.p_sHint
       End Get
+      Set(ByVal value As String)
+        MyBase.p_sHint = value
+      End Set
     End Property
 
     Friend Overridable ReadOnly Property p_term() As IXTETO.calc.CTerm Implements IXTETO.calc.IPropDef.p_term

@@ -20,6 +20,8 @@ Namespace UI_Clause
 		''' below.
 		''' </summary>
 		Private WithEvents c_main As WElementGrid
+		Public MustOverride ReadOnly Property p_egMain() As WElementGrid_R
+		Friend MustOverride ReadOnly Property p_objListHost() As Calc.IObj
 		Public Overrides Sub ClearHost()
 			If Not c_main Is Nothing Then _
 				c_main.ClearHost()

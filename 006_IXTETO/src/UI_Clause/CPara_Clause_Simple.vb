@@ -182,6 +182,8 @@ Friend Class CPara_Clause_SoftCalc
     Private WithEvents m_Props_Term As UI_calc.WProps_Term
 
     Private WithEvents m_TermEdit As UI_calc.CTermDisplay
+    Private m_dtReturn As calc.EDataType
+    Private m_value As Object
 
 	Public Overrides Sub ClearHost()
 		If m_TermEdit IsNot Nothing Then
@@ -629,7 +631,7 @@ Friend Class CPara_Clause_Simple_Bound_Child
                 eResult = p_eiidHost.EnsureLoaded_try(Ixteto.Storage.ECacheOlderSiblngs.No, Nothing, Nothing)
                 If eResult = Ixteto.general.ETryOpenResult.OK And p_eiidHost.p_bIsOccupied Then
                     Dim field As Element.IField
-                    field = p_eiidHost.p_e.get_p_IField(m_pdBound.p_id)
+                    field = p_eiidHost.p_e.p_IField(m_pdBound.p_id)
                     If field IsNot Nothing Then
                         m_field = field
                         eResult = m_mycontrolBoundEdit.SetHost_try(m_field, ua, Nothing)

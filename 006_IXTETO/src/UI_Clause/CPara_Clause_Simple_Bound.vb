@@ -11,6 +11,8 @@ Namespace UI_Clause
 ''' </summary>
 Friend MustInherit Class CPara_Clause_Simple_Bound
     Inherits CPara_Clause_Simple
+    Friend m_pdBound As calc.IPropDef
+    Protected m_field As Element.IField
 
     ''' <summary>
     ''' Applies the parent page's display style once a parent exists, because SetFieldDef can run

@@ -34,7 +34,7 @@ Friend Class CPara_Clause_Simple_BoundCalc
     ''' and hint are drawn with None because the origin is already moved, and the text box then
     ''' offsets itself within the clause.
     ''' </summary>
-    Friend Overrides Sub Rennder(ByVal g As Graphics, ByVal offset As EOffset)
+    Friend Overrides Sub Rennder(ByVal g As Graphics, ByVal offset As general.EOffset)
         MyBase.Rennder(g, offset)
 
         If offset = general.EOffset.Location Then
@@ -42,7 +42,7 @@ Friend Class CPara_Clause_Simple_BoundCalc
         End If
 
         Me.RenderNameAndHint(g, general.EOffset.None)
-        c_text.Rennder(g, EOffset.Location)
+        c_text.Rennder(g, general.EOffset.Location)
 
         If offset = general.EOffset.Location Then
             g.TranslateTransform(-Me.Location.X, -Me.Location.Y, Drawing2D.MatrixOrder.Prepend)
@@ -138,7 +138,7 @@ Friend Class CPara_Clause_Simple_BoundCalc
         If Not (Me.m_cpBound Is Nothing) And modElement.IsEiidOccupied(Me.m_eiidHost) Then
             Return Me.m_eiidHost.GetObjPropertyValue_try_ornot(Me.m_cpBound.p_id, ua, value)
         Else
-            Return ETryOpenResult.GeneralFailure
+            Return general.ETryOpenResult.GeneralFailure
         End If
 
     End Function
@@ -161,11 +161,11 @@ Friend Class CPara_Clause_Simple_BoundCalc
 
     End Function
 
-    Protected Overrides Function Event_NameValidated_val(ByVal sName As String) As EOpenResult
+    Protected Overrides Function Event_NameValidated_val(ByVal sName As String) As general.EOpenResult
         Return UI_IntegralDd.mod_IntegralDD.ApplyFieldMarkerChange_val(Me.m_store, Me.p_ppe_Parent.p_env, Me.p_etContexxt, Me.p_pdHardBoundChild, sName)
     End Function
 
-    Protected Overrides Function Event_HintValidated_val(ByVal sHint As String) As EOpenResult
+    Protected Overrides Function Event_HintValidated_val(ByVal sHint As String) As general.EOpenResult
         Return UI_IntegralDd.mod_IntegralDD.ApplyFieldHintChange_val(Me.m_store, Me.p_ppe_Parent.p_env, Me.p_etContexxt, Me.m_cpBound, sHint)
     End Function
 
@@ -206,16 +206,16 @@ Friend Class CPara_Clause_Simple_BoundCalc
     Private m_iDataDictionaryVersion As Int32 = 0
     Friend m_eiidHost As CEIID = Nothing
 
-    Public Sub New(ByVal store As CStore, ByVal etContext As CElementType, ByVal cpBound As CCalculationPropertyDef, ByVal DisplayStyle As EDisplayStyle)
+    Public Sub New(ByVal store As CStore, ByVal etContext As CElementType, ByVal cpBound As CCalculationPropertyDef, ByVal DisplayStyle As UI_General.EDisplayStyle)
 
         ' cpBound must not be Nothing here, because it is read before the base constructor runs.
         ' The access mode is fixed to read-only.
-        MyBase.New(store, cpBound.p_sName, cpBound.p_sHint, cpBound.p_id, etContext, EAccessMode.AccessReadOnly, DisplayStyle)
+        MyBase.New(store, cpBound.p_sName, cpBound.p_sHint, cpBound.p_id, etContext, general.EAccessMode.AccessReadOnly, DisplayStyle)
 
         m_cpBound = cpBound
         c_text.p_ReadOnly = True
         c_text.BackColor = System.Drawing.Color.Empty
-        Me.SetUpSimpleControl(c_text, EFormatterSize.SingleLine)
+        Me.SetUpSimpleControl(c_text, general.EFormatterSize.SingleLine)
 
         SetImgIndex()
 
@@ -251,14 +251,14 @@ Friend Class CPara_Clause_Simple_BoundCalc
     ''' The host always comes from the parent paragraph and is recalculated at once. Without a
     ''' parent the host is left unchanged and GeneralFailure is returned.
     ''' </summary>
-    Friend Overrides Function DoSetHost_Try(ByVal ua As CUpdateArgs, ByVal SetHostMode As GenericUI.ESetHostMode) As ETryOpenResult
+    Friend Overrides Function DoSetHost_Try(ByVal ua As CUpdateArgs, ByVal SetHostMode As GenericUI.ESetHostMode) As general.ETryOpenResult
 
         If Not Me.p_ppe_Parent Is Nothing Then
             Me.m_eiidHost = Me.p_ppe_Parent.p_eiidHost
             Return Me.Update_try(ua)
         End If
 
-        Return ETryOpenResult.GeneralFailure
+        Return general.ETryOpenResult.GeneralFailure
 
     End Function
 
@@ -291,7 +291,7 @@ Friend Class CPara_Clause_Simple_BoundCalc
                 uidET = p_etContexxt.m_uid
             End If
 
-            Return modFormat.IsTermTable(uidET, p_termBound, p_sTypedFormat)
+            Return UI_Format.modFormat.IsTermTable(uidET, p_termBound, p_sTypedFormat)
 
         End Get
     End Property
@@ -313,28 +313,28 @@ Friend Class CPara_Clause_Simple_BoundCalc
     End Function
 
 
-    Public Overrides Function UpdateDesign_try(ByVal ua As CUpdateArgs, ByRef Changed As EChanged) As ETryOpenResult
+    Public Overrides Function UpdateDesign_try(ByVal ua As CUpdateArgs, ByRef Changed As EChanged) As general.ETryOpenResult
 
-        Dim ret As ETryOpenResult = ETryOpenResult.OK
+        Dim ret As general.ETryOpenResult = general.ETryOpenResult.OK
 
         If Not Me.m_cpBound Is Nothing Then
             ' A table definition is handed to the parent as an expected bound paragraph, and this
             ' clause reports Invallid with Changed set to Yes.
             If Me.m_cpBound.p_bDisplayAsTable Then
                 Me.p_ppe_Parent.RegisterExpectedBoundParagraph("", Me.m_cpBound.p_id, New CParaCondition(Me), WPage_Paras_Element.EClearance.Automatic)
-                ret = ETryOpenResult.Invallid
+                ret = general.ETryOpenResult.Invallid
                 Changed = EChanged.Yes
             End If
         End If
 
-        If ret = ETryOpenResult.OK Then
-            If Not Me.p_bIsVallid Then ret = ETryOpenResult.Invallid
+        If ret = general.ETryOpenResult.OK Then
+            If Not Me.p_bIsVallid Then ret = general.ETryOpenResult.Invallid
 
         End If
 
         ' The base design update runs only when nothing failed and nothing changed, including a
         ' Changed value of Yes passed in by the caller.
-        If ret = ETryOpenResult.OK And Changed = EChanged.No Then
+        If ret = general.ETryOpenResult.OK And Changed = EChanged.No Then
             Return MyBase.UpdateDesign_try(ua, Changed)
         Else
             Return ret
@@ -342,26 +342,26 @@ Friend Class CPara_Clause_Simple_BoundCalc
 
     End Function
 
-    Public Overrides Function Update_try(ByVal ua As CUpdateArgs) As ETryOpenResult
-        Dim ret As ETryOpenResult = ETryOpenResult.OK
+    Public Overrides Function Update_try(ByVal ua As CUpdateArgs) As general.ETryOpenResult
+        Dim ret As general.ETryOpenResult = general.ETryOpenResult.OK
 
         ' The icon is refreshed before the validity check because the bound data type may have
         ' changed.
         SetImgIndex()
 
-        If ret = ETryOpenResult.OK Then
-            If Not Me.p_bIsVallid Then ret = ETryOpenResult.Invallid
+        If ret = general.ETryOpenResult.OK Then
+            If Not Me.p_bIsVallid Then ret = general.ETryOpenResult.Invallid
 
         End If
 
-        If ret = ETryOpenResult.OK Then
+        If ret = general.ETryOpenResult.OK Then
             EnsureNameMatchesHardBoundTarget()
         End If
 
         ' The calculation is skipped when this clause was already calculated in the current cycle.
-        If ret = ETryOpenResult.OK And ua.Requires(Me.m_idCylceUpdate, EUpdateFlags.Calculate) Then
+        If ret = general.ETryOpenResult.OK And ua.Requires(Me.m_idCylceUpdate, EUpdateFlags.Calculate) Then
             ret = MyBase.Update_try(ua)
-            If ret = ETryOpenResult.OK Then
+            If ret = general.ETryOpenResult.OK Then
                 Dim termBound As calc.CTerm
 
                 termBound = Me.p_termBound
@@ -372,11 +372,11 @@ Friend Class CPara_Clause_Simple_BoundCalc
                     '    get value from eiid
                     ret = Me.m_eiidHost.EnsureLoaded_try(Storage.ECacheOlderSiblngs.No, Nothing, Nothing)
 
-                    If ret = ETryOpenResult.OK Then
+                    If ret = general.ETryOpenResult.OK Then
                         ret = Me.m_eiidHost.p_e.GetCalculatedPropertyValue_try_ornot(Me.m_cpBound.m_idPropDef, ua, objValue, sError)
                     End If
 
-                    If ret = ETryOpenResult.OK Then
+                    If ret = general.ETryOpenResult.OK Then
                         ' show value in control
                         Me.c_text.Text = Format_ObjectToString(Me.m_store, objValue, CType(Me.m_cpBound, CCalculationPropertyDesc).p_sTypedFormat)
                     Else
@@ -394,7 +394,7 @@ Friend Class CPara_Clause_Simple_BoundCalc
             End If
             ' The cycle is stamped only on success, so a failed calculation is retried in the next
             ' cycle.
-            If ret = ETryOpenResult.OK Then
+            If ret = general.ETryOpenResult.OK Then
                 Me.m_idCylceUpdate = ua.m_idCycle
             End If
         End If

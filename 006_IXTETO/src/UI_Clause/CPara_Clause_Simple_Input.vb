@@ -22,6 +22,10 @@ Friend Class CPara_Clause_Simple_Input
     ''' it.
     ''' </summary>
     Friend WithEvents m_EditControl As IMyControl
+    Friend m_InputDesc As CInputDesc
+    Private m_formatter As general.CFormatter
+    Private m_objValue As Object
+    Private m_objWaitingEditValue As Object
 
 
     Friend Overrides Sub Rennder(ByVal g As System.Drawing.Graphics, ByVal offset As general.EOffset)
@@ -31,7 +35,7 @@ Friend Class CPara_Clause_Simple_Input
             g.TranslateTransform(Me.Location.X, Me.Location.Y, Drawing2D.MatrixOrder.Prepend)
         End If
 
-        Me.RenderNameAndHint(g, EOffset.None)
+        Me.RenderNameAndHint(g, general.EOffset.None)
         ' m_EditControl must exist here. It is created in Event_PageParentSet.
         Me.m_EditControl.Rennder(g, general.EOffset.Location)
 
@@ -46,7 +50,7 @@ Friend Class CPara_Clause_Simple_Input
 
         ' The edit control's check text is added only when the base produced a state.
         If Not MakeCheckState Is Nothing Then
-            MakeCheckState.AddSubState(Me.m_EditControl.p_sCheckStateText, EPageStateBit.Attributes)
+            MakeCheckState.AddSubState(Me.m_EditControl.p_sCheckStateText, UI_Page.EPageStateBit.Attributes)
         End If
 
     End Function
@@ -66,7 +70,7 @@ Friend Class CPara_Clause_Simple_Input
     ''' <summary>
     ''' Without an input description nothing changes, and the result is still OK.
     ''' </summary>
-    Public Overrides Function UpdateProperties_val(ByVal vip As UI_IntegralDd.CViewItemProperties) As EOpenResult
+    Public Overrides Function UpdateProperties_val(ByVal vip As UI_IntegralDd.CViewItemProperties) As general.EOpenResult
 
         Dim refInputDesc As CInputDesc
 
@@ -124,7 +128,7 @@ Friend Class CPara_Clause_Simple_Input
 
         End If
 
-        Return EOpenResult.OK
+        Return general.EOpenResult.OK
 
     End Function
 
@@ -245,7 +249,7 @@ Friend Class CPara_Clause_Simple_Input
         ' Always OK. The value is Nothing until something has been entered or restored.
         value = Me.m_objValue
 
-        Return ETryOpenResult.OK
+        Return general.ETryOpenResult.OK
     End Function
 
 
@@ -315,7 +319,7 @@ Friend Class CPara_Clause_Simple_Input
     ''' the label moves to a new key and loses the stored entry.
     ''' </summary>
     Public Function MakeViewItemRegKey() As String
-        Return Me.m_store.p_db.p_sIdentifier & "." & Me.p_ppe_Parent.m_etContext.m_uid.ToString & "." & Me.p_ppe_Parent.m_idView.ToString & "." & Me.p_sLabel
+        Return Me.m_store.p_db.p_sIdentifier & "." & Me.p_ppe_Parent.m_etContext.m_uid.ToString & "." & Me.p_ppe_Parent.p_idView.ToString & "." & Me.p_sLabel
     End Function
 
     Public Sub SetSetting(ByVal sSetting As String)
@@ -417,12 +421,12 @@ Friend Class CPara_Clause_Simple_Input
         End Get
     End Property
 
-    Friend Overrides Function DoSetHost_Try(ByVal ua As CUpdateArgs, ByVal SetHostMode As GenericUI.ESetHostMode) As ETryOpenResult
+    Friend Overrides Function DoSetHost_Try(ByVal ua As CUpdateArgs, ByVal SetHostMode As GenericUI.ESetHostMode) As general.ETryOpenResult
         '.   derived parent, fields are not bound to eiids
-        Dim ret As ETryOpenResult
+        Dim ret As general.ETryOpenResult
 
 
-        ret = ETryOpenResult.OK
+        ret = general.ETryOpenResult.OK
         ' Only bindable controls, such as the reference dropdown, get the host as context. For
         ' other controls the result is OK.
         If IsInterface(m_EditControl, GetType(IBindableContext)) Then
@@ -434,16 +438,16 @@ Friend Class CPara_Clause_Simple_Input
 
     End Function
 
-    Public Overrides Function Update_try(ByVal ua As CUpdateArgs) As ETryOpenResult
-        Dim ret As ETryOpenResult
+    Public Overrides Function Update_try(ByVal ua As CUpdateArgs) As general.ETryOpenResult
+        Dim ret As general.ETryOpenResult
 
 
-        ret = ETryOpenResult.OK
+        ret = general.ETryOpenResult.OK
         ' The edit control is updated first, and the base runs only if that succeeds.
         If Not Me.m_EditControl Is Nothing Then
             ret = Me.m_EditControl.Update_try(ua)
         End If
-        If ret = ETryOpenResult.OK Then
+        If ret = general.ETryOpenResult.OK Then
             ret = MyBase.Update_try(ua)
         End If
 
@@ -471,7 +475,7 @@ Friend Class CPara_Clause_Simple_Input
     Public Function GetSimpleInputControl(ByVal dt As EDataType, ByVal sTypedFormat As String) As IMyControl
 
         ' Side effect: replaces m_formatter. If no formatter is found, no control is returned.
-        Me.m_formatter = modFormat.GetSimpleInputFormatterFromDataType(New CDataType(dt), sTypedFormat)
+        Me.m_formatter = UI_Format.modFormat.GetSimpleInputFormatterFromDataType(New CDataType(dt), sTypedFormat)
 
         If Not Me.m_formatter Is Nothing Then
             Return Me.m_formatter.GetEmptyEditControl(general.EAccessMode.AccessReadWrite)
@@ -484,7 +488,7 @@ Friend Class CPara_Clause_Simple_Input
 
     Public Sub SetupInputControl()
         Dim control As IMyControl = Nothing
-        Dim fontsize As EFormatterSize = EFormatterSize.SingleLine
+        Dim fontsize As general.EFormatterSize = general.EFormatterSize.SingleLine
 
         ' Text and Enum controls leave m_formatter untouched. None leaves the control Nothing.
         Select Case Me.m_InputDesc.m_type
@@ -499,7 +503,7 @@ Friend Class CPara_Clause_Simple_Input
             Case EInputControlType.Enum
                 Dim etd As CEnumTypeDef
 
-                etd = Me.m_store.p_dd.Item(Me.m_InputDesc.p_uidEnum)
+                etd = Me.m_store.p_dd(Me.m_InputDesc.p_uidEnum)
                 control = New CComboBox_enum_input(etd)
             Case EInputControlType.Float
                 control = Me.GetSimpleInputControl(EDataType.Float, Me.m_InputDesc.m_sTypedFormat)

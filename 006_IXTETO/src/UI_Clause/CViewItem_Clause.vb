@@ -214,12 +214,12 @@ Namespace UI_Clause
         Public Sub New(ByVal store As CStore, ByVal etContext As CElementType, ByVal idPropDef As Int32, ByVal fid As Int32)
             MyBase.New(store, etContext, Nothing, idPropDef)
             Dim fd As CFieldDef
-            fd = etContext.m_td.m_Fields(fid)
+            fd = etContext.p_FieldDef(fid)
             gAssert(fd.m_edt = EDataType.CompRefCol)
             Dim bif As New Collection
             bif.Add(fd)
 
-            Me.m_fdList = etContext.m_td.m_Fields(fid)
+            Me.m_fdList = etContext.p_FieldDef(fid)
             ' With no paragraph to copy from, the marker and hint come from the field definition;
             ' a missing hint tag gives an empty hint.
             Me.m_sMarker = fd.p_sMarker
@@ -262,7 +262,7 @@ Namespace UI_Clause
             ' If the element type no longer exists, m_fdList stays Nothing and p_bIsVallid returns
             ' False.
             If Not (etHost Is Nothing) Then
-                Me.m_fdList = etHost.m_td.m_Fields(idPdBound)
+                Me.m_fdList = etHost.p_FieldDef(idPdBound)
             End If
 
             Dim etListDisplay As CElementType

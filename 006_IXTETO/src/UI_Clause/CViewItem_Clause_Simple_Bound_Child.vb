@@ -118,7 +118,7 @@ Namespace UI_Clause
                 Me.m_pdBound = Nothing
             Else
                 ' The id is looked up in the property table of the etContext passed in on load.
-                Me.m_pdBound = etContext.m_td.m_Props(idBound)
+                Me.m_pdBound = etContext.p_Prop(idBound)
             End If
 
             ' A presence flag comes before the optional grid, matching WriteToBw.

@@ -51,7 +51,7 @@ Namespace UI_Clause
                         Return False
                     End If
                 ElseIf Me.m_InputDesc.m_type = EInputControlType.Enum Then
-                    If Me.m_store.p_dd.GetDescriptor(Me.m_InputDesc.p_uidEnum) Is Nothing Then
+                    If Me.m_store.p_dd(Me.m_InputDesc.p_uidEnum) Is Nothing Then
                         Return False
                     End If
                 End If

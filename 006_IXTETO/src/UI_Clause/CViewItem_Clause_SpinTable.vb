@@ -42,7 +42,7 @@ Namespace UI_Clause
             MyBase.New(store, st.p_odHost, para, idBasePropDef)
             Dim cCo As UI_Spin.CColumn_Condition
             For Each cCo In st.p_zColumns
-                Me.m_zColConditions.Add(New UI_Spin.CViewItem_Cond(cCo.m_sLabel, cCo.p_termCondition, cCo.p_WidthType))
+                Me.m_zColConditions.Add(New UI_Spin.CViewItem_Cond(cCo.m_sLabel, cCo.p_termCondition, cCo(Datagrid.CColumn.EWidthType.Aparrant)))
             Next
             Dim columncondForx As UI_Spin.CRow_Condition
             For Each columncondForx In st.p_Rows
@@ -130,7 +130,7 @@ Namespace UI_Clause
             End Get
         End Property
 
-        Protected Overrides Function DoMakeParagrph(ByVal ppe As UI_Page.WPage_Paras_Element, ByVal Env As IEnv, ByVal objContext As IObj, ByVal DisplayStyle As UI_General.EDisplayStyle) As CPara_Clause
+        Protected Overrides Function DoMakeParagrph(ByVal ppe As WPage_Paras_Element, ByVal Env As IEnv, ByVal objContext As IObj, ByVal DisplayStyle As UI_General.EDisplayStyle) As CPara_Clause
             Dim para As New CPara_Clause_SpinTable(Me.m_store, Env, Me.m_odContext, Me.m_sMarker, Me.m_sHint, Me.m_termList, Me.m_idBasePropDef, DisplayStyle)
             ' The paragraph takes its conditions and row header width from this item through
             ' SetView.

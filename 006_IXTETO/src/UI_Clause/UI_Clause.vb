@@ -3,6 +3,31 @@ Imports IXTETO.class_Dates
 #Region "General Enums"
 
 Namespace UI_Clause
+    ''' <summary>
+    ''' Ids of the "PageParasElement" command manager; the same numbers as EInstanceCommands.
+    ''' </summary>
+    Friend Enum EPageParasElementCmds
+        NewField = 113
+        AddField = 114
+        DeleteCurrentPara = 115
+        MoveParaUp = 116
+        MoveParaDown = 117
+        EditCurrentPara = 118
+        MinimizeCurrentView = 119
+        MaximizeAllViewItems = 120
+        AutoSizePara = 121
+    End Enum
+    ''' <summary>
+    ''' Ids of the "ElementManageemnt" command manager that a page acts on.
+    ''' </summary>
+    Friend Enum EElementManagement
+        DeleteElement = 0
+        BrowseTo = 4
+    End Enum
+    Friend Enum EExpectaionType
+        Bound
+        View
+    End Enum
     Friend Enum EClauseType
         SubField
         List
@@ -112,7 +137,7 @@ Namespace UI_Clause
         ReadOnly Property p_iPrefferedHeight() As Integer
         Function MakeInstanceView() As CView_Instance
         Sub Rennder(ByVal g As System.Drawing.Graphics, ByVal offset As IXTETO.general.EOffset)
-        Function SetView_try(ByVal vi As IXTETO.CView_Instance, ByVal ua As IXTETO.calc.CUpdateArgs) As IXTETO.general.ETryOpenResult
+        Function SetView_try(ByVal vi As CView_Instance, ByVal ua As IXTETO.calc.CUpdateArgs) As IXTETO.general.ETryOpenResult
         ''' <summary>
         ''' Overloaded by argument type, so a Long id and a String name select different overloads.
         ''' </summary>

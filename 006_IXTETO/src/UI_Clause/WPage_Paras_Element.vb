@@ -34,6 +34,7 @@ Namespace UI_Clause
         ''' Saved with each view and restored by SetView_try, so view-local ids stay unique across
         ''' saves and loads.
         ''' </summary>
+        Private Const k_iInitialidPropDef_LowestUsed As Integer = -1000
         Private m_idPropDef_LowestUsed As Integer = k_iInitialidPropDef_LowestUsed
         Private m_SetHostMode As ESetHostMode = ESetHostMode.WithholdSlowElements
         Private WithEvents c_btnAddParagraph As CFlatButton
@@ -61,6 +62,15 @@ Namespace UI_Clause
         ''' get bound paragraphs.
         ''' </summary>
         Private m_zBoundPids As Collection = New Collection
+        Friend m_etContext As CElementType
+        Friend m_eiidHost As CEIID
+        Friend m_Env As calc.IEnv
+        Private m_sheetParent As WSheet
+        Private m_cmdmanager As UI_Commands.CCmdManager
+        Private m_btnViewProperties As CFlatButton
+        Private m_btnDeleteView As CFlatButton
+        Private m_btnSaveView As CFlatButton
+        Private m_FCH As EFCH
 #End Region 'Pure Data Members
 
 
@@ -216,7 +226,7 @@ Namespace UI_Clause
             End Get
         End Property
 
-        Friend Shadows ReadOnly Property p_objGhost() As IObj Implements calc.IObjDef.p_objGhost
+        Friend Shadows ReadOnly Property p_objGhost() As IObj Implements calc.IObj.p_objGhost
             Get
                 Return Me
             End Get
@@ -389,7 +399,7 @@ Namespace UI_Clause
         ''' <summary>
         ''' Requires a host. Without one, reading this throws.
         ''' </summary>
-        ReadOnly Property p_sInstanceTitle() As String Implements calc.IObjDef.p_sInstanceTitle
+        ReadOnly Property p_sInstanceTitle() As String Implements calc.IObj.p_sInstanceTitle
             Get
                 Return "page : " & m_eiidHost.p_sDescription
             End Get
@@ -456,7 +466,7 @@ Namespace UI_Clause
         End Function
 
 
-        Friend Shadows ReadOnly Property p_env() As IEnv Implements calc.IObjDef.p_env
+        Friend Shadows ReadOnly Property p_env() As IEnv
             Get
                 Return Me.m_Env
             End Get
@@ -466,7 +476,7 @@ Namespace UI_Clause
         ''' -200000 is this page's own id, matching p_id. Otherwise the first paragraph that knows
         ''' the id answers, and Nothing is returned if none does.
         ''' </summary>
-        Friend Function GetObjDef(ByVal idObjDef As Long) As IObjDef Implements calc.IObjDef.GetObjDef
+        Friend Function GetObjDef(ByVal idObjDef As Long) As IObjDef
             Dim pc As CPara_Clause
             If idObjDef = -200000 Then Return Me
             For Each pc In Me.p_zParas
@@ -491,7 +501,7 @@ Namespace UI_Clause
 
         End Function
 
-        ReadOnly Property p_ObjDef() As calc.IObjDef
+        ReadOnly Property p_ObjDef() As calc.IObjDef Implements calc.IObj.p_ObjDef
             Get
                 Return Me
             End Get
@@ -540,7 +550,7 @@ Namespace UI_Clause
             End Get
         End Property
 
-        Private ReadOnly Property IObjDef_GetPropertyDefById(ByVal idPropDef As Integer) As calc.IPropDef Implements calc.IObjDef.Item
+        Private ReadOnly Property IObjDef_GetPropertyDefById(ByVal idPropDef As Integer) As calc.IPropDef Implements calc.IObjDef.p_Prop
             Get
                 Dim PropDef As IPropDef = Nothing
                 Dim ppc As CPara_Clause
@@ -569,7 +579,7 @@ Namespace UI_Clause
         ''' Name matching ignores case. A paragraph that matches but has no representation is
         ''' skipped, and Nothing is returned if no paragraph qualifies.
         ''' </summary>
-        Private ReadOnly Property IObjDef_GetPropertyDefByName(ByVal sName As String) As calc.IPropDef Implements calc.IObjDef.Item
+        Private ReadOnly Property IObjDef_GetPropertyDefByName(ByVal sName As String) As calc.IPropDef Implements calc.IObjDef.p_Prop
             Get
                 Dim PropDef As IPropDef
                 Dim pc As CPara_Clause
@@ -1179,7 +1189,7 @@ Namespace UI_Clause
                                 sMarker = Para.p_sPropertyMarker
                                 ' The loop only ends once the name is unique, and each round
                                 ' extends the marker with a trailing number.
-                                While Not Me.GetParaFromPropertyName(sPreferedName, Para) Is Nothing Or pd.Item(sPreferedName) IsNot Nothing
+                                While Not Me.GetParaFromPropertyName(sPreferedName, Para) Is Nothing Or pd(sPreferedName) IsNot Nothing
                                     cTrailingInt = CField.SplitTrailingPositiveInt(sPreferedMarker)
                                     sPreferedMarker &= (cTrailingInt + 1).ToString
                                     sMarker = sPreferedMarker
@@ -1737,7 +1747,7 @@ Namespace UI_Clause
             Me.p_DisplayStyle = DisplayStyle
             Me.m_Env = env
             Me.m_sheetParent = sheetParent
-            Me.SetGrid([Global].k_colorDefaultGrid, WPage_Paras.EColSplitFlags.Soft)
+            Me.SetGrid(GenericUI.Global.k_colorDefaultGrid, WPage_Paras.EColSplitFlags.Soft)
             Me.ResetColors()
 
             Me.p_IsHintVisible = False 'Hints should also show up as tooltips.
@@ -2270,7 +2280,7 @@ Namespace UI_Clause
             End If
         End Sub
 
-        Public ReadOnly Property p_sUniqueKey() As String
+        Public ReadOnly Property p_sUniqueKey() As String Implements calc.IObj.p_sUniqueKey
             Get
                 Return "PageParas_Element"
             End Get

@@ -24,6 +24,11 @@ Namespace UI_Clause
         Implements ICmdHandler
 
         Protected m_store As CStore
+        Protected MustOverride Function MakeDuplicateForPrinting() As WSheet
+        Public MustOverride ReadOnly Property p_SheetType() As EViewType
+        Public MustOverride Function MakeView(ByVal vc As CViewCarrier) As CView
+        Protected MustOverride Function DoSetRoot_Try(ByVal eiidRoot As CEIID, ByVal ua As CUpdateArgs) As ETryOpenResult
+        Protected MustOverride Function DoGetView() As CView
 
         ''' <summary>
         ''' This constructor leaves m_etContext as Nothing, so p_bIsVallid is False and Update_try
@@ -190,7 +195,7 @@ Namespace UI_Clause
             End Get
         End Property
 
-        Public ReadOnly Property p_sWinName As String Implements IBrowsableSheetControl.p_sWinName
+        Public ReadOnly Property p_sWinName As String Implements IBrowsableSheetControl.p_sWinName, ICmdHandler.p_sWinName
             Get
                 Return MyBase.p_sWinName
             End Get
@@ -574,7 +579,7 @@ Namespace UI_Clause
             If Try_SetDefaultViewAndRecalculate = ETryOpenResult.OK Then
                 If Not bViewSetFromRegistry Then 'Get default inst view
                     Dim sPropName As String = "Tag_DefaultInstanceView"
-                    Dim sPropId As String = m_etContext(sPropName)
+                    Dim sPropId As String = m_etContext.GetStringFromTagString(sPropName, tags.CTagContainer.EIfNotag.ReturnEmpty)
                 End If
                 If Not bViewSetFromRegistry And sView = "" Then sView = "Simple"
             End If
@@ -621,7 +626,7 @@ Namespace UI_Clause
             End Select
         End Sub
 
-        Public Function MakeDocumentForPrinting(ByVal pd As PrintDocument, ByVal iWidth As Int32) As Object
+        Public Function MakeDocumentForPrinting(ByVal pd As PrintDocument, ByVal iWidth As Int32) As Object Implements ISheetControl.MakeDocumentForPrinting
             Dim tor As ETryOpenResult
 
             Dim ua As New CUpdateArgs(p_db.GetUpdateCycleId(EWithRecalculation.Yes), EUpdateFlags.Update Or EUpdateFlags.RefreshDependentProps Or EUpdateFlags.ActivateSystemActivities, Nothing)
@@ -880,7 +885,7 @@ Namespace UI_Clause
 
         End Sub
 
-        Public Overridable Function Event_Try_Opening() As ETryOpenResult
+        Public Overridable Function Event_Try_Opening() As ETryOpenResult Implements ISheetControl.Event_Try_Opening
             Event_Try_Opening = ETryOpenResult.OK
             If m_etContext IsNot Nothing Then
                 gAssert(m_CmdManager_Reposatory IsNot Nothing, "")
@@ -899,14 +904,14 @@ Namespace UI_Clause
             Return Nothing
         End Function
 
-        Public Overridable Sub Test_Validate(ByVal ua As CUpdateArgs)
+        Public Overridable Sub Test_Validate(ByVal ua As CUpdateArgs) Implements IUpdateBubbleConsumer.Test_Validate
             gAssert(m_etContext.p_bIsVallid, "")
         End Sub
 
         ''' <summary>
         ''' The out-of-date warning is shown whenever the update ran without recalculation.
         ''' </summary>
-        Public Overridable Function Update_try(ByVal ua As CUpdateArgs) As ETryOpenResult
+        Public Overridable Function Update_try(ByVal ua As CUpdateArgs) As ETryOpenResult Implements IUpdateBubbleConsumer.Update_try
             Update_try = ETryOpenResult.OK
             If Not p_bIsVallid() Then Update_try = ETryOpenResult.Invallid
             If Update_try = ETryOpenResult.OK Then
@@ -922,23 +927,24 @@ Namespace UI_Clause
             End Get
         End Property
 
-        Public Overridable Function Event_Closing(ByVal ReasonForClosure As EReasonForClosure) As Boolean
+        Public Overridable Function Event_Closing(ByVal ReasonForClosure As EReasonForClosure) As Boolean Implements ISheetControl.Event_Closing
             ' The view is saved to the registry only when the sheet closes on instruction.
             If ReasonForClosure = EReasonForClosure.Instruction Then UpdateViewInRegistry()
             Return True
         End Function
 
-        Public Sub Event_MissedRecalc()
+        Public Sub Event_MissedRecalc() Implements ISheetControl.Event_MissedRecalc
             SetMissedRecalcWarning(True)
         End Sub
 
-        Public Overridable Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As CUpdateArgs)
+        Public Overridable Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As CUpdateArgs) Implements ISheetControl.MarkNonGarbage
 
         End Sub
 
         Private c_FurniatureParent As Control = Nothing
         Private c_tbCalcOutOfDate As CText
-        Private m_iPreferredHeight As Int32
+        Protected m_iPreferredHeight As Int32
+        Private m_ViewType As EViewType
 
         'Locals for printing:
         Private m_Print_iPageFrom As Int32 = 0
@@ -956,9 +962,14 @@ Namespace UI_Clause
         Protected m_idLowestObjDefIdUsedSoFar As Int64 = -10000
         Private m_Garbage_MarkIncrement As Int32
         Friend m_etContext As CElementType
-        Private m_CmdManager_Reposatory As CCmdManager_Repository
-        Public Event Event_UnableToContinue As EventType_NoArgs
-        Public Event Event_CalculationInvalidated As EventType_CalculationInvalidated
+        Protected m_CmdManager_Reposatory As CCmdManager_Repository
+        Public Event Event_UnableToContinue As EventType_NoArgs Implements ISheetControl.Event_UnableToContinue
+        Public Event Event_CalculationInvalidated As EventType_CalculationInvalidated Implements ISheetControl.Event_CalculationInvalidated
+        Public Event Event_SelectionChanged As EventType_NoArgs Implements IBrowsableSheetControl.Event_SelectionChanged
+        Public Event Event_SavableViewChange As EventType_NoArgs Implements IBrowsableSheetControl.Event_SavableViewChange
+        Protected Sub RaiseSavableViewChange()
+            RaiseEvent Event_SavableViewChange(Me, New EventArgs())
+        End Sub
         Private m_bAnyFurniatureSelected As Boolean = False
 
         Public Class CRenderPage

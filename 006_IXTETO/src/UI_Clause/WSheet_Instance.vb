@@ -20,7 +20,6 @@ Friend Class WSheet_Instance
     Inherits WSheet
 
     Private WithEvents c_Page As WPage_Paras_Element
-    Public Event Event_SavableViewChange As general.EventType_NoArgs
     Public Event Event_ClauseSelectionChaged As general.EventType_NoArgs
 
 
@@ -57,7 +56,7 @@ Friend Class WSheet_Instance
         End Get
     End Property
     Public Sub OnSavableViewChange()
-        RaiseEvent Event_SavableViewChange(Me, New EventArgs())
+        RaiseSavableViewChange()
 
     End Sub
     Public Sub Event_AddParagraphRequested()

@@ -74,6 +74,11 @@ Namespace UI_Commands
 
     Friend Interface ICmdHandler
         Sub DoCommand_Val(ByVal sID As String, ByVal CmdId As Integer, ByVal context As Object)
+        ReadOnly Property p_sWinName() As String
+    End Interface
+
+    Friend Interface IHas_CmdMngr_ToolBar
+        Event Event_ToolBarChanging As EventType_ToolBarAction
     End Interface
 
 #End Region

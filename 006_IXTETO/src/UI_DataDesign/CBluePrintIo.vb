@@ -320,7 +320,7 @@ Partial Friend Class CBluePrint
             If sError = "" Then sError = dd.MergeComponents(m_zElementTypeImgs, m_zEnumTypeImgs)
             If sError = "" Then
                 '--- apply components (sep out the jsut apply component above) - the actual appling of the changes
-                If dd.ApplyChanges_Att_Vali(store, store.p_dd, ELockDuringChange.Lock, ErrorDisplayedToUser) <> EOpenResult.OK Then
+                If dd.ApplyChanges_Att_Vali(store, store.p_dd, Element.EVolume.Load, ErrorDisplayedToUser) <> EOpenResult.OK Then
                     '--- change compination object has already done its error reporting.
                     sError = "Error During Merge" 'select what kind of error is to be report to caller
                 End If

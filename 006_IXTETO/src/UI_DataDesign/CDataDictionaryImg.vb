@@ -654,7 +654,7 @@ Namespace UI_DataDesign
 			For Each eti As CElementTypeImg In m_zElementTypeImgs
 				For Each fdi As CFieldDefImg In eti.m_zFieldDefImgs
 					fdi.m_FieldDesc.ClearManagementDependencies()
-					fdi.p_FieldDefFlags = fdi.p_FieldDefFlags And Not FFieldDefFlags.Managed
+					fdi.p_FieldDefFlags = fdi.p_FieldDefFlags And Not FFieldDefFlags.ManagedAxialRef
 				Next
 			Next
 
@@ -1070,7 +1070,7 @@ Namespace UI_DataDesign
 		Friend Function ApplyChanges_Att_Vali _
 		(ByVal Permissions As Element.IPermissions, _
 		 ByVal dd As CDataDictionary, _
-		 ByVal Volume As EVolume, _
+		 Optional ByVal Volume As EVolume = EVolume.Load, _
 		 Optional ByRef ErrorDisplayedToUser As EErrorDisplayedToUser = EErrorDisplayedToUser.No _
 		 ) As EOpenResult
 

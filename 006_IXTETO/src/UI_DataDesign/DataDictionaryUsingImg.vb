@@ -64,7 +64,7 @@ Friend Class CEnumTypeId_Img
     Friend Sub TestValidate(ByVal ent As CEnumType)
         gAssert(m_zValsByVal.Count = ent.p_zVals.Count)
         For Each enti As CEnumVal In m_zValsByVal
-            Dim enti2 As CEnumVal = ent.Item(enti.m_iVAl)
+            Dim enti2 As CEnumVal = ent(enti.m_iVAl)
             gAssert(enti.m_sName = enti2.m_sName)
         Next
     End Sub
@@ -90,7 +90,7 @@ Friend Class CEnumTypeId_Img
     ''' </summary>
     Public Sub EnsureEnumTypeValuesAreUptoDate(ByVal dd As CDataDictionary, ByVal ent As CEnumType)
         For Each enti As CEnumVal In p_zVals
-            Dim entiVal As CEnumVal = ent.Item(enti.m_sName)
+            Dim entiVal As CEnumVal = ent(enti.m_sName)
             If entiVal Is Nothing Then
                 ent.AddCopyVal(enti)
             Else
@@ -103,7 +103,7 @@ Friend Class CEnumTypeId_Img
         ' enumerates it.
         Dim zRemove As New Collection
         For Each enti As CEnumVal In ent.p_zVals
-            Dim entiVal As CEnumVal = Me.Item(enti.m_sName)
+            Dim entiVal As CEnumVal = Me(enti.m_sName)
             If entiVal Is Nothing Then
                 zRemove.Add(enti)
             End If
@@ -356,7 +356,7 @@ Friend Class CFieldDescImg
             Case EDataType.Enumeration
                 Dim uid As Long = m_uidEnum
                 If uid = 0 Then
-                    Dim ent As CEnumType = dd.Item(m_entiRef.m_sName)
+                    Dim ent As CEnumType = dd(m_entiRef.m_sName)
                     gAssert(ent IsNot Nothing)
                     If ent IsNot Nothing Then uid = ent.m_uid
                 End If
@@ -405,7 +405,7 @@ Friend Class CFieldDescImg
                 End If
             Case EDataType.Enumeration
                 If fdesc.m_uidEnum <> 0 Then
-                    m_entiRef = ddi.Item(fdesc.m_uidEnum)
+                    m_entiRef = ddi(fdesc.m_uidEnum)
                 End If
         End Select
     End Sub
@@ -563,7 +563,7 @@ Friend Class CCalculationPropdertDef_img
             Return m_idPropDef
         End Get
     End Property
-    Public Property p_sMarker() As String Implements IPropDef.p_sMarker
+    Public Property p_sMarker() As String Implements IPropDef.p_sMarker, IFieldImg.p_sMarker
         Get
             Return m_sMarker
         End Get
@@ -635,10 +635,13 @@ Friend Class CCalculationPropdertDef_img
             Return m_sName
         End Get
     End Property
-    Public ReadOnly Property p_sTypedFormat() As String
+    Public Property p_sTypedFormat() As String Implements IPropDef.p_sTypedFormat
         Get
             Return ""
         End Get
+        Set(ByVal value As String)
+            MyBase.p_sTypedFormat = value
+        End Set
     End Property
     ''' <summary>
     ''' Drops the cached term so the next p_term read clones the newly set m_term instead of
@@ -653,7 +656,7 @@ Friend Class CCalculationPropdertDef_img
     ''' applied to the result of Clone rather than to m_term itself. Requires m_etiParent and its
     ''' m_ddiParent to be set.
     ''' </summary>
-    Public ReadOnly Property p_term() As CTerm
+    Public ReadOnly Property p_term() As CTerm Implements IPropDef.p_term
         Get
             If m_termIngCache Is Nothing Then
                 m_termIngCache = m_term.Clone

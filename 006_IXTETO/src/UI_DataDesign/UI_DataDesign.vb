@@ -59,6 +59,19 @@ Namespace UI_DataDesign
     End Enum
 
 
+    Friend Enum EFieldDataType
+        Float
+        [Integer]
+        AnsiString
+        CalendarDate
+        Flag
+        Enumeration
+        Sublist
+        Contained
+        Reference
+        Duration
+    End Enum
+
     ''' <summary>
     ''' The values are explicit, so reordering keeps them. No member here is assigned 7, and a new
     ''' member needs a number not already taken, or two names share a value.
@@ -81,6 +94,7 @@ Namespace UI_DataDesign
 
     Friend Interface IFieldImg
         ReadOnly Property p_fid() As Integer
+        ReadOnly Property p_sMarker() As String
         Function IsFunctionallyIdenticalTo(ByVal fi As IFieldImg) As Boolean 'Called by sheet managers.
     End Interface
 

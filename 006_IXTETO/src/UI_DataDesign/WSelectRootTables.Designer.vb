@@ -17,6 +17,7 @@ Partial Friend Class WSelectRootTables
             MyBase.Dispose(disposing)
         End Try
     End Sub
+    Private components As System.ComponentModel.IContainer
 
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  

@@ -68,7 +68,7 @@ Namespace UI_DataDesign
             eti_D.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("ListOf_A", EDataType.CompRefCol, eti_A), 0))
 
             ' The changes are applied as test volume, and errors are not shown to the user.
-            ddImg.ApplyChanges_Att_Vali(store, dd, EVolume.Test, EErrorDisplayedToUser.No)
+            ddImg.ApplyChanges_Att_Vali(store, dd, EVolume.Quiet, EErrorDisplayedToUser.No)
         End Sub
     End Module
 End Namespace

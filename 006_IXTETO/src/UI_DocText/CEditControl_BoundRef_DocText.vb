@@ -27,6 +27,8 @@ Namespace UI_DocText
         ''' two must stay paired.
         ''' </summary>
         Dim m_islParaCmdsEnabling As Integer = 0
+        Dim m_CmdManager_paras As CCmdManager
+        Dim m_sProtectedText As Byte()
 
         Friend Overrides Property p_DisplayStyle() As IXTETO.UI_General.EDisplayStyle
             Get
@@ -198,7 +200,7 @@ Namespace UI_DocText
         ''' While the user is editing, the store is not reloaded unless forced, so typing is not
         ''' overwritten. Text is set only when the load returns OK and bLoaded is still True.
         ''' </summary>
-        Private Function Update_try(ByVal bAllowNextUpdateEvenIfFocussed As Boolean) As ETryOpenResult
+        Private Overloads Function Update_try(ByVal bAllowNextUpdateEvenIfFocussed As Boolean) As ETryOpenResult
 
             Dim ue As ETryOpenResult = ETryOpenResult.OK
             If Not Me.c_TextBox.p_bIsUserEditing Or bAllowNextUpdateEvenIfFocussed Then
@@ -370,7 +372,7 @@ Namespace UI_DocText
                                 Else
                                     ' The existing blobs are removed first, so the new buffer
                                     ' replaces the old content rather than appending to it.
-                                    bGood = eiid.p_e.get_p_field("Text").DeleteAllChildren_AR_Att = EOpenResult.OK
+                                    bGood = eiid.p_e.p_field("Text").DeleteAllChildren_AR_Att = EOpenResult.OK
                                 End If
 
 
@@ -381,7 +383,7 @@ Namespace UI_DocText
                                         i = eiid.p_e.Delete_AW
                                         bGood = i = EOpenResult.OK
                                     Else
-                                        i = m_store.PutBufferToListOfBlobsUsingATransaction_AR_Att(bVal, eiid.p_e.get_p_field("Text"))
+                                        i = m_store.PutBufferToListOfBlobsUsingATransaction_AR_Att(bVal, eiid.p_e.p_field("Text"))
                                         bGood = i = EOpenResult.OK
                                     End If
                                 End If
@@ -460,7 +462,7 @@ Finished:
             Me.SetPreferredHeight(Me.c_TextBox.p_iPreferredHeight + (Me.Height - Me.DisplayRectangle.Height))
             Me.OnPreferedHeightChanged(e)
         End Sub
-        Private Sub c_TextBox_EditFinished(ByVal sender As Object, ByVal ef As IXTETO.UI_General.CEventArgs_EditFinished) Handles c_TextBox.Event_EditFinished
+        Private Sub c_TextBox_EditFinished(ByVal sender As Object, ByVal ef As IXTETO.UI_General.CEventArgs_EditFinished) Handles c_TextBox.EditFinished
             Me.OnEditFinished(ef)
         End Sub
 

@@ -59,13 +59,13 @@ Namespace UI_DocText
         ''' </summary>
         Public Shared Sub DocText_MarkNonGarbage(ByVal eiidDocText As Element.CEIID, ByVal idGarbageCollectionCycle As calc.CUpdateArgs)
             If Element.bIsOccupied(eiidDocText) Then
-                gAssert(eiidDocText.p_et.m_uid = 2200438839020, "")
+                general.gAssert(eiidDocText.p_et.m_uid = 2200438839020, "")
                 eiidDocText.MarkAsNonGarbage(idGarbageCollectionCycle)
                 Dim fText As Element.CField = eiidDocText.p_e.p_field("Text")
-                gAssert(fText IsNot Nothing, "")
+                general.gAssert(fText IsNot Nothing, "")
                 ' Guards the call below when the assertion above does not stop execution.
                 If fText IsNot Nothing Then
-                    gAssert(fText.p_st = Element.EStorageType.EiidCompRef, "")
+                    general.gAssert(fText.p_st = Element.EStorageType.EiidCompRef, "")
                     If fText.p_bIsOpenOrOpening Then
                         fText.MarkChildrenAsNonGarbage(idGarbageCollectionCycle, Element.EAllDescendants.No)
                     End If

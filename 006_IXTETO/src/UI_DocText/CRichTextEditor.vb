@@ -80,6 +80,7 @@ Friend Class CRichTextEditor
 
     Protected m_iPreferredHeight As Integer = 120
     Protected m_iOldBinaryTrueLen As Integer = 0
+    Protected m_OldBinary As Byte()
 
 #End Region 'Housekeeping
 
@@ -418,7 +419,7 @@ Friend Class CRichTextEditor
         Me.ClearWinName_Te()
     End Sub
 
-    Public ReadOnly Property p_sWinName() As String
+    Public ReadOnly Property p_sWinName() As String Implements ICmdHandler.p_sWinName
         Get
             Return MyBase.p_sWinName
         End Get
@@ -533,16 +534,16 @@ Friend Class CRichTextEditor
                         ' The new bold state is read from the manager's toggle at the same index
                         ' as the command. DoReviewCmdEnabling keeps p_bValue(8) to p_bValue(10) in
                         ' step with the selection.
-                        ColProperties.Add(New CPropertyValue("Bold", CType(Me.m_cmRTF1.p_bValue(8), Object)))
+                        ColProperties.Add(New CPropertyValue("Bold", CType(Me.m_cmRTF1.p_CmdToggledState(8), Object)))
                         c_te.AlterSelectionPropertiesWithRecord(ColProperties)
 
                     Case 7
                         c_te.Cmd_SetSelectionFontFromUserWithRecord()
                     Case 9
-                        ColProperties.Add(New CPropertyValue("Italics", CType(Me.m_cmRTF1.p_bValue(9), Object)))
+                        ColProperties.Add(New CPropertyValue("Italics", CType(Me.m_cmRTF1.p_CmdToggledState(9), Object)))
                         c_te.AlterSelectionPropertiesWithRecord(ColProperties)
                     Case 10
-                        ColProperties.Add(New CPropertyValue("Underlined", CType(Me.m_cmRTF1.p_bValue(10), Object)))
+                        ColProperties.Add(New CPropertyValue("Underlined", CType(Me.m_cmRTF1.p_CmdToggledState(10), Object)))
                         c_te.AlterSelectionPropertiesWithRecord(ColProperties)
 
                     Case 0
@@ -629,9 +630,9 @@ Friend Class CRichTextEditor
                 Me.m_cmRTF1.SetCmdEnableState(1, (rf.Contains("Allign")) And Not (Me.m_bWLabelMode))
                 Me.m_cmRTF1.SetCmdEnableState(4, (rf.Contains("Allign")) And Not (Me.m_bWLabelMode))
 
-                Me.m_cmRTF1.p_bValue(0) = rf.IsValue("Allign", EParaAligh.Right)
-                Me.m_cmRTF1.p_bValue(1) = rf.IsValue("Allign", EParaAligh.Mid)
-                Me.m_cmRTF1.p_bValue(4) = rf.IsValue("Allign", EParaAligh.Left)
+                Me.m_cmRTF1.p_CmdToggledState(0) = rf.IsValue("Allign", EParaAligh.Right)
+                Me.m_cmRTF1.p_CmdToggledState(1) = rf.IsValue("Allign", EParaAligh.Mid)
+                Me.m_cmRTF1.p_CmdToggledState(4) = rf.IsValue("Allign", EParaAligh.Left)
 
                 Me.m_cmRTF1.SetCmdEnableState(2, (rf.Contains("Indent")) And Not (Me.m_bWLabelMode))
                 Me.m_cmRTF1.SetCmdEnableState(3, (rf.Contains("Indent")) And Not (Me.m_bWLabelMode))
@@ -643,9 +644,9 @@ Friend Class CRichTextEditor
                 Me.m_cmRTF1.SetCmdEnableState(9, (rf.Contains("Italics")) And Not (Me.m_bWLabelMode))
                 Me.m_cmRTF1.SetCmdEnableState(10, (rf.Contains("Underlined")) And Not (Me.m_bWLabelMode))
 
-                Me.m_cmRTF1.p_bValue(8) = rf.IsValue("Bold", True)
-                Me.m_cmRTF1.p_bValue(9) = rf.IsValue("Italics", True)
-                Me.m_cmRTF1.p_bValue(10) = rf.IsValue("Underlined", True)
+                Me.m_cmRTF1.p_CmdToggledState(8) = rf.IsValue("Bold", True)
+                Me.m_cmRTF1.p_CmdToggledState(9) = rf.IsValue("Italics", True)
+                Me.m_cmRTF1.p_CmdToggledState(10) = rf.IsValue("Underlined", True)
 
                 Me.m_cmRTF1.SetCmdEnableState(5, (rf.Contains("Hang")) And Not (Me.m_bWLabelMode))
                 Me.m_cmRTF1.SetCmdEnableState(6, (rf.Contains("Hang")) And Not (Me.m_bWLabelMode))

@@ -3,6 +3,7 @@ Imports RTF
 Imports Ai = IXTETO.UI_Commands.ActionItem
 Namespace UI_DocText
     Friend Module modDocText
+        Friend Const k_sUpdateTag_DocTextDelayedUpdate_Entry As String = "DocTextDelayedUpdate_Entry"
         ''' <summary>
         ''' Must match CBespokeTypeManager_DocText.p_uid and the uid asserted in
         ''' DocText_MarkNonGarbage.
@@ -25,38 +26,38 @@ Namespace UI_DocText
 
             Dim cmRTF1 As UI_Commands.CCmdManager = New UI_Commands.CCmdManager(UI_General.modUI_General.g_imglistRTF, "RTF1", k_sField_DocText_Text, GetType(UI_General.ECmdsRTF1))
             With cmRTF1
-                .aAddCommand("Left Justify Paragraph", UI_General.ECmdsRTF1.LeftJustifyPara, UI_General.modUI_General.g_imgPARA_LEFT_JUSTIFY, UI_Commands.ECmdType.Toggle, 0, "Paragraph")
-                .aAddCommand("Centre Justify Paragraph", UI_General.ECmdsRTF1.CentreJustifyPara, UI_General.modUI_General.g_imgPARA_CENTER, UI_Commands.ECmdType.Toggle, 0, "Paragraph")
-                .aAddCommand("Right Justify Paragraph", UI_General.ECmdsRTF1.RightJustifyPara, UI_General.modUI_General.g_imgPARA_RIGHT_JUSTIFY, UI_Commands.ECmdType.Toggle, 0, "Paragraph")
+                .aAddCommand("Left Justify Paragraph", UI_General.ECmdsRTF1.PARA_LEFT_JUSTIFY, UI_General.modUI_General.g_imgPARA_LEFT_JUSTIFY, UI_Commands.ECmdType.Toggle, 0, "Paragraph")
+                .aAddCommand("Centre Justify Paragraph", UI_General.ECmdsRTF1.PARA_CENTER, UI_General.modUI_General.g_imgPARA_CENTER, UI_Commands.ECmdType.Toggle, 0, "Paragraph")
+                .aAddCommand("Right Justify Paragraph", UI_General.ECmdsRTF1.PARA_RIGHT_JUSTIFY, UI_General.modUI_General.g_imgPARA_RIGHT_JUSTIFY, UI_Commands.ECmdType.Toggle, 0, "Paragraph")
 
                 .AddSeparator("Paragraph")
                 .AddSeparator("Paragraph")
 
-                .aAddCommand("Increase Paragraph Indent", UI_General.ECmdsRTF1.Indent, UI_General.modUI_General.g_imgPARA_LEFT_INDENT, UI_Commands.ECmdType.Click, 0, "Paragraph")
-                .aAddCommand("Decrease Paragraph Indent", UI_General.ECmdsRTF1.UnIndent, UI_General.modUI_General.g_imgPARA_LEFT_INDENT_DEC, UI_Commands.ECmdType.Click, 0, "Paragraph")
-                .aAddCommand("Increase Paragraph Hang", UI_General.ECmdsRTF1.IncreaseHang, UI_General.modUI_General.g_imgPARA_LEFT_HANG, UI_Commands.ECmdType.Click, 0, "Paragraph")
-                .aAddCommand("Decrease Paragraph Hang", UI_General.ECmdsRTF1.DecreaseHang, UI_General.modUI_General.g_imgPARA_LEFT_HANG_DEC, UI_Commands.ECmdType.Click, 0, "Paragraph")
-                .aAddCommand("Font", UI_General.ECmdsRTF1.FontDialog, UI_General.modUI_General.g_imgCHAR_FONTS, UI_Commands.ECmdType.Click, 0, "Font")
-                .aAddCommand("Bold", UI_General.ECmdsRTF1.Bold, UI_General.modUI_General.g_imgCHAR_BOLD_ON, UI_Commands.ECmdType.Toggle, 0, "Font")
-                .aAddCommand("Italic", UI_General.ECmdsRTF1.Italic, UI_General.modUI_General.g_imgCHAR_ITALIC_ON, UI_Commands.ECmdType.Toggle, 0, "Font")
-                .aAddCommand("Underline", UI_General.ECmdsRTF1.Underline, UI_General.modUI_General.g_imgCHAR_ULINE_ON, UI_Commands.ECmdType.Toggle, 0, "Font")
+                .aAddCommand("Increase Paragraph Indent", UI_General.ECmdsRTF1.PARA_LEFT_INDENT, UI_General.modUI_General.g_imgPARA_LEFT_INDENT, UI_Commands.ECmdType.Click, 0, "Paragraph")
+                .aAddCommand("Decrease Paragraph Indent", UI_General.ECmdsRTF1.PARA_LEFT_INDENT_DEC, UI_General.modUI_General.g_imgPARA_LEFT_INDENT_DEC, UI_Commands.ECmdType.Click, 0, "Paragraph")
+                .aAddCommand("Increase Paragraph Hang", UI_General.ECmdsRTF1.ID_HANGING_INDENT, UI_General.modUI_General.g_imgPARA_LEFT_HANG, UI_Commands.ECmdType.Click, 0, "Paragraph")
+                .aAddCommand("Decrease Paragraph Hang", UI_General.ECmdsRTF1.ID_HANGING_INDENT_DEC, UI_General.modUI_General.g_imgPARA_LEFT_HANG_DEC, UI_Commands.ECmdType.Click, 0, "Paragraph")
+                .aAddCommand("Font", UI_General.ECmdsRTF1.CHAR_FONTS, UI_General.modUI_General.g_imgCHAR_FONTS, UI_Commands.ECmdType.Click, 0, "Font")
+                .aAddCommand("Bold", UI_General.ECmdsRTF1.CHAR_BOLD_ON, UI_General.modUI_General.g_imgCHAR_BOLD_ON, UI_Commands.ECmdType.Toggle, 0, "Font")
+                .aAddCommand("Italic", UI_General.ECmdsRTF1.CHAR_ITALIC_ON, UI_General.modUI_General.g_imgCHAR_ITALIC_ON, UI_Commands.ECmdType.Toggle, 0, "Font")
+                .aAddCommand("Underline", UI_General.ECmdsRTF1.CHAR_ULINE_ON, UI_General.modUI_General.g_imgCHAR_ULINE_ON, UI_Commands.ECmdType.Toggle, 0, "Font")
 
-                .aAddCommand("Properties", UI_General.ECmdsRTF1.ContextProperties, -1, UI_Commands.ECmdType.Click, 0, "")
+                .aAddCommand("Properties", UI_General.ECmdsRTF1.ContentPropertiesDlg, -1, UI_Commands.ECmdType.Click, 0, "")
                 cmr.RegisterCmdManager(cmRTF1, "focus")
             End With
 
             Dim cmRTF2 As UI_Commands.CCmdManager = New UI_Commands.CCmdManager(UI_General.modUI_General.g_imglistRTF, "RTF2", "Inserts", GetType(UI_General.ECmdsRTF2))
             With cmRTF2
-                .aAddCommand("Insert Picture", UI_General.ECmdsRTF2.Insert_Image, UI_General.modUI_General.g_imgEMBED_PICT, UI_Commands.ECmdType.Click, 0, "")
+                .aAddCommand("Insert Picture", UI_General.ECmdsRTF2.EMBED_PICT, UI_General.modUI_General.g_imgEMBED_PICT, UI_Commands.ECmdType.Click, 0, "")
                 .AddSeparator("")
                 .AddSeparator("Cells")
-                .aAddCommand("Insert Hyperlink", UI_General.ECmdsRTF2.ToggleTargetsOn, UI_General.modUI_General.g_imgINSERT_HLINK, UI_Commands.ECmdType.Click, 0, "")
+                .aAddCommand("Insert Hyperlink", UI_General.ECmdsRTF2.INSERT_HLINK, UI_General.modUI_General.g_imgINSERT_HLINK, UI_Commands.ECmdType.Click, 0, "")
                 cmr.RegisterCmdManager(cmRTF2, "focus1")
             End With
 
             Dim cmRTF3 As UI_Commands.CCmdManager = New UI_Commands.CCmdManager(Nothing, "RTF3", "Miscellanious Text", GetType(UI_General.ECmdsRTF3))
             With cmRTF3
-                .aAddCommand("Clear", UI_General.ECmdsRTF3.ClearAllFormatting, -1, UI_Commands.ECmdType.Click, 0, "")
+                .aAddCommand("Clear", UI_General.ECmdsRTF3.Clear, -1, UI_Commands.ECmdType.Click, 0, "")
                 .AddHelpMenuItem(store, UI_Help.modHelp.k_linkDescHelpLink_DocText_Intro, 0, "", UI_Commands.EEnableType.GlobalHelp)
                 .AddSeparator("")
                 cmr.RegisterCmdManager(cmRTF3, "")
@@ -114,7 +115,7 @@ Namespace UI_DocText
             If Not Element.bIsNothingOrEmpty(eiidDocText) Then
                 eRet = store.GetBufferFromStreamField_Try(eiidDocText, k_sField_DocText_Text, bufferRet)
             Else
-                gStop()
+                general.gStop()
                 eRet = general.ETryOpenResult.GeneralFailure
             End If
             Return eRet

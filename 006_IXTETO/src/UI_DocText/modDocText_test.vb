@@ -48,23 +48,23 @@ Namespace UI_DocText
                 etiA.AddKeyFieldDefImg("")
                 ' A covers a solo TextPage reference, a self-referencing collection and a
                 ' collection of TextPage.
-                etiA.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("doctextTest", calc.EDataType.CompRefSolo, etiDocText)))
-                etiA.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("ListOf_A", calc.EDataType.CompRefCol, etiA)))
-                etiA.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("ListOf_DocText", calc.EDataType.CompRefCol, etiDocText)))
+                etiA.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("doctextTest", calc.EDataType.CompRefSolo, etiDocText), 0))
+                etiA.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("ListOf_A", calc.EDataType.CompRefCol, etiA), 0))
+                etiA.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("ListOf_DocText", calc.EDataType.CompRefCol, etiDocText), 0))
 
                 etiB.AddKeyFieldDefImg("")
                 ' B holds a solo D and a solo B, and D aggregates back to B, so the types form a
                 ' cycle.
-                etiB.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("SoloOf_D", calc.EDataType.CompRefSolo, etiD)))
-                etiB.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("SoloOf_B", calc.EDataType.CompRefSolo, etiB)))
+                etiB.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("SoloOf_D", calc.EDataType.CompRefSolo, etiD), 0))
+                etiB.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("SoloOf_B", calc.EDataType.CompRefSolo, etiB), 0))
 
                 etiC.AddKeyFieldDefImg("")
-                etiC.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("ListOf_A", calc.EDataType.CompRefCol, etiA)))
-                etiC.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("ListOf_DocText", calc.EDataType.CompRefCol, etiDocText)))
-                etiC.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("ListOf_File", calc.EDataType.CompRefCol, etiFile)))
+                etiC.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("ListOf_A", calc.EDataType.CompRefCol, etiA), 0))
+                etiC.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("ListOf_DocText", calc.EDataType.CompRefCol, etiDocText), 0))
+                etiC.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("ListOf_File", calc.EDataType.CompRefCol, etiFile), 0))
 
                 ' D is the only type given no key field.
-                etiD.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("agrTest_B", calc.EDataType.AggReference, etiB)))
+                etiD.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("agrTest_B", calc.EDataType.AggReference, etiB), 0))
 
                 ' Nothing above takes effect until this call. Errors are not shown to the user.
                 ddi.ApplyChanges_Att_Vali(store, DD, 1, general.EErrorDisplayedToUser.No)

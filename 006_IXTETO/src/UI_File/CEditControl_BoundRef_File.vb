@@ -31,6 +31,9 @@ Friend Class CEditControl_BoundRef_File
 
     Private m_bBrowseInProgress As Boolean = False
 
+    Private m_fileInfo As CFileInfo
+    Private m_CmdManager As UI_Commands.CCmdManager
+
     Protected Overrides Sub OnFontChanged(ByVal e As System.EventArgs)
         MyBase.OnFontChanged(e)
         c_btnCmdMenu.Font = Font
@@ -663,7 +666,7 @@ Friend Class CEditControl_BoundRef_File
 
                                                             If sMsg = "" Then
 
-                                                                eFile.set_p_fval_str("Path", sFile)
+                                                                eFile.p_fval_str("Path") = sFile
 
 
                                                                 ' A newly loaded file is never left checked out,
@@ -746,7 +749,7 @@ Friend Class CEditControl_BoundRef_File
 
     Private Sub WriteNullCheckout(ByVal eFile As CElement)
         eFile.p_field("CheckedOutTo").ClearAgrRef()
-        eFile.set_p_fval_str("CheckOutPath", "")
+        eFile.p_fval_str("CheckOutPath") = ""
     End Sub
 
     ''' <summary>
@@ -839,7 +842,7 @@ Friend Class CEditControl_BoundRef_File
                                 End If
 
                                 If sMsg = "" Then
-                                    p_eiidTargetFile.p_e.set_p_fval_str("CheckOutPath", sCheckOutPath)
+                                    p_eiidTargetFile.p_e.p_fval_str("CheckOutPath") = sCheckOutPath
 
                                     p_eiidTargetFile.p_e.p_field("CheckedOutTo").p_eiidRef = m_store.p_eiidLocalUser
 
@@ -1189,7 +1192,7 @@ Friend Class CEditControl_BoundRef_File
                                     ' was.
                                     If FileDataField.DeleteAllChildren_AR_Att() = EOpenResult.OK Then
 
-                                        p_eiidTargetFile.p_e.set_p_fval_str("Path", "")
+                                        p_eiidTargetFile.p_e.p_fval_str("Path") = ""
 
                                         Me.WriteNullCheckout(p_eiidTargetFile.p_e)
                                         Me.m_store.Transaction_ClearUndoRedoList()
@@ -1652,7 +1655,7 @@ Friend Class CEditControl_BoundRef_File
     End Enum
 
 
-    Public Shadows ReadOnly Property p_sWinName() As String
+    Public Shadows ReadOnly Property p_sWinName() As String Implements ICmdHandler.p_sWinName
         Get
             Return MyBase.p_sWinName
         End Get

@@ -13,9 +13,9 @@ Friend Class SFile
         ' The index values must match the order of the Images.Add calls. Adding or reordering
         ' icons here shifts every index that uses them.
         g_iImgIndex_FileGeneric = 0
-        g_ilFile.Images.Add(Image.FromFile(g_sIconPath() & "\FileGeneric.ico"))
+        g_ilFile.Images.Add(Image.FromFile(g_sIconPath() & "/FileGeneric.ico"))
         g_iImgIndex_FileGeneric_NoneLoaded = 1
-        g_ilFile.Images.Add(Image.FromFile(g_sIconPath() & "\FileNone.ico"))
+        g_ilFile.Images.Add(Image.FromFile(g_sIconPath() & "/FileNone.ico"))
     End Sub
 End Class
 
@@ -53,7 +53,7 @@ Module modFileTest
         etiAAA_type.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("Files", calc.EDataType.CompRefCol, etiFile_type), 0))
         ' Errors are not shown to the user, so a failed schema change here is not reported on
         ' screen.
-        ddiType.ApplyChanges_Att_Vali(store, ddType, Element.EVolume.eVolUserTypes, general.EErrorDisplayedToUser.No)
+        ddiType.ApplyChanges_Att_Vali(store, ddType, Element.EVolume.Quiet, general.EErrorDisplayedToUser.No)
     End Sub 'MakeTestDataTypes_File
 
     ''' <summary>
@@ -227,5 +227,16 @@ Module modFile
         End If
         Return Nothing
     End Function 'GetFileInfo
+    ''' <summary>
+    ''' Writes the buffer out as the file, replacing any file of that name. sErrors gets the reason
+    ''' when the file cannot be written.
+    ''' </summary>
+    Friend Sub CreateFileFromBuffer(ByVal buffer() As Byte, ByVal sFilePath As String, ByRef sErrors As String)
+        Try
+            System.IO.File.WriteAllBytes(sFilePath, buffer)
+        Catch ex As Exception
+            sErrors = SafeExMsg(ex, "Unable to create " & sFilePath)
+        End Try
+    End Sub
 End Module 'Module modFile
 End Namespace

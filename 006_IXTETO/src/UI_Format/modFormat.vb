@@ -377,20 +377,6 @@ Namespace UI_Format
 
         End Function
 
-        Friend Enum EFormatType
-            None
-            Bool
-            DateTime
-            Duration
-            Number
-            [Obj]
-            ObjList
-            NumList
-            [String]
-            Reference
-            Enumeration
-        End Enum
-
         ''' <summary>
         ''' The first character is the type code and the rest is the format. sStripped is assigned
         ''' only when something follows the code, so callers must initialise it. An empty string or

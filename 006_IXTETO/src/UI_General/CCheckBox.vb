@@ -256,6 +256,13 @@ Friend Class CCheckBox
     ''' Only this path records a macro click; clicks on the inner button go through
     ''' c_btnCheck_Evant_Clicked, which does not record one.
     ''' </summary>
+    ''' <summary>
+    ''' Raises Click for the listeners.
+    ''' </summary>
+    Private Sub ThrowClickEvent(ByVal e As EventArgs)
+        MyBase.OnClick(e)
+    End Sub
+
     Protected Overrides Sub OnClick(ByVal e As EventArgs)
         RecordMacroClick()
         SwitchCheck()

@@ -162,6 +162,7 @@ Namespace UI_General
         Friend Enum EComboCheckStatePart
             TextAndMainList
             TextAndAllLists
+            TextOnly
         End Enum
 
         ''' <summary>
@@ -319,8 +320,8 @@ Namespace UI_General
             ' m_btn is Nothing until here, which is why the BackColor setter and Reformat check
             ' it.
             m_btn = New CBtn10
-            m_btn.p_BitmapList = modGeneral.g_bmlImageList
-            m_btn.p_ImageIndex = modGeneral.g_iImgIndex_DropDown
+            m_btn.p_BitmapList = modUI_General.g_bmlDropDownBtn
+            m_btn.p_ImageIndex = modUI_General.g_iImgIndex_DropDownBtn_DropDown
             m_btn.p_style = FlatStyle.Popup
             m_btn.BackColor = Color.Empty
             Controls.Add(m_btn)

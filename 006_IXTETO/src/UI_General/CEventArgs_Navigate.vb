@@ -132,6 +132,12 @@ Namespace UI_General
       Public Sub New(ByVal NavType As Navigation)
          m_Navigation = NavType
       End Sub
+      Public Sub New(ByVal NavType As ENavType, ByVal NavSource As ENavSource)
+         Me.New(New Navigation(NavType, EQualifiers.None), NavSource)
+      End Sub
+      Public Sub New(ByVal NavType As ENavType)
+         Me.New(NavType, ENavSource.NonSpecific)
+      End Sub
       Public ReadOnly Property p_bShit() As Boolean
          Get
             Return m_Navigation.p_bShift

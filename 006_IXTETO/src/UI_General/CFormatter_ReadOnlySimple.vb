@@ -34,18 +34,18 @@ Namespace UI_General
             ' Type.Name is matched against the constants, so only the simple name counts, not the
             ' namespace.
             With value.GetType.Name
-               If .CompareTo(calc.modCalc.k_sType_Double) = 0 OrElse .CompareTo(calc.modCalc.k_sType_Int32) = 0 Then
+               If .CompareTo(general.modGeneral.k_sType_Double) = 0 OrElse .CompareTo(general.modGeneral.k_sType_Int32) = 0 Then
                   sReturn = value.ToString
-               ElseIf .CompareTo(calc.modCalc.k_sType_Boolean) = 0 Then
+               ElseIf .CompareTo(general.modGeneral.k_sType_Boolean) = 0 Then
                   ' Booleans show as upper-case TRUE/FALSE whatever the culture.
                   If value Then
                      sReturn = "TRUE"
                   Else
                      sReturn = "FALSE"
                   End If
-               ElseIf .CompareTo(calc.modCalc.k_sType_Date) = 0 Then
+               ElseIf .CompareTo(general.modGeneral.k_sType_Date) = 0 Then
                   sReturn = value.ToString
-               ElseIf .CompareTo(calc.modCalc.k_sType_Enum) = 0 Then
+               ElseIf .CompareTo(general.modGeneral.k_sType_Enum) = 0 Then
                   Dim coa As CEnum
                   Dim enm As Element.CEnumType
 
@@ -58,7 +58,7 @@ Namespace UI_General
                   Else
                      sReturn = coa.m_nValue.ToString
                   End If
-               ElseIf .CompareTo(calc.modCalc.k_sType_String) = 0 Then
+               ElseIf .CompareTo(general.modGeneral.k_sType_String) = 0 Then
                   sReturn = value.ToString
 
                Else

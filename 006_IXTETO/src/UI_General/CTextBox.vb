@@ -608,7 +608,7 @@ Friend Class CTextBox
 
 #End Region
 
-    Public ReadOnly Property p_sWinName() As String
+    Public ReadOnly Property p_sWinName() As String Implements UI_Commands.ICmdHandler.p_sWinName
         Get
             Return MyBase.p_sWinName
         End Get

@@ -304,6 +304,11 @@ Namespace UI_General
         AllwaysValidate = 1
         AcceptAllErrors = 2 'Just passes back the database value and so does not "error".
         DoNotCommit = 4 'Performs normal validation, but stops short of committing.
+        Silent = 8
+        AbortMode = 16
+        Flags_DoNotQuery = 32
+        Flags_LeaveOnError = 64
+        Programatic = 128
     End Enum
 
     ''' <summary>
@@ -363,11 +368,43 @@ Namespace UI_General
         Sub ProtectCurrentValue()
         Sub ReinstateProtectedValue()
         Sub SetFlags(ByVal MyControlFlags As EMyControlFlags, ByVal bState As Boolean)
+        Event EditFinsihed As EventType_EditFinished
+        Event EditStarted As IXTETO.general.EventType_NoArgs
+        Event Event_CalculationInvalidated As EventType_CalculationInvalidated
+        Event Event_EditValueChanged As IXTETO.general.EventType_NoArgs
+        Event Event_Navigate As EventType_Navigate
+        Event Event_QueryText As EventType_QueryText
+        Property p_EditContext() As Object
+        Property p_sTypedFormat() As String
+        ReadOnly Property p_FieldSize() As IXTETO.general.EFormatterSize
+        ReadOnly Property p_bIsOkToUpdate() As Boolean
+        ReadOnly Property p_controlFocusTarget() As System.Windows.Forms.Control
+        ReadOnly Property p_sCheckStateText() As String
+        Property p_font() As System.Drawing.Font
+        Property p_BorderStyle() As System.Windows.Forms.BorderStyle
+    End Interface
+
+    Friend Interface IBrowsableSheetControl
+        Inherits ISheetControl, IBrowsable
+        Event Event_SelectionChanged As IXTETO.general.EventType_NoArgs
+        Event Event_SavableViewChange As IXTETO.general.EventType_NoArgs
+        ReadOnly Property p_sWinName() As String
+        Function p_bIsVallid() As Boolean
+    End Interface
+
+    Friend Interface IInSituEditCreator
+        Event Event_PageInSituEditStarted As IXTETO.UI_Page.EventType_InSituEditEvent
+    End Interface
+
+    Friend Interface IBindableEditControl
+        Inherits IEditable, IBindable
     End Interface
 
     Friend Interface IHeightControled
         Inherits IXTETO.general.IControl
         ReadOnly Property p_bIsResizeAvailable() As Boolean
+        ReadOnly Property p_iPreferredHeight() As Integer
+        Event Event_PreferredHeightChanged As IXTETO.general.EventType_NoArgs
     End Interface
 
     ''' <summary>
@@ -377,6 +414,7 @@ Namespace UI_General
     Friend Interface IMyControl
         Inherits IEditable, IValued, IXTETO.general.IRender
         Function UpdateDesign_try(ByVal ua As CUpdateArgs, ByRef Changed As EChanged) As ETryOpenResult
+        ReadOnly Property p_Value() As Object
     End Interface
 
 #End Region

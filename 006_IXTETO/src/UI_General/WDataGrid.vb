@@ -4,6 +4,15 @@ Namespace UI_General
   ''' cmd manager reposatory, enabling and dissabling it as the grid is activated and edited.</para></summary>
   Friend MustInherit Class WDataGrid : Inherits Datagrid.CDataGrid
     Implements UI_Page.IEditableProperties
+    Private m_postionableNewRow As UI_Page.CPositionable
+    Private m_postionableNewColumn As UI_Page.CPositionable
+    Protected m_EPContainer As UI_Page.WGenericDlg_EPContainer
+
+    Public Overridable ReadOnly Property p_etSetAsRow() As Element.CElementType
+      Get
+        Return Nothing
+      End Get
+    End Property
 #Region " Cmds "
 #Region " User Visible Cmds "
 #Region "add/remove column/line"
@@ -621,7 +630,7 @@ Namespace UI_General
         m_CmdManager_Edit = m_CmdManager_Reposatory.GetCmdManager("Edit")
       End If
     End Sub
-    Private m_bDepopulated As Boolean = False
+    Friend m_bDepopulated As Boolean = False
     Private m_iMostRecentButtonRight As Integer = 0
     Protected m_StandardCmdManagerDisplayPolicy As EStandardCmdManagerDisplayPolicy = EStandardCmdManagerDisplayPolicy.WhenActive
 
@@ -712,7 +721,7 @@ Namespace UI_General
     End Function
 #End Region
 #Region " Undo Slim "
-    Public Overrides Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As IXTETO.calc.CUpdateArgs)
+    Public Overridable Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As IXTETO.calc.CUpdateArgs)
     End Sub
 #End Region
   End Class

@@ -3,6 +3,7 @@ Namespace UI_General
 
 Friend MustInherit Class WEGrid
     Inherits WDataGrid
+    Private m_postionableManageBoundRows As UI_Page.CPositionable
 
     Protected WithEvents c_btnManageBindings As UI_Page.CTriButton
 

@@ -75,7 +75,7 @@ Partial Friend Class WGenericDlg
         Select Case keyData
             Case Keys.Tab
 
-                g_MacroManager().AddActorAct(Me.m_sWinName, "Navigate", New CActArg_Navigate(New Navigation(ENavType.Tab, EQualifiers.None, 0)))
+                g_MacroManager.AddActorAct(Me.m_sWinName, "Navigate", New CActArg_Navigate(New Navigation(ENavType.Tab, EQualifiers.None, 0)))
 
                 Me.Navigate(ENavType.Tab)
 
@@ -98,7 +98,7 @@ Partial Friend Class WGenericDlg
                 If p_bReturnIsOK Then
                     ' This records Ret even when OK is disabled. Navigate repeats the enabled
                     ' check, so live use and replay both do nothing in that case.
-                    g_MacroManager().AddActorAct(Me.m_sWinName, "Navigate", New CActArg_Navigate(New Navigation(ENavType.Ret, EQualifiers.None, 0)))
+                    g_MacroManager.AddActorAct(Me.m_sWinName, "Navigate", New CActArg_Navigate(New Navigation(ENavType.Ret, EQualifiers.None, 0)))
                     Me.Navigate(ENavType.Ret)
                     Return True
                 End If
@@ -153,7 +153,7 @@ Partial Friend Class WGenericDlg
     Dim m_sIdOpened As String = ""
     Protected Overrides Sub OnClosed(ByVal e As System.EventArgs)
         MyBase.OnClosed(e)
-        g_MacroManager().DialogClosed(m_sIdOpened)
+        g_MacroManager.DialogClosed(m_sIdOpened)
     End Sub
     Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
         MyBase.OnClosing(e)

@@ -86,6 +86,7 @@ Public Class WTabControl
 		' Collection.Add throws on a duplicate key.
 		m_zTabs.Add(tp, sKey)
 		tp.tag = objectTag
+		Event_TabAdded(tp)
 		' The first tab added becomes the selected one.
 		EnsureATabIsSelectedIfPossible()
 		Reformat()
@@ -93,6 +94,9 @@ Public Class WTabControl
 		Update()
 		AddTabWithKey = tp
 	End Function
+
+	Friend Overridable Sub Event_TabAdded(ByVal t As UI_Tabbed.WTab)
+	End Sub
 
 	Friend Function AddTab(ByVal c As Control, ByVal sTitle As String, Optional ByVal objectTag As Object = Nothing) As UI_Tabbed.WTab
 		AddTab = AddTabWithKey(c, sTitle, sTitle, objectTag)

@@ -16,6 +16,11 @@ Friend Module [global]
     Friend g_penDisabled_Foreground As New System.Drawing.Pen(g_colorDissabledForeground)
 
     ''' <summary>
+    ''' The program's own settings, one registry value per EReg member.
+    ''' </summary>
+    Friend g_reg As New IXTETO.MyRtf.TRegAccess(Of IXTETO.general.EReg)
+
+    ''' <summary>
     ''' True for any node type other than Folder.
     ''' </summary>
     Friend Function gIsElementADocument(ByVal eiid As IXTETO.Element.CEIID) As Boolean

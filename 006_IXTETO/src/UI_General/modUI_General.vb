@@ -107,6 +107,10 @@ Friend Module modUI_General
   Friend g_bmlDropDownBtn As New CBitmapList(2)
   Friend g_iImgIndex_DropDownBtn_DropDown As Integer
   Friend g_iImgIndex_DropDownBtn_DropUp As Integer
+  Friend g_bBugFix_NoFocus As Boolean = False
+  Friend Const k_sCheckStateType_Combo_textAndMainList As String = "Combo_textAndMainList"
+  Friend Const g_iImgIndex_DropDownBtn_ExpandDown As Integer = 0
+  Friend Const g_iImgIndex_DropDownBtn_Contract As Integer = 1
 
   Friend g_bmlSmallClose As New CBitmapList(1)
   Friend g_iImg_Close As Integer = 0
@@ -118,13 +122,13 @@ Friend Module modUI_General
   Sub New()
     ' g_iImgIndex_DropDownBtn_DropDown still holds its default 0 here, because it is assigned on
     ' the next line, so the close icon goes into slot 0, the slot g_iImg_Close refers to.
-    g_bmlSmallClose.AddBitmapFromFile(g_iImgIndex_DropDownBtn_DropDown, g_sIconPath() & "\Close.ico")
+    g_bmlSmallClose.AddBitmapFromFile(g_iImgIndex_DropDownBtn_DropDown, g_sIconPath() & "/Close.ico")
 
     g_iImgIndex_DropDownBtn_DropDown = 0
     ' Each slot index is assigned before the call that uses it.
-    g_bmlDropDownBtn.AddBitmapFromFile(g_iImgIndex_DropDownBtn_DropDown, g_sIconPath() & "\RefCmdMenu.ico")
+    g_bmlDropDownBtn.AddBitmapFromFile(g_iImgIndex_DropDownBtn_DropDown, g_sIconPath() & "/RefCmdMenu.ico")
     g_iImgIndex_DropDownBtn_DropUp = 1
-    g_bmlDropDownBtn.AddBitmapFromFile(g_iImgIndex_DropDownBtn_DropUp, g_sIconPath() & "\RefCmdMenu_up.ico")
+    g_bmlDropDownBtn.AddBitmapFromFile(g_iImgIndex_DropDownBtn_DropUp, g_sIconPath() & "/RefCmdMenu_up.ico")
 
     ' Paths are rooted at the startup folder; a startup path of C:\App gives
     ' C:\App\help\BrabeVik.chm and C:\App\WHelpPages.
@@ -136,47 +140,47 @@ Friend Module modUI_General
     ' 0 and HangMinus is 20. Reordering any pair shifts every later image.
     g_imglistRTF = New ImageList
     g_imgPARA_CENTER = 0
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\JustifyCentre.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/JustifyCentre.ico"))
     g_imgPARA_LEFT_JUSTIFY = 1
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\JustifyLeft.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/JustifyLeft.ico"))
     g_imgPARA_LEFT_INDENT = 2
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\IndentAdd.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/IndentAdd.ico"))
     g_imgPARA_LEFT_INDENT_DEC = 3
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\IndentSub.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/IndentSub.ico"))
     g_imgPARA_RIGHT_JUSTIFY = 4
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\JustifyRight.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/JustifyRight.ico"))
     g_imgCHAR_FONTS = 5
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\Font.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/Font.ico"))
     g_imgCHAR_BOLD_ON = 6
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\Bold.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/Bold.ico"))
     g_imgCHAR_ITALIC_ON = 7
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\Italic.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/Italic.ico"))
     g_imgCHAR_ULINE_ON = 8
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\Underline.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/Underline.ico"))
     g_imgTABLE_INSERT = 9
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\TableNew.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/TableNew.ico"))
     g_imgTABLE_DEL_CELLS = 10
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\TableDeleteCells.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/TableDeleteCells.ico"))
     g_imgTABLE_INSERT_COL = 11
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\TableNewColumn.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/TableNewColumn.ico"))
     g_imgTABLE_INSERT_ROW = 12
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\TableNewRow.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/TableNewRow.ico"))
     g_imgTABLE_SHOW_GRID = 13
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\TableShowGrid.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/TableShowGrid.ico"))
     g_imgINSERT_HLINK = 14
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\LinkNew.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/LinkNew.ico"))
     g_imgINSERT_DRAW_OBJECT = 15
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\DrawNew.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/DrawNew.ico"))
     g_imgEMBED_PICT = 16
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\PictureNew.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/PictureNew.ico"))
     g_imgPARA_JUSTIFY = 17
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\JustifyBoth.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/JustifyBoth.ico"))
     g_imgPARA_BULLET = 18
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\BulletToggle.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/BulletToggle.ico"))
     g_imgPARA_LEFT_HANG = 19
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\HangPlus.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/HangPlus.ico"))
     g_imgPARA_LEFT_HANG_DEC = 20
-    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\HangMinus.ico"))
+    g_imglistRTF.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/HangMinus.ico"))
   End Sub
 
   '------------------------------------------------------------------------
@@ -184,7 +188,7 @@ Friend Module modUI_General
     ' Returns Nothing instead of loading when no icon path is set. Each call builds a new bitmap
     ' with white made transparent.
     If g_sIconPath() <> "" Then
-      Dim image As New System.Drawing.Bitmap(g_sIconPath() & "\warning48.bmp")
+      Dim image As New System.Drawing.Bitmap(g_sIconPath() & "/warning48.bmp")
       image.MakeTransparent(System.Drawing.Color.White)
 
       Return image
@@ -313,16 +317,16 @@ Friend Class CInit_UIGeneral
   Sub New()
     g_imglist = New ImageList
     k_idImg_GoBack = 0
-    g_imglist.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\BrowseGoBack.ico"))
+    g_imglist.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/BrowseGoBack.ico"))
     k_idImg_GoForward = 1
-    g_imglist.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\BrowseGoForward.ico"))
+    g_imglist.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/BrowseGoForward.ico"))
     k_idImg_Goto = 2
-    g_imglist.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "\ElementBrowseTo.ico"))
+    g_imglist.Images.Add(System.Drawing.Image.FromFile(g_sIconPath() & "/ElementBrowseTo.ico"))
 
     g_bmlCheckBox = New CBitmapList(2)
     ' Slots come from the module constants 0 and 1.
-    g_bmlCheckBox.AddBitmapFromFile(g_imgCheckBox_Checked, g_sIconPath() & "\checked.ico")
-    g_bmlCheckBox.AddBitmapFromFile(g_imgCheckBox_Checked_Dissabled, g_sIconPath() & "\checkedDissabled.ico")
+    g_bmlCheckBox.AddBitmapFromFile(g_imgCheckBox_Checked, g_sIconPath() & "/checked.ico")
+    g_bmlCheckBox.AddBitmapFromFile(g_imgCheckBox_Checked_Dissabled, g_sIconPath() & "/checkedDissabled.ico")
   End Sub
 
 End Class

@@ -550,7 +550,7 @@ Namespace UI_IntegralDd
                                             If Not calc.modCalc.CompareTerms(FI.m_FieldDesc.m_termHelper, PFD.p_term) Then
                                                 'Problem here: it does not make sure that that Term's context is set right (so its not Nothing).
                                                 If Not PFD.p_term Is Nothing Then
-                                                    Debug.Assert(PFD.p_term.p_Context IsNot Nothing)
+                                                    Debug.Assert(PFD.p_term.m_env IsNot Nothing)
                                                     FI.m_FieldDesc.m_termHelper = PFD.p_term.Clone
                                                 Else
                                                     FI.m_FieldDesc.m_termHelper = Nothing

@@ -56,7 +56,7 @@ Namespace UI_IntegralDd
 
 
 
-        Private Sub c_cbManagedFields_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cbManagedFields_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cbManagedFields.SelectedValueChanged
 
             ' The cell list is rebuilt before ReviewEnabling, so enabling is judged against the
             ' cells of the newly chosen field.
@@ -66,34 +66,34 @@ Namespace UI_IntegralDd
             OnFormatAssumptionsCompromized()
 
         End Sub
-        Private Sub c_cbManagedCells_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cbManagedCells_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cbManagedCells.SelectedValueChanged
             ReviewEnabling()
             OnFormatAssumptionsCompromized()
         End Sub
-        Private Sub c_cbTableType_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cbTableType_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cbTableType.SelectedValueChanged
             ReviewEnabling()
             OnFormatAssumptionsCompromized()
         End Sub
-        Private Sub c_cbInputTypes_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cbInputTypes_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cbInputTypes.SelectedValueChanged
             OnFormatAssumptionsCompromized()
         End Sub
-        Private Sub c_cbBackAdderButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cbBackAdderButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cbBackAdderButton.Click
             OnFormatAssumptionsCompromized()
         End Sub
-        Private Sub c_cbTermRefPop_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cbTermRefPop_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cbTermRefPop.CheckedChanged
             ReviewEnabling()
             OnFormatAssumptionsCompromized()
         End Sub
-        Private Sub c_cbTermRefPop_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cbTermRefPop_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cbTermRefPop.Click
 
             ReviewEnabling()
             OnFormatAssumptionsCompromized()
         End Sub
-        Private Sub c_rbCalcGrid_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbCalcGrid_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbCalcGrid.CheckedChanged
             ReviewEnabling()
             OnFormatAssumptionsCompromized()
         End Sub
-        Private Sub c_GridCalcs_Event_CellTypeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_GridCalcs_Event_CellTypeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_GridCalcs.Event_CellTypeChanged
 
             ReviewEnabling()
             OnFormatAssumptionsCompromized()
@@ -101,6 +101,8 @@ Namespace UI_IntegralDd
 
         Partial Public Class CFieldCalcEnv
             Implements IEnv
+            Friend m_storeReal As Store.CStore
+            Friend m_storePseudo As Store.CStore
 
             Public Sub New()
 
@@ -245,8 +247,8 @@ Namespace UI_IntegralDd
                 m_sRefElementType = sRefElementType
             End Sub
             Private m_sName As String = ""
-            Private m_sRefElementType As String = ""
-            Private m_dt As CDataType
+            Friend m_sRefElementType As String = ""
+            Friend m_dt As CDataType
             ''' <summary>
             ''' Orders by referenced element type only and ignores the display name. Items built
             ''' without a reference type hold "" and sort ahead of the others. obj must be a
@@ -270,7 +272,7 @@ Namespace UI_IntegralDd
                 ToString = m_sDescription
             End Function
             Private m_sDescription As String = ""
-            Private m_kind As EKindOfTable = EKindOfTable.None
+            Friend m_kind As EKindOfTable = EKindOfTable.None
 
         End Class
 
@@ -284,6 +286,9 @@ Namespace UI_IntegralDd
         ''' re-raised from this page. Almost every member below forwards to this control.
         ''' </summary>
         Private WithEvents c_SimpleFieldDef As WPropertyDesign
+        Private m_etContext As CElementType
+        Private m_ViewItemProperties As CViewItemProperties
+        Private m_env As IEnv
 
         Public Event Event_DataTypeChanged As EventType_NoArgs
         Public Event Event_FormatAssumptionsCompromized As EventType_NoArgs
@@ -524,7 +529,7 @@ Namespace UI_IntegralDd
                                 ' original hard-calc context. A Nothing result is mapped to
                                 ' EDataType.none, so it falls into Case Else and is rejected
                                 ' instead of failing on m_dt.
-                                dtFreeze = p_term.GetReturnType(m_ViewItemProperties.p_dtOriginalHardCalcPropContext)
+                                dtFreeze = p_term.GetReturnType(m_ViewItemProperties.p_dtOriginalHardCalcPropContext, "")
                                 If dtFreeze Is Nothing Then dtFreeze = New CDataType(EDataType.none)
                                 Select Case dtFreeze.m_dt
                                     ' These return types are accepted with no message. Any other
@@ -597,7 +602,7 @@ Namespace UI_IntegralDd
                     ' together with the new marker. For a new field the marker is empty and
                     ' oExisting stays Nothing.
                     If p_sOriginalMarker <> "" Then
-                        oExisting = eltypeimg.Item(MarkerToName(p_sOriginalMarker))
+                        oExisting = eltypeimg(MarkerToName(p_sOriginalMarker))
                         If oExisting Is Nothing Then
                             oExisting = eltypeimg.p_CalcPropDefImg(MarkerToName(p_sOriginalMarker))
                         End If

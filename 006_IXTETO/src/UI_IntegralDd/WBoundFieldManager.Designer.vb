@@ -40,7 +40,7 @@ Partial Class WBoundFieldManager
 		Me.c_lbUnbound.Size = New System.Drawing.Size(174, 225)
 		Me.c_lbUnbound.TabIndex = 0
 		Me.c_lbUnbound.SetBorder(1, System.Drawing.Color.Black)
-		Me.c_lbUnbound.p_InactiveSelectionColorMode = IXTETO.general.CListBox.EInactiveSelectionColorMode.Standard
+		Me.c_lbUnbound.p_InactiveSelectionColorMode = IXTETO.general.CListBox.EInactiveSelectionColorMode.Grey
 		'
 		'c_lbBound
 		'
@@ -50,7 +50,7 @@ Partial Class WBoundFieldManager
 		Me.c_lbBound.Size = New System.Drawing.Size(174, 225)
 		Me.c_lbBound.TabIndex = 0
 		Me.c_lbBound.SetBorder(1, System.Drawing.Color.Black)
-		Me.c_lbBound.p_InactiveSelectionColorMode = IXTETO.general.CListBox.EInactiveSelectionColorMode.Standard
+		Me.c_lbBound.p_InactiveSelectionColorMode = IXTETO.general.CListBox.EInactiveSelectionColorMode.Grey
 		'
 		'c_btnUnBind
 		'

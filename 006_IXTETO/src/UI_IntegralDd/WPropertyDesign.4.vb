@@ -29,9 +29,9 @@ Partial Friend Class WPropertyDesign
         'c_lblDerived_SubTitle
         '
         c_lblDerived_SubTitle.Anchor = CType( _
-                (((System.Windows.Forms.AnchorStyles.Top Or _
+                ((System.Windows.Forms.AnchorStyles.Top Or _
                 System.Windows.Forms.AnchorStyles.Left) _
-                Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles),  _
+                Or System.Windows.Forms.AnchorStyles.Right), _
                 System.Windows.Forms.AnchorStyles)
         ' Every title and type button uses the same 8.25 pt bold font, so text widths and row
         ' heights match from row to row.

@@ -30,7 +30,7 @@ Namespace UI_IntegralDd
     Friend WithEvents c_cbRestrictedEdit As New IXTETO.UI_General.CCheckBox
     Friend WithEvents c_cbSortBy As New IXTETO.UI_General.CCheckBox
     Friend WithEvents c_cbTermRefPop As New IXTETO.UI_General.CCheckBox
-    Friend WithEvents c_ManProp As New IXTETO.UI_IntegralDd.WManagedProperties
+    Friend WithEvents c_ManProp As New IXTETO.WManagedProperties
     Friend WithEvents c_cbInitValueToDefault As New IXTETO.UI_General.CCheckBox
     Friend WithEvents c_pnlDefaultValue As New IXTETO.UI_General.CPanel
     Friend WithEvents c_gbRefListType As New IXTETO.UI_General.CGroupBox
@@ -72,8 +72,8 @@ Namespace UI_IntegralDd
     Friend WithEvents c_pnlBackColor_RowType As New IXTETO.UI_General.CPanel
     Friend WithEvents Label27 As New IXTETO.general.CLabel
     Friend WithEvents c_gbTableRowType As New IXTETO.UI_General.CPanel
-    Dim c_lbCalcGrid As New IXTETO.general.CLabel
-    Dim c_rbCalcGrid As New IXTETO.UI_General.CRadioButton
+    Friend WithEvents c_lbCalcGrid As New IXTETO.general.CLabel
+    Friend WithEvents c_rbCalcGrid As New IXTETO.UI_General.CRadioButton
     Dim WithEvents c_tbNewRowType As New IXTETO.UI_General.CTextBox(BorderStyle.None)
     Friend WithEvents c_lbText_Comment As New IXTETO.general.CLabel
     Friend WithEvents c_rbCaption As New IXTETO.UI_General.CRadioButton
@@ -129,50 +129,13 @@ Namespace UI_IntegralDd
     Dim m_VisibleAs As EVisibleAs
     Dim m_odViewContext As Object
 
-    ''' <summary>
-    ''' Pairs a display label with a kind of table; ToString returns the label, which is the text
-    ''' the table-type combo box shows.
-    ''' </summary>
-    Structure CTableType
-      Dim m_s As String
-      Dim m_tt As EKindOfTable
-      Sub New(ByVal s As String, ByVal tt As EKindOfTable)
-        m_s = s
-        m_tt = tt
-      End Sub
-      ''' <summary>
-      ''' Only entries with a non-empty label pass.
-      ''' </summary>
-      Function PassFilter(ByVal iLevel As Integer) As Boolean
-        Return (m_s <> "")
-      End Function
-      ''' <summary>
-      ''' Returns False when no element type is given. Managed and Calculation kinds are never
-      ''' allowed by this test.
-      ''' </summary>
-      Function p_bIsAllowed(ByVal et As CElementType, ByVal bRefLisst As Boolean) As Boolean
-        If et Is Nothing Then Return False
-        Select Case m_tt
-          Case EKindOfTable.None : Return (me.m_tt = ET.RefList AndAlso bRefLisst)
-          Case EKindOfTable.Normal : Return Not et.bIsTheSimplestOfTypes AndAlso Not et.bIsDetailsOnlyType
-          Case EKindOfTable.Enumeration : Return et.bTag(Tag_EnumMem)
-          Case EKindOfTable.RefList : Return et.bIsTheSimplestOfTypes OrElse et.bIsDetailsOnlyType
-          Case EKindOfTable.Managed : Return False
-          Case EKindOfTable.Calculation : Return False
-        End Select
-      End Function
-
-      Public Overrides Function ToString() As String
-        Return m_s
-      End Function
-    End Structure
     'Do we need this definition to stay near the definition of the types?
 
     Dim m_aKindsOfTable(5) As CTableType
 
     Enum ERowTypeDisplay
       Advanced
-      Simple
+      Basic
     End Enum
     Dim m_RowTypeDisplay As ERowTypeDisplay = ERowTypeDisplay.Advanced
     Dim iTypeRbLeft As Integer = 2

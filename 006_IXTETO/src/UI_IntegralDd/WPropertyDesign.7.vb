@@ -622,7 +622,7 @@ Namespace UI_IntegralDd
         End Function
 #End Region
 
-        Private Sub c_rbReference_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+        Private Sub c_rbReference_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles c_rbReference.CheckedChanged
             ReviewEnabling()
             OnFormatAssumptionsCompromized()
         End Sub
@@ -812,7 +812,7 @@ Namespace UI_IntegralDd
 
             End Get
         End Property
-        Private Sub c_rbText_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+        Private Sub c_rbText_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles c_rbText.CheckedChanged
             ReviewEnabling()
             OnFormatAssumptionsCompromized()
         End Sub
@@ -823,7 +823,7 @@ Namespace UI_IntegralDd
             OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbCalculation_view_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+        Private Sub c_rbCalculation_view_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles c_rbVirtualTable.Click
             ' The expression is cleared before ReviewEnabling sets the new required type, so a
             ' term built for the previous kind is not kept.
             c_TermEdit.SetTermAndFormatWithoutRecalc(Nothing, "")
@@ -831,18 +831,18 @@ Namespace UI_IntegralDd
             SetHelpFromSelectedType()
             OnFormatAssumptionsCompromized()
         End Sub
-        Private Sub c_rbSpinTable_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+        Private Sub c_rbSpinTable_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles c_rbSpinTable.Click
             ReviewEnabling()
             SetHelpFromSelectedType()
             OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbDerviedValue_ClientSizeChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+        Private Sub c_rbDerviedValue_ClientSizeChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles c_rbCalcualtedValue.ClientSizeChanged, c_rbSpinTable.ClientSizeChanged, c_rbVirtualTable.ClientSizeChanged
             ReviewEnabling()
             OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbDerviedValue_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+        Private Sub c_rbDerviedValue_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles c_rbCalcualtedValue.CheckedChanged
             ' Same reset as for the virtual table: switching to a calculated value starts with an
             ' empty expression.
             c_TermEdit.SetTermAndFormatWithoutRecalc(Nothing, "")
@@ -851,7 +851,7 @@ Namespace UI_IntegralDd
         End Sub
 
 
-        Private Sub c_rbVirtualTable_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+        Private Sub c_rbVirtualTable_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles c_rbVirtualTable.CheckedChanged
 
             c_TermEdit.SetTermAndFormatWithoutRecalc(Nothing, "")
             ReviewEnabling()

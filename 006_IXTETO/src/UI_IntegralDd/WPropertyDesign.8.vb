@@ -288,7 +288,7 @@ Namespace UI_IntegralDd
         ''' notification. The format options are flagged as compromised only once the parent has
         ''' seen the new type.
         ''' </summary>
-        Private Sub c_rbDerviedValue_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbDerviedValue_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbCalcualtedValue.Click
             Call ReviewEnabling()
 
             'Now we know what we can do notify the parent that the data type has changed.
@@ -304,35 +304,35 @@ Namespace UI_IntegralDd
         ''' type handlers review enabling first. The parent's handler therefore runs while the old
         ''' enabling is still in place.
         ''' </summary>
-        Private Sub c_rbDateTime_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbDateTime_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbDateTime.Click
             Call OnDataTypeChanged()
             Call ReviewEnabling()
             Call SetHelpFromSelectedType()
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbDuration_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbDuration_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbDuration.Click
             Call OnDataTypeChanged()
             Call ReviewEnabling()
             Call SetHelpFromSelectedType()
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbEmbededFile_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbEmbededFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbEmbededFile.Click
             Call OnDataTypeChanged()
             Call ReviewEnabling()
             Call SetHelpFromSelectedType()
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbFlag_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbFlag_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbFlag.Click
             Call ReviewEnabling()
             Call OnDataTypeChanged()
             Call SetHelpFromSelectedType()
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbInteger_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbInteger_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbInteger.Click
             Call ReviewEnabling()
             Call OnDataTypeChanged()
             Call SetHelpFromSelectedType()
@@ -344,7 +344,7 @@ Namespace UI_IntegralDd
         ''' ReviewEnabling must run before OnDataTypeChanged here, as the existing note says. It
         ''' keeps the same order as the Number, Integer and Text handlers.
         ''' </summary>
-        Private Sub c_rbTable_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbTable_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbTable.Click
             'must do formatting first
             Call ReviewEnabling()
             Call OnDataTypeChanged()
@@ -352,14 +352,14 @@ Namespace UI_IntegralDd
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbNumber_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbNumber_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbNumber.Click
             Call ReviewEnabling()
             Call OnDataTypeChanged()
             Call SetHelpFromSelectedType()
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbReference_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbReference_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbReference.Click
             Call ReviewEnabling()
             Call OnDataTypeChanged()
             Call SetHelpFromSelectedType()
@@ -367,14 +367,14 @@ Namespace UI_IntegralDd
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbRichText_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbRichText_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbRichText.Click
             Call ReviewEnabling()
             Call OnDataTypeChanged()
             Call SetHelpFromSelectedType()
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_rbText_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbText_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbText.Click
             Call ReviewEnabling()
             Call OnDataTypeChanged()
             Call SetHelpFromSelectedType()
@@ -385,7 +385,7 @@ Namespace UI_IntegralDd
         ''' Unlike the Click handler below, this does not notify a data type change or update the
         ''' help. It only refreshes enabling and flags the format options.
         ''' </summary>
-        Private Sub c_rbCaption_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbCaption_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbCaption.CheckedChanged
             Call ReviewEnabling()
             Call OnFormatAssumptionsCompromized()
         End Sub
@@ -395,7 +395,7 @@ Namespace UI_IntegralDd
         ''' Click. ReviewEnabling and OnFormatAssumptionsCompromized can therefore run twice for one
         ''' selection.
         ''' </summary>
-        Private Sub c_rbCaption_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbCaption_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbCaption.Click
             Call ReviewEnabling()
             Call OnDataTypeChanged()
             Call SetHelpFromSelectedType()
@@ -406,7 +406,7 @@ Namespace UI_IntegralDd
 
 #Region "Low level event handling"
         'term has changed selectable information
-        Private Sub c_TermEditRowEwvent(ByVal sender As Object, ByVal ev As general.CEventArgs_val)
+        Private Sub c_TermEditRowEwvent(ByVal sender As Object, ByVal ev As general.CEventArgs_val) Handles c_TermRow.Event_CalculationInvalidated1
             ' A term edit can change what the row exposes. So the data type is re-announced and
             ' the format flagged, but enabling is not reviewed here.
             Call OnDataTypeChanged()
@@ -414,14 +414,14 @@ Namespace UI_IntegralDd
         End Sub
 
         'The calculation has changed
-        Private Sub c_TermEdit_Event_CalculationInvalidated1(ByVal sender As Object, ByVal ev As general.CEventArgs_val)
+        Private Sub c_TermEdit_Event_CalculationInvalidated1(ByVal sender As Object, ByVal ev As general.CEventArgs_val) Handles c_TermEdit.Event_CalculationInvalidated1
             ' A changed calculation can change the result type, so the parent is told of a data
             ' type change even though no type button was clicked.
             Call OnDataTypeChanged()
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_cbRefListType_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cbRefListType_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cbRefListType.SelectedValueChanged
             ' Changing the list type throws away the current term and its format without
             ' recalculating. Any expression entered for the old list type is lost.
             c_TermRow.SetTermAndFormatWithoutRecalc(Nothing, "")
@@ -431,7 +431,7 @@ Namespace UI_IntegralDd
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_cmRefElementType_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cmRefElementType_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cmRefElementType.SelectedValueChanged
             ' Element type changes matter only for AggReference and CompRefCol. For every other
             ' data type this handler does nothing, not even a format invalidation.
             If p_edt = EDataType.AggReference Or p_edt = EDataType.CompRefCol Then
@@ -444,7 +444,7 @@ Namespace UI_IntegralDd
         ''' This runs whenever the table button's checked state changes, whether it is turned on or
         ''' off. Each change discards the current term and format.
         ''' </summary>
-        Private Sub c_rbTable_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbTable_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbTable.CheckedChanged
 
             'new term created
             c_TermRow.SetTermAndFormatWithoutRecalc(Nothing, "")
@@ -452,7 +452,7 @@ Namespace UI_IntegralDd
             Call OnFormatAssumptionsCompromized()
         End Sub
 
-        Private Sub c_cbVisibility_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cbVisibility_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cbVisibility.SelectedValueChanged
             ' Only the text is recorded. Nothing is re-enabled or announced when the visibility
             ' changes.
             m_sVisibilityLastSet = c_cbVisibility.Text
@@ -461,7 +461,7 @@ Namespace UI_IntegralDd
 #End Region
 
 #Region "Comand buttons"
-        Private Sub c_btnAdvancedRowType_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_btnAdvancedRowType_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_btnAdvancedRowType.Click
             Call SwitchRowDisplayState()
         End Sub
 #End Region
@@ -470,7 +470,7 @@ Namespace UI_IntegralDd
         ''' Switching between input and calculated sources changes enabling and format options, but
         ''' the data type is not re-announced here.
         ''' </summary>
-        Private Sub c_rbInput_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbInput_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbInput.CheckedChanged
             Call ReviewEnabling()
             Call OnFormatAssumptionsCompromized()
 
@@ -479,7 +479,7 @@ Namespace UI_IntegralDd
         ''' <summary>
         ''' As with the input button, only enabling and the format state are refreshed.
         ''' </summary>
-        Private Sub c_rbAutoGrid_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_rbAutoGrid_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbManagedGrid.CheckedChanged
             Call ReviewEnabling()
             Call OnFormatAssumptionsCompromized()
         End Sub

@@ -2,8 +2,6 @@ Namespace UI_IntegralDd
 Partial Class WPropertyDesign
     Inherits IXTETO.UI_Page.CMargined
 
-    Friend WithEvents c_lbCalcGrid As IXTETO.general.CLabel
-    Friend WithEvents c_rbCalcGrid As IXTETO.UI_General.CRadioButton
     Friend WithEvents c_GridCalcs As IXTETO.UI_IntegralDd.WGridCalcProps
     Private WithEvents c_TermRow As IXTETO.UI_calc.WDualExpEditor
 End Class

@@ -20,6 +20,93 @@ Partial Friend Class WPropertyDesign
 
 
     Public Event Event_FormatAssumptionsCompromized As EventType_NoArgs
+    Friend Sub OnDataTypeChanged()
+        RaiseEvent Event_DataTypeChanged(Me, New System.EventArgs())
+    End Sub
+    Friend Sub OnFormatAssumptionsCompromized()
+        RaiseEvent Event_FormatAssumptionsCompromized(Me, New System.EventArgs())
+    End Sub
+
+    Private Const k_sVisibility_Normal As String = "Normal"
+    Private Const k_sVisibility_Hidden_V As String = "Hidden in views"
+    Private Const k_sVisibility_Hidden_VC As String = "Hidden in views and calcs"
+    Private m_etOrginalShortcutRef As CElementType
+    Private c_hbFreezableField As UI_Help.CHelpBtn
+    Private c_hbSortedBy As UI_Help.CHelpBtn
+    Private c_hlpTableTypes As UI_Help.CHelpBtn
+    Private c_hlpRefListType As UI_Help.CHelpBtn
+    Private c_hlpRefTablePopulationTerm As UI_Help.CHelpBtn
+    Private c_hlpBtnFreezable As UI_Help.CHelpBtn
+    Private c_hlpBtnRestrictedEdit As UI_Help.CHelpBtn
+
+    ''' <summary>
+    ''' While a new column's row type has not been named by hand, the row type takes the column's
+    ''' name. Once the user types a row type name of his own, it is left alone.
+    ''' </summary>
+    Private Sub c_tbFieldMarker_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_tbFieldMarker.TextChanged
+        If m_ViewItemProperties Is Nothing OrElse m_ViewItemProperties.p_PropertyEditType <> EPropertyEditType.None Then Return
+        If c_tbNewRowType.Text <> "" And c_tbNewRowType.Text <> m_sAutoRowType Then m_bSuspendAutoTypeGeneration = True
+        If m_bSuspendAutoTypeGeneration Then Return
+        m_sAutoRowType = p_sFieldMarker
+        c_tbNewRowType.Text = m_sAutoRowType
+    End Sub
+    Private m_sAutoRowType As String = ""
+
+    Public Sub EnsureInitialFocus()
+        c_tbFieldMarker.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' The virtual table's list: the expression read against the calculation context.
+    ''' </summary>
+    Public ReadOnly Property p_Eld() As UI_Table.CListDef_Term
+        Get
+            Return New UI_Table.CListDef_Term(p_odCalcContext, p_term, p_bBackAdder)
+        End Get
+    End Property
+
+    Public ReadOnly Property p_colorBack() As System.Drawing.Color
+        Get
+            Return c_cmBackColor.p_SelectedColor
+        End Get
+    End Property
+    Public ReadOnly Property p_colorGrid() As System.Drawing.Color
+        Get
+            Return c_cmGridColor.p_SelectedColor
+        End Get
+    End Property
+
+    ' The original item, as the view item properties hold it.
+    Public ReadOnly Property p_fdOriginal() As CFieldDef
+        Get
+            Return m_ViewItemProperties.p_fdOriginal
+        End Get
+    End Property
+    Public ReadOnly Property p_cpdOriginal() As CCalculationPropertyDef
+        Get
+            Return m_ViewItemProperties.p_cpdOriginal
+        End Get
+    End Property
+    Public ReadOnly Property p_idOriginal() As CInputDesc
+        Get
+            Return m_ViewItemProperties.p_idOriginal
+        End Get
+    End Property
+    Public ReadOnly Property p_sOriginalMarker() As String
+        Get
+            Return m_ViewItemProperties.p_sOriginalMarker
+        End Get
+    End Property
+    Public ReadOnly Property p_sOriginalHint() As String
+        Get
+            Return m_ViewItemProperties.p_sOriginalHint
+        End Get
+    End Property
+    Public ReadOnly Property p_bDisplayAsTable_Original() As Boolean
+        Get
+            Return m_ViewItemProperties.p_bDisplayAsTable_Original
+        End Get
+    End Property
 
 
 

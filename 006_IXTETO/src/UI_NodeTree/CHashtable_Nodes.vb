@@ -4,7 +4,7 @@ Namespace UI_NodeTree
     Inherits general.CHashtable
     Public Sub Add(ByVal tn As CNode)
       ' Nodes are keyed by p_sKey, which must be set before adding.
-      MyBase.Add(tn.p_sKey, tn)
+      MyBase.Add(tn, tn.p_sKey)
     End Sub
     Public Overloads Function Item(ByVal sNodeId As String) As CNode
       ' DirectCast throws if the stored value is not a CNode.

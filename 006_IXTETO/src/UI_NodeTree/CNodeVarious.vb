@@ -14,6 +14,7 @@ Partial Friend MustInherit Class CNode
 #Region "Methods and Properties"
   Private m_RackOfNodes As CRackOfNodes
   Private m_nodeParent As CNode
+  Private m_treeParent As CTree
   Private m_iTop As Integer
   Private m_iHeight As Integer
   Private m_iWidth As Integer

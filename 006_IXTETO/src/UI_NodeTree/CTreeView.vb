@@ -315,7 +315,7 @@ Namespace UI_NodeTree
             ' A cleared selection is recorded with a Nothing argument. DoAct "TN_Select" treats a
             ' Nothing argument as SelectedNode = Nothing.
             If tn Is Nothing Then
-                g_MacroManager.AddActorAct(p_sWinName, "TN_Select", Nothing)
+                g_MacroManager.AddActorAct(p_sWinName, "TN_Select", CType(Nothing, CActArg))
             Else
                 Dim ctnp As CTreeNodePath = tn.MakeTreeNodePath()
                 g_MacroManager.AddActorAct(p_sWinName, "TN_Select", New CActArg_NodeTreePath(ctnp))

@@ -3,6 +3,7 @@ Imports IXTETO.Element
 Imports IXTETO.UI_Commands
 Namespace UI_NodeTree
     Friend Module modNodeTree
+        Friend Const k_sCheckType_NodeTree As String = "NodeTree"
         Friend k_sTreeNodeType_None As String = "none"
         Friend k_sTreeNodeType_Single As String = "single" 'This is the element instance within the grid
         Friend k_sTreeNodeType_EmptySoloRef As String = "emptysoloref"
@@ -34,18 +35,18 @@ Namespace UI_NodeTree
         ''' </summary>
         Sub New()
             k_imgind_Tree_Element = 0
-            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "\Element_Instance.ico"))
+            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "/Element_Instance.ico"))
             k_imgind_Tree_SubList = 1
-            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "\Element_List_Folder.ico"))
+            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "/Element_List_Folder.ico"))
             k_imgind_Tree_EmptySoloRef = 2
-            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "\EmptySoloRef.ico"))
+            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "/EmptySoloRef.ico"))
             k_imgind_Tree_Shortcut = 3
-            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "\MetaRef.ico"))
+            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "/MetaRef.ico"))
 
             k_imgind_Tree_Element_Committed = 4
-            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "\Element_Instance_Committed.ico"))
+            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "/Element_Instance_Committed.ico"))
             k_imgind_Tree_Shortcut_committed = 5
-            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "\MetaRef_committed.ico"))
+            g_imglistTree.Images.Add(System.Drawing.Image.FromFile(IXTETO.general.modGeneral.g_sIconPath() & "/MetaRef_committed.ico"))
 
 
         End Sub

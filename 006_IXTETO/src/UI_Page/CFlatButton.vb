@@ -186,6 +186,13 @@ Friend Class CFlatButton : Inherits CMargined
         End If
     End Sub
 
+    Public Sub New(ByVal sText As String, ByVal colorFace As Color, ByVal iWidth As Integer, ByVal sToolTip As String, ByVal FlatButtonFlags As EFlatButtonFlags)
+        Me.New(sText, colorFace, iWidth, sToolTip)
+        If (FlatButtonFlags And EFlatButtonFlags.NoBackGround) <> 0 Then
+            p_bPaintBackground = False
+        End If
+    End Sub
+
     Protected Overrides Sub OnEnabledChanged(ByVal e As System.EventArgs)
         MyBase.OnEnabledChanged(e)
         ReviewColors()

@@ -22,7 +22,7 @@ Namespace UI_Page
         ''' resets it to -1 and then moves it below every row it places, so later rows stack under
         ''' earlier ones.
         ''' </summary>
-        Dim m_iTopEdge As Integer = -1
+        Friend m_iTopEdge As Integer = -1
         Private WithEvents c_tbName As CText
         Public bool_namre_temp_zu_Weg_Lasse_In_Connect_To_Label As Boolean
         Dim m_bNameEditInProgress As Boolean = False
@@ -85,6 +85,8 @@ Namespace UI_Page
 #End Region
         Private m_bmiIcon As Integer = -1
         Private m_sizeIcon As New Size
+        Private m_rectIcon As Rectangle
+        Friend m_ImageList As ImageList
         Friend m_zButtons As New Collection
         Public Overridable ReadOnly Property p_bmiIcon() As Integer
             Get
@@ -96,6 +98,12 @@ Namespace UI_Page
         ''' Only the area from the last layout is repainted. A new icon size takes effect at the
         ''' next reformat.
         ''' </summary>
+        Public Sub SetIcon(ByVal ImageList As ImageList, ByVal bmiIcon As Integer, ByVal iWidth As Integer, ByVal iHeight As Integer)
+            m_ImageList = ImageList
+            m_sizeIcon = New Size(iWidth, iHeight)
+            SetIconIndex(bmiIcon)
+        End Sub
+
         Public Sub SetIconIndex(ByVal bmiIcon As Integer)
             m_bmiIcon = bmiIcon
             Invalidate(m_rectIcon)

@@ -58,7 +58,7 @@ Friend MustInherit Class CPara
     Public Overridable Sub Event_Closing()
     End Sub
 
-    Private m_iCreationStamp As Int32 = 0
+    Friend m_iCreationStamp As Int32 = 0
     Private m_iPrefferedHeight As Int32 = 0
     Private m_MinimizedState As EMinimizedState = EMinimizedState.MAximized
     Protected Overridable Sub Event_MinimizeStateChanged()
@@ -327,7 +327,8 @@ Friend MustInherit Class CPara
 
 
 
-    Private m_pageParent As WPage_Paras 'page that owns this para
+    Friend m_pageParent As WPage_Paras 'page that owns this para
+    Friend m_contextVal As Object
 #Region "selection styles"
     Private m_BorderStyle_Desired As System.Windows.Forms.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
 
@@ -720,6 +721,9 @@ Friend MustInherit Class CPara
     Public Overridable Function Update_try(ByVal ua As calc.CUpdateArgs) As general.ETryOpenResult Implements general.IUpdateBubbleConsumer.Update_try
         Return ETryOpenResult.OK
     End Function
+
+    Public Overridable Sub Test_Validate(ByVal ua As calc.CUpdateArgs) Implements general.IUpdateBubbleConsumer.Test_Validate
+    End Sub
 #End Region
 
 #Region "selection"

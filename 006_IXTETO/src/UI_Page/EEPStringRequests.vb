@@ -10,5 +10,7 @@ Namespace UI_Page
         AddPropertyParagraphs
         ReasonForInvalidIfAny
         SignificantChange
+        GetPanelDlgText
+        InvalidateThisParagraph
     End Enum
 End Namespace

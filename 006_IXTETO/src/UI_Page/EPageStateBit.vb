@@ -11,5 +11,12 @@ Namespace UI_Page
         ParaHints = &H10
         ParaValues = &H20
         All = &H3E
+        epsAll = All
+        Attributes = &H40
+        Content = &H80
+        Dialogs = &H100
+        Expanded = &H200
+        HideBasicParagraphs = &H400
+        HideReadOnlyParagraphs = &H800
     End Enum
 End Namespace

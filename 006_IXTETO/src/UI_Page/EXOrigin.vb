@@ -8,5 +8,7 @@ Namespace UI_Page
         Middle
         RightMargin
         Right
+        None
+        Right_3
     End Enum
 End Namespace

@@ -8,5 +8,6 @@ Namespace UI_Page
         Middle
         BottomMargin
         Bottom
+        Bottom_3
     End Enum
 End Namespace

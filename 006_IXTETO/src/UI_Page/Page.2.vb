@@ -18,6 +18,7 @@ Friend MustInherit Class WProps
 	'=========================================================================================
 	Friend m_propertiesParent As WGenericDlg_EPContainer
 	Friend m_sTitle As String
+	Friend m_sId As String
 	Friend Event Event_SignificantChange As IXTETO.general.EventType_NoArgs
 
 	Friend m_sWizardPrompt As String = ""

@@ -39,7 +39,7 @@ Partial Friend Class WPage_Paras
     Friend Event Event_Navigate As IXTETO.UI_General.EventType_Navigate
     Protected WithEvents c_paras As WParas
     Public Event Event_SavableViewChange As IXTETO.general.EventType_NoArgs Implements IXTETO.UI_General.IBrowsableSheetControl.Event_SavableViewChange
-    Private m_bAreHintsVisible As Boolean = True
+    Friend m_bAreHintsVisible As Boolean = True
     Public Property p_bClearSelectionOnLeaving() As Boolean
         Get
             ' Returns False while there is no para list. The setter is ignored then.
@@ -88,7 +88,7 @@ Partial Friend Class WPage_Paras
             c_paras.p_bAutoFormatParagraphs = Value
         End Set
     End Property
-    Dim m_suspenderUpdate As New IXTETO.general.CSuspender
+    Friend m_suspenderUpdate As New IXTETO.general.CSuspender
     Public Sub FocusOnPara(ByVal p As CPara)
         c_paras.FocusOnPara(p)
     End Sub
@@ -181,7 +181,7 @@ TheEnd:
     Public Sub ClearHelpLines()
         c_paras.ClearHelpLines()
     End Sub
-    Public Function AddButton(ByVal sButton As String, ByVal colorFace As Color, ByVal iWidth As Integer, ByVal Brightness As EBrightness, Optional ByVal sToolTip As String = "") As IXTETO.UI_General.CFlatButton
+    Public Function AddButton(ByVal sButton As String, ByVal colorFace As Color, ByVal iWidth As Integer, ByVal Brightness As EBrightness, Optional ByVal sToolTip As String = "") As IXTETO.UI_Page.CFlatButton
         Return c_paras.AddButton(sButton, colorFace, iWidth, Brightness, sToolTip)
     End Function
     Friend Function GetParaFromLabel(ByVal sName As String, Optional ByVal paraIgnore As CPara = Nothing) As CPara
@@ -211,7 +211,7 @@ TheEnd:
         Return Me.MakeCheckState(EPageStateBit.All)
     End Function
 
-    Public ReadOnly Property p_bIsPrintable() As Boolean
+    Public ReadOnly Property p_bIsPrintable() As Boolean Implements IXTETO.UI_General.ISheetControl.p_bIsPrintable
         Get
             Return True
         End Get
@@ -291,7 +291,7 @@ TheEnd:
     Friend Overridable Sub Event_ParagraphLostFocus(ByVal pFocused As CPara)
     End Sub
 
-    Public Sub Test_Validate(ByVal ua As IXTETO.calc.CUpdateArgs)
+    Public Sub Test_Validate(ByVal ua As IXTETO.calc.CUpdateArgs) Implements IXTETO.general.IUpdateBubbleConsumer.Test_Validate
         Dim pr As CPara
         For Each pr In p_zParas
             pr.Test_Validate(ua)
@@ -303,7 +303,7 @@ TheEnd:
             Return m_CmdManager_Reposatory
         End Get
     End Property
-    Dim m_CmdManager_Reposatory As IXTETO.UI_Commands.CCmdManager_Repository
+    Friend m_CmdManager_Reposatory As IXTETO.UI_Commands.CCmdManager_Repository
 
     Friend Function SuspendFormat() As Integer
         Return c_paras.SuspendFormat()
@@ -453,7 +453,7 @@ TheEnd:
     ''' The repository is stored before the paras are notified, so each para can already read it
     ''' through p_CmdMngr_Reposatory. The subclass hook runs last.
     ''' </summary>
-    Public Sub SetCmdManamgerReposotory(ByVal cmr As IXTETO.UI_Commands.CCmdManager_Repository)
+    Public Sub SetCmdManamgerReposotory(ByVal cmr As IXTETO.UI_Commands.CCmdManager_Repository) Implements IXTETO.UI_General.ICmdRepositor.SetCmdManamgerReposotory
         m_CmdManager_Reposatory = cmr
         Dim p As CPara
         For Each p In p_zParas
@@ -461,13 +461,13 @@ TheEnd:
         Next
         Event_CmdManagerReposatoryChanged()
     End Sub
-    Public Overridable Function Event_Try_Opening() As IXTETO.general.ETryOpenResult
+    Public Overridable Function Event_Try_Opening() As IXTETO.general.ETryOpenResult Implements IXTETO.UI_General.ISheetControl.Event_Try_Opening
         ' Opening expects SetCmdManamgerReposotory to have been called first.
         gAssert(Not m_CmdManager_Reposatory Is Nothing, "")
         Return ETryOpenResult.OK
     End Function
 
-    Public Overridable Function Event_Closing(ByVal ReasonForClosure As EReasonForClosure) As Boolean
+    Public Overridable Function Event_Closing(ByVal ReasonForClosure As EReasonForClosure) As Boolean Implements IXTETO.UI_General.ISheetControl.Event_Closing
         Dim p As CPara
         ' Each para is notified and closed while the repository is still set. It is cleared only
         ' after the loop.
@@ -497,7 +497,7 @@ TheEnd:
     End Property
 
     Dim m_bUpdating As Boolean = False
-    Public Overridable Function p_bIsvallid() As Boolean
+    Public Overridable Function p_bIsvallid() As Boolean Implements IXTETO.UI_General.IBrowsableSheetControl.p_bIsVallid
         Return True
     End Function
     Public Overridable Function UpdateDesign_try(ByVal ua As IXTETO.calc.CUpdateArgs) As IXTETO.general.ETryOpenResult
@@ -533,7 +533,7 @@ TheEnd:
         Next
         Return eor
     End Function
-    Public Function Update_try(ByVal ua As IXTETO.calc.CUpdateArgs) As IXTETO.general.ETryOpenResult
+    Public Function Update_try(ByVal ua As IXTETO.calc.CUpdateArgs) As IXTETO.general.ETryOpenResult Implements IXTETO.general.IUpdateBubbleConsumer.Update_try
         Dim eor As IXTETO.general.ETryOpenResult = IXTETO.general.ETryOpenResult.OK
         ' Re-entrant calls, and calls while the update suspender is set, do nothing and return OK.
         ' m_bUpdating stops an update that is triggered from inside this one from running again.
@@ -707,13 +707,13 @@ TheEnd:
     Public Function MakeDocumentForPrinting(ByVal pd As System.Drawing.Printing.PrintDocument, ByVal iWidth As Integer) As Object Implements IXTETO.UI_General.IBrowsableSheetControl.MakeDocumentForPrinting
         Return Nothing
     End Function
-    Public ReadOnly Property p_sDisplayAddress() As String Implements IXTETO.UI_General.ISheetControl.p_sDisplayAddress
+    Public ReadOnly Property p_sDisplayAddress() As String Implements IXTETO.UI_General.IBrowsableSheetControl.p_sDisplayAddress
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As IXTETO.calc.CUpdateArgs)
+    Public Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As IXTETO.calc.CUpdateArgs) Implements IXTETO.UI_General.ISheetControl.MarkNonGarbage
         Dim pr As CPara
         For Each pr In p_zParas
             pr.MarkNonGarbage(idGarbageCollectionCycle)
@@ -737,10 +737,10 @@ TheEnd:
 
     Public Event Event_CalculationInvalidated As IXTETO.UI_General.EventType_CalculationInvalidated Implements IBrowsableSheetControl.Event_CalculationInvalidated
 
-    Public Sub Event_MissedRecalc() Implements IBrowsableSheetControl.Event_BadRecalc
+    Public Sub Event_MissedRecalc() Implements IXTETO.UI_General.ISheetControl.Event_MissedRecalc
     End Sub
 
-    Public ReadOnly Property p_sWinName() As String
+    Public ReadOnly Property p_sWinName() As String Implements IXTETO.UI_General.IBrowsableSheetControl.p_sWinName, IXTETO.UI_Commands.ICmdHandler.p_sWinName
         Get
             Return MyBase.p_sWinName
         End Get

@@ -44,7 +44,7 @@ Public Class WNameAndHint
 #Region " Implementation "
     Private m_bChangedByUser As Boolean = False
     Private m_sLastAcceptedName As String
-    Private m_NameLabling As ENameLabeling = ENameLabeling.None
+    Friend m_NameLabling As ENameLabeling = ENameLabeling.None
     Private m_env As IXTETO.Store.CStore
 
 #Region " Init "

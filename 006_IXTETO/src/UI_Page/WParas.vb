@@ -529,9 +529,10 @@ Class WParas
 			ReviewParaMargins()
 		End Set
 	End Property
-	Private m_bColSplitsDraggable As Boolean = True
+	Friend m_bColSplitsDraggable As Boolean = True
+	Friend m_iPrefferedHeight As Integer
 
-	Private m_SplitRollover As EDraggableSplit = EDraggableSplit.None
+	Friend m_SplitRollover As EDraggableSplit = EDraggableSplit.None
 	''' <summary>
 	''' Repaints only when the hovered split actually changes, not on every mouse move.
 	''' </summary>

@@ -211,7 +211,7 @@ Friend Class WGenericDlg_EPContainer_Neww
     Private Sub SetEpHostFromButton(ByVal nb As CNewBtn)
         SetHost(nb.m_ep)
 
-        nb.m_ep.DoPropertyPageWork(Me, EEPStringRequests.AddPropertiesParagraphs, "")
+        nb.m_ep.DoPropertyPageWork(Me, EEPStringRequests.AddPropertyParagraphs, "")
 
         m_nbCurrent = nb
 
@@ -512,7 +512,7 @@ Friend Class WGenericDlg_EPContainer_EditProperties
 
         ' Paragraphs arrive through AddPropertiesParagraph as tabs, so enabling and naming come
         ' after this call to cover every tab.
-        epHost.DoPropertyPageWork(Me, EEPStringRequests.AddPropertiesParagraphs, "")
+        epHost.DoPropertyPageWork(Me, EEPStringRequests.AddPropertyParagraphs, "")
 
         ReviewButtenEnabling()
 

@@ -66,7 +66,7 @@ Module modPage
 
             ' D gets no key field here; Change_Page_DataDesign_one adds it.
             etD.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("ListOf_A", EDataType.CompRefCol, etA), 0))
-            design.ApplyChanges_Att_Vali(store, store.m_dbs.m_DataDictionary, EVolume.Schema, res)
+            design.ApplyChanges_Att_Vali(store, store.m_dbs.m_DataDictionary, EVolume.Quiet, res)
         End With
     End Sub
     'test that item removing works well for changing columns
@@ -102,7 +102,7 @@ Module modPage
             etD.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("SoloOf_A", EDataType.CompRefSolo, etA), 0))
             etD.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("SoloOf_A2", EDataType.CompRefSolo, etA), 0))
 
-            design.ApplyChanges_Att_Vali(store, store.m_dbs.m_DataDictionary, EVolume.Schema, res)
+            design.ApplyChanges_Att_Vali(store, store.m_dbs.m_DataDictionary, EVolume.Quiet, res)
         End With
     End Sub
 

@@ -12,5 +12,8 @@ Module modUIPage
 
     Friend g_debugcount As Integer = 0
 
+    Friend Const k_sCheckStateType_Page As String = "Page"
+    Friend Const k_sCheckStateType_ParaMenu As String = "ParaMenu"
+
 End Module
 End Namespace

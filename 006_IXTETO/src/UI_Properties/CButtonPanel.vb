@@ -107,6 +107,7 @@ Friend Class CButtonPanel
 End Class
 Friend Class CRelational_Child
 	Inherits Properties.CRelational
+	Private c_relationalWindow As WRelational
 
 	Friend Overrides Function MakeCheckState() As TestScript.CCheckState
 		Dim cs As TestScript.CCheckState = MyBase.MakeCheckState()

@@ -16,7 +16,7 @@ Namespace UI_Properties
         Const m_xDefaultLabelWidth As Double = 1
 
         Protected WithEvents c_edit As IMyControl
-        Private m_PropertyDef As CPIDDef = Nothing
+        Friend m_PropertyDef As Properties.CPropertyDef = Nothing
 
         Public ReadOnly Property p_idProperty() As Integer
             Get
@@ -33,7 +33,7 @@ Namespace UI_Properties
             SetAllMargins(4)
         End Sub
 
-        Dim m_value As Object = Nothing
+        Friend m_value As Object = Nothing
         Dim m_LastAcceptedValue As Object = Nothing
 
         Private Sub AcceptCurrentValue()

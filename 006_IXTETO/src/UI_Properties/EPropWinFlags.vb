@@ -9,5 +9,7 @@ Namespace UI_Properties
         HideTitle = &H4
         ContinuousWholeObjectCheck = &H8
         ObjectCreationMode = &H10
+        Resizable = &H20
+        ElemStyle = &H40
     End Enum
 End Namespace

@@ -12,6 +12,7 @@ Friend Class WGenericDlg_ObjectProperties
 	Inherits WGenericDlg
 	
 	Private m_PropTarget As IPropTarget
+	Private c_Properties As WProperties
 	Private m_PropertiesWindowMode As EPropertiesWindowMode = EPropertiesWindowMode.Change
 
     ''' <summary>

@@ -224,7 +224,7 @@ Partial Class WProperties
     Private m_bAutoUpdateTargets As Boolean = False
     Private m_PageStyle As EPageStyle = EPageStyle.Controls
     Friend m_bContinuousCheck As Boolean = False
-    Private m_bObjectCreationMode As Boolean = False
+    Friend m_bObjectCreationMode As Boolean = False
     Private m_sChangeRejectionMessage As String = ""
     Friend Event Event_PropertyValueChangedByUser As IXTETO.general.EventType_NoArgs
     Private Sub OnPropertyValueChangedByUser(ByVal e As EventArgs)
@@ -329,7 +329,7 @@ Partial Class WProperties
         End If
         page.Dock = DockStyle.Fill
     End Sub
-    Dim m_env As IXTETO.general.CEnvirons
+    Dim m_env As IXTETO.calc.IEnv
     Dim m_store As IXTETO.Store.CStore
 
     ''' <summary>
@@ -341,10 +341,10 @@ Partial Class WProperties
         m_env = store
         c_HelpPnl.Init(store)
 
-        m_bAutoUpdateTargets = gIsSet(Flags, EPropWinFlags.AutoUpdateSelectedObjects)
-        m_bContinuousCheck = gIsSet(Flags, EPropWinFlags.ContinuousCheck)
+        m_bAutoUpdateTargets = gIsSet(Flags, EPropWinFlags.AutoUpdateTarget)
+        m_bContinuousCheck = gIsSet(Flags, EPropWinFlags.ContinuousWholeObjectCheck)
 
-        If gIsSet(Flags, EPropWinFlags.TableVersion) Then
+        If gIsSet(Flags, EPropWinFlags.TableStyle) Then
             m_PageStyle = EPageStyle.Table
         Else
             m_PageStyle = EPageStyle.Controls
@@ -352,7 +352,7 @@ Partial Class WProperties
 
         m_bObjectCreationMode = gIsSet(Flags, EPropWinFlags.ObjectCreationMode)
 
-        If gIsSet(Flags, EPropWinFlags.ShowNoTitle) Then
+        If gIsSet(Flags, EPropWinFlags.HideTitle) Then
             c_lblTitle.Height = 0
         End If
 

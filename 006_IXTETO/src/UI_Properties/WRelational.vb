@@ -19,9 +19,9 @@ Partial Friend Class WRelational
     Private m_Relational As IXTETO.Properties.IRelational
     Private m_RelationalState As ERelationalState
     Private m_ivT As Integer
-    Private m_ivH As Integer
+    Friend m_ivH As Integer
     Private m_ivL As Integer
-    Private m_ivW As Integer
+    Friend m_ivW As Integer
 
     Friend Function MakeCheckState() As TestScript.CCheckState
         Dim cs As TestScript.CCheckState = New TestScript.CCheckState("WRelational")

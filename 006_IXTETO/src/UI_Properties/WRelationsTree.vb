@@ -10,6 +10,9 @@ Imports TestScript
 Namespace UI_Properties
     Partial Friend Class WRelationsTree
         Inherits CMargined
+        Private m_wrFocus As WRelational
+        Private m_wrSelected As WRelational
+        Private m_ddi As CDataDictionaryImg
         Friend Event Event_PreferredRectChanged As EventType_NoArgs
         Friend Event Event_PropertiesRequested As EventType_PropertiesRequested
         Friend Event Event_SelectionChanged As EventType_NoArgs
@@ -43,8 +46,8 @@ Namespace UI_Properties
         End Sub
         Sub New()
         End Sub
-        Private m_sChangeRejectionMessage As String = ""
-        Private m_linkdescChangeRejectionHelp As CLinkDesc = Nothing
+        Friend m_sChangeRejectionMessage As String = ""
+        Friend m_linkdescChangeRejectionHelp As CLinkDesc = Nothing
         Friend Sub SetChangeRejectionMessageAndHelpLink(ByVal sMsg As String, ByVal linkdescHelp As CLinkDesc)
             m_sChangeRejectionMessage = sMsg
             m_linkdescChangeRejectionHelp = linkdescHelp

@@ -24,6 +24,14 @@ Namespace UI_Ref
         Private m_bBrowseInProgress As Boolean = False
 
         Protected WithEvents m_DropDown As WDropDown
+        Protected m_CmdManger As UI_Commands.CCmdManager
+        Protected m_env As calc.IEnv
+        Protected m_AccessMode As EAccessMode
+        Private m_MenuListSpec As CMenuListSpec
+        Friend MustOverride Sub Cmd_Clear()
+        Friend MustOverride ReadOnly Property p_etReftype() As CElementType
+        Public MustOverride Function Event_SelectedRefChanged_val(ByVal eiidRef As CEIID) As EOpenResult
+        Public MustOverride ReadOnly Property p_eiidHost() As CEIID
 
         ' AgrReference to be displayed
         Protected WithEvents m_eiidTarget As CEIID
@@ -104,7 +112,7 @@ Namespace UI_Ref
             If Not Me.m_DropDown Is Nothing Then Me.m_DropDown.ClearWinName()
         End Sub
 
-        Public ReadOnly Property p_sWinName() As String
+        Public ReadOnly Property p_sWinName() As String Implements ICmdHandler.p_sWinName
             Get
                 ' The cast reaches the CMargined name. This property hides it, so calling
                 ' p_sWinName on Me would return here.
@@ -541,6 +549,7 @@ Namespace UI_Ref
     ' Shows a Target Field
     Friend MustInherit Class CEditControl_Bindable_DropDownRef_Bound
         Inherits CEditControl_Bindable_DropDownRef
+        Private m_fidTarget As Integer
 
 
         Public Sub ListedRef_ActionHandler(ByVal context As Object)
@@ -761,7 +770,7 @@ Namespace UI_Ref
         End Function
 
         ''' <summary> returns my mechanical value in machine independent form </summary>
-        Public ReadOnly Property p_Value() As Object
+        Public ReadOnly Property p_Value() As Object Implements IMyControl.p_Value
             Get
                 Return Me.m_eiidTarget
             End Get

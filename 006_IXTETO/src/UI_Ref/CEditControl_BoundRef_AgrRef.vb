@@ -20,6 +20,9 @@ Namespace UI_Ref
         Private WithEvents m_DropDown As WDropDown
         Private m_bEditInProgress As Boolean = True
         Private m_FormatAsLink As UI_General.EFormatAsLink = UI_General.EFormatAsLink.Yes
+        Private m_CmdManger As UI_Commands.CCmdManager
+        Private m_env As calc.IEnv
+        Private m_AccessMode As EAccessMode
 
         Public Overrides Sub ClearHost()
             ' Dropping the target here means MarkNonGarbage no longer keeps it alive once the host
@@ -100,7 +103,7 @@ Namespace UI_Ref
             If Not m_DropDown Is Nothing Then m_DropDown.ClearWinName()
         End Sub
 
-        Public ReadOnly Property p_sWinName() As String
+        Public ReadOnly Property p_sWinName() As String Implements UI_Commands.ICmdHandler.p_sWinName
             Get
                 Return MyBase.p_sWinName
             End Get
@@ -444,9 +447,9 @@ Namespace UI_Ref
             End If
             If bTargetControlHasFocus Then
                 Select Case CmdId
-                    Case Msg.EMenuId.mnuidBrowseList
+                    Case ERefCommands.Browse
                         Cmd_Browse_Validator()
-                    Case Msg.EMenuId.mnuidClear
+                    Case ERefCommands.Clear
                         Cmd_Clear()
                 End Select
                 'staying in edit mode after cmd complete looks strange.
@@ -573,14 +576,14 @@ Namespace UI_Ref
                     ' True only with read-write access. Browse and Clear are enabled only then.
                     Dim bCannnotEditReadonly As Boolean = (m_AccessMode = EAccessMode.AccessReadWrite)
 
-                    m_CmdManger.SetCmdEnableState(Msg.EMenuId.mnuidBrowseList, bCannnotEditReadonly)
+                    m_CmdManger.SetCmdEnableState(ERefCommands.Browse, bCannnotEditReadonly)
 
                     ' Only show the commands if the object is not em pty
-                    m_CmdManger.SetCmdEnableState(Msg.EMenuId.mnuidClear, bHaveAValidReference And bCannnotEditReadonly)
+                    m_CmdManger.SetCmdEnableState(ERefCommands.Clear, bHaveAValidReference And bCannnotEditReadonly)
                 Else
                     ' Outside the control, Browse is hidden and Clear is disabled.
-                    m_CmdManger.SetCmdMenuItemVisibility(Msg.EMenuId.mnuidBrowseList, False)
-                    m_CmdManger.SetCmdEnableState(Msg.EMenuId.mnuidClear, False)
+                    m_CmdManger.SetCmdMenuItemVisibility(ERefCommands.Browse, False)
+                    m_CmdManger.SetCmdEnableState(ERefCommands.Clear, False)
                 End If
             End If
         End Sub

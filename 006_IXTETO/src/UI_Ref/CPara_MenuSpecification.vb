@@ -15,6 +15,8 @@ Namespace UI_Ref
         Friend c_lblSublistName As New CLabel
         Friend c_lblExp As New CLabel
         Private m_idWinName As Integer = 0
+        Private m_env As calc.IEnv
+        Private m_odContext As calc.IObjDef
 
         Public Property p_sMenuName() As String
             Get

@@ -206,10 +206,10 @@ Friend Module modRef
     ''' </summary>
     Friend Sub RegisterCmdManagers(ByVal store As CStore, ByVal cmr As UI_Commands.CCmdManager_Repository)
         g_cmControlAgrRef = New UI_Commands.CCmdManager(Nothing, "AgRef", "Reference", GetType(ERefCommands))
-        g_cmControlAgrRef.aAddCommand("Load", ERefCommands.Load, ECommandIDFlags.CIDF_Nothing, UI_Commands.ECmdType.Click, Keys.None, "")
+        g_cmControlAgrRef.aAddCommand("Load", ERefCommands.Browse, ECommandIDFlags.CIDF_Nothing, UI_Commands.ECmdType.Click, Keys.None, "")
         g_cmControlAgrRef.aAddCommand("Clear", ERefCommands.Clear, ECommandIDFlags.CIDF_Nothing, UI_Commands.ECmdType.Click, Keys.None, "")
         g_cmControlAgrRef.AddSeparator("")
-        g_cmControlAgrRef.AddHelpMenuItem(store, modHelp.k_linkdescHelpLink_AgrRef_Intro, ERefCommands.Help, "", UI_Commands.EEnableType.GlobalHelp)
+        g_cmControlAgrRef.AddHelpMenuItem(store, modHelp.k_linkdescHelpLink_AgrRef_Intro, ERefCommands.HelpWithAgrRefs, "", UI_Commands.EEnableType.GlobalHelp)
         g_cmControlAgrRef.AddSeparator("")
         cmr.RegisterCmdManagerWithougToolBar(g_cmControlAgrRef)
     End Sub

@@ -17,6 +17,7 @@ Namespace UI_Ref
             End If
             MyBase.Dispose(disposing)
         End Sub
+        Private components As System.ComponentModel.IContainer
 
         Private c_lbHint As New CLabel
         Friend WithEvents c_pnlSingle As New CPanel

@@ -455,7 +455,7 @@ Friend Class CTreeView_LocationTree
     End Sub
 
 
-    Public ReadOnly Property p_sWinName() As String
+    Public ReadOnly Property p_sWinName() As String Implements UI_Commands.ICmdHandler.p_sWinName
         Get
             Return MyBase.p_sWinName
         End Get

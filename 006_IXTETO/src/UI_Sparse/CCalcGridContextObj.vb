@@ -54,13 +54,13 @@ Friend Class CCalcGridContextObj
 
 	End Function
 
-	ReadOnly Property p_ObjDef() As calc.IObjDef
+	ReadOnly Property p_ObjDef() As calc.IObjDef Implements calc.IObj.p_ObjDef
 		Get
 			Return m_objDef
 		End Get
 	End Property
 
-	ReadOnly Property p_objGhost() As calc.IObj
+	ReadOnly Property p_objGhost() As calc.IObj Implements calc.IObj.p_objGhost
 		Get
 			Return Me
 		End Get
@@ -72,7 +72,7 @@ Friend Class CCalcGridContextObj
 		End Get
 	End Property
 
-	ReadOnly Property p_sInstanceTitle() As String
+	ReadOnly Property p_sInstanceTitle() As String Implements calc.IObj.p_sInstanceTitle
 		Get
 			Return ""
 		End Get
@@ -82,7 +82,7 @@ Friend Class CCalcGridContextObj
 	''' The key is the two unique IDs joined by a dot. For example, column 12 and row 40 give
 	''' "12.40".
 	''' </summary>
-	ReadOnly Property p_sUniqueKey() As String
+	ReadOnly Property p_sUniqueKey() As String Implements calc.IObj.p_sUniqueKey
 		Get
 			Return (m_eiidX.p_iUniqueID).ToString & "." & m_eiidY.p_iUniqueID.ToString
 

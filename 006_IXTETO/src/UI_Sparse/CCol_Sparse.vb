@@ -12,6 +12,8 @@ Friend MustInherit Class CCol_Sparse
         ' Sparse columns ignore sorter clicks, so they are never sorted by the header.
         Return
     End Sub
+    Public MustOverride ReadOnly Property p_SparseType() As ESparseType
+    Public MustOverride ReadOnly Property p_sKey() As String
     Public Overridable Sub Review_Label()
 
     End Sub

@@ -10,6 +10,7 @@ Imports IXTETO.Element
 Namespace UI_Sparse
 Partial Class CCol_Sparse_Bound
     Inherits CCol_Sparse
+    Friend m_pdBound As IPropDef
     ''' <summary>
     ''' The column label follows the bound property's name. It is left alone when no property is
     ''' bound.

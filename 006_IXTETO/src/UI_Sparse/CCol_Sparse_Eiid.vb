@@ -10,6 +10,7 @@ Imports IXTETO.Element
 Namespace UI_Sparse
 Partial Class CCol_Sparse_Eiid
     Inherits CCol_Sparse
+    Friend m_eiid As CEIID
     ''' <summary>
     ''' The label follows the eiid's reference text. Unlike p_sKey, this needs m_eiid to be set.
     ''' </summary>

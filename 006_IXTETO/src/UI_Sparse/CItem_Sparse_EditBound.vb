@@ -32,7 +32,7 @@ Friend Class CItem_Sparse_EditBound
 				Dim eiid As Element.CEIID = seRow.m_eiid
 
 				If Element.IsEiidOccupied(eiid) Then
-					Return eiid.p_e.get_p_field(seCol.m_pdBound.p_id)
+					Return eiid.p_e.p_field(seCol.m_pdBound.p_id)
 				End If
 			End If
 		End If

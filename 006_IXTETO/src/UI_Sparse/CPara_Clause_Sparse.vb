@@ -54,7 +54,7 @@ Namespace UI_Sparse
         ''' </summary>
         Public Overridable Sub SetGrid(ByVal sg As WSparseGrid)
             c_main = sg
-            Me.SetLayout_Control(sg, UI_Clause.EParaLayout.TopDown)
+            Me.SetLayout_Control(sg, UI_Clause.EParaLayout.TopDown, UI_Page.EParaLayoutFlags.None)
             sg.m_named_Parent = Me
             Me.Controls.Add(sg)
         End Sub 'SetGrid

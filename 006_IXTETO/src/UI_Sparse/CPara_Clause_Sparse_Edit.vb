@@ -172,6 +172,9 @@ Namespace UI_Sparse
         Protected m_SparseDesc_Edit As CSparseDesc_Edit
         Private m_DefaultRenderableData As Object
         Private m_CellFormatter As CFormatter 'hold static version of formatter to use for all cells
+        Private m_fTarget As CField
+        Private m_eiidBoundTo As CEIID
+        Private m_etSetAsManaged As CElementType
 
 #End Region
 #Region " Setup "
@@ -417,7 +420,7 @@ Namespace UI_Sparse
                                     'transaction suystem attached to the host eiid.
                                     'the change below will result in transaction abandoment, ingnoring the change on the cell but keeping the add
                                     sRow = p_RowSparse(irow)
-                                    ccolEiid = Me.Item(icol)
+                                    ccolEiid = Me.p_Col(icol)
                                     If sRow IsNot Nothing And ccolEiid IsNot Nothing Then
                                         ' eiidX is the existing entry at this X/Y pair. It is
                                         ' Nothing when no entry exists yet, and the action is
@@ -671,7 +674,7 @@ Namespace UI_Sparse
             Dim eiidRV As CEIID
 
             sRow = Me.p_RowSparse(iRow)
-            ccol = Me.Item(iCol)
+            ccol = Me.p_Col(iCol)
             If sRow IsNot Nothing And ccol IsNot Nothing Then
                 eiidRV = GetEiidFromSparseList(ccol.m_eiid, sRow.m_eiid)
             Else

@@ -43,7 +43,7 @@ Friend Class CRow_Sparse
 	''' Updates only the columns listed in cup and stops at the first cell reporting Disconnected or
 	''' NoReadableSession. Every other cell result, failures included, leaves the row result OK.
 	''' </summary>
-	Friend Function Update_try(ByVal ua As calc.CUpdateArgs, ByVal cup As CColUpdatePattern) As ETryOpenResult
+	Friend Function Update_try(ByVal ua As calc.CUpdateArgs, ByVal cup As IXTETO.Element.CColUpdatePattern) As ETryOpenResult
 
 		'
 		' called from self and CCell..

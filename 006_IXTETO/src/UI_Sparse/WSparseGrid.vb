@@ -15,14 +15,19 @@ Friend MustInherit Class WSparseGrid
 	Inherits UI_General.WEGrid
 
 	Public m_sd As CSparseDesc 'can be null!
+	Private m_zReadyColWidths As Collection
+	Public MustOverride ReadOnly Property p_SparseDesc() As CSparseDesc
+	Public MustOverride ReadOnly Property p_objHost() As IXTETO.calc.IObj
+	Public MustOverride ReadOnly Property p_odHost() As IXTETO.calc.IObjDef
+	Public MustOverride ReadOnly Property p_CellFormatter() As IXTETO.general.CFormatter
 	''' <summary>
 	''' Keyed by the eiid unique-id string. Holds the same rows as the grid and must be kept in step
 	''' by ClearRows and DeleteSparseRow.
 	''' </summary>
 	Private m_zSparseEiidRows As New System.Collections.Hashtable 'CRow_Sparse_Eiid
 	Friend ReadOnly m_weight As UI_General.EWeight
-	Friend m_listX As calc.IListSupplier
-	Friend m_listY As calc.IListSupplier
+	Friend m_listX As UI_Table.CListSupplier
+	Friend m_listY As UI_Table.CListSupplier
 
 	Friend m_etSetAsRow As element.CElementType
 	Private m_etSetAsCol As element.CElementType
@@ -864,7 +869,7 @@ Friend MustInherit Class WSparseGrid
 
 			If UpdateValues_try = ETryOpenResult.OK Then
 
-				Dim uc As UI_Table.CColUpdatePattern = MakeUpdatePattern(ua)
+				Dim uc As IXTETO.Element.CColUpdatePattern = MakeUpdatePattern(ua)
 				' Rows are updated only when at least one column is due, and the display is then
 				' invalidated.
 				If uc.m_xDos.Count > 0 Then
@@ -893,8 +898,8 @@ Friend MustInherit Class WSparseGrid
 	End Function
 
 
-	Friend Function MakeUpdatePattern(ByVal ua As calc.CUpdateArgs) As UI_Table.CColUpdatePattern
-		MakeUpdatePattern = New UI_Table.CColUpdatePattern
+	Friend Function MakeUpdatePattern(ByVal ua As calc.CUpdateArgs) As IXTETO.Element.CColUpdatePattern
+		MakeUpdatePattern = New IXTETO.Element.CColUpdatePattern
 		For Each c As CCol_Sparse In Me.p_zColumns
 			If IsColumnDueForUpdate(c, ua) Then
 				MakeUpdatePattern.AddCol(c)

@@ -229,7 +229,7 @@ Namespace UI_Spin
         Friend m_sName As String = ""
         Friend m_termCondition As CTerm 'This must be peristed in the data dictionary or be self contained.
         Friend m_iWidth As Integer = 0
-        Friend Sub AssureAbsoluteRefs(zCreatedImgs As Collection(Of CCreatedImg))
+        Friend Sub AssureAbsoluteRefs(zCreatedImgs As System.Collections.ObjectModel.Collection(Of CCreatedImg))
             ' With no term there are no references to make absolute.
             If m_termCondition IsNot Nothing Then
                 m_termCondition.AssureAbsoluteRefs(zCreatedImgs)

@@ -12,7 +12,6 @@ Imports IXTETO.UI_Exp_PEJ
 Imports System.ComponentModel
 
 
-#If Framework_UI Then
 
 
 Namespace UI_Spin
@@ -165,11 +164,11 @@ Friend Class WSpinTable
     Private m_objHost As IObj
     'The object definition (ie object type) of the page host.  This is often used to generate or load object from, and it is an easy way 
     'to find the object type.
-    Private m_odHost As CObjDef
+    Private m_odHost As IObjDef
 
 
-    Private m_cmEdit As CManager
-    Private m_cmSpinTable As CManager
+    Private m_cmEdit As CCmdManager
+    Private m_cmSpinTable As CCmdManager
 
 
     ''' <summary>
@@ -1020,4 +1019,3 @@ Friend Class WSpinTable
 
 End Class
 End Namespace
-#End If

@@ -24,8 +24,8 @@ Partial Friend MustInherit Class WTabUp
 Inherits CMargined
 Implements TestScript.ICheckstateSuppler, ITab, IProcessCmdKey
 
-Overridable Function DoPreSaveTemplateActions_val() As EOpenResult
-Return EOpenResult.OK
+Overridable Function DoPreSaveTemplateActions_val() As general.EOpenResult
+Return general.EOpenResult.OK
 End Function
 ''' <summary>
 ''' Handles no keys; returning False leaves every key unhandled here.
@@ -85,8 +85,8 @@ Controls.Add(c)
 AddNewPostionable(New CPositionable(c, EXOrigin.Left, YOrigin, New Point(iRight, yOffset)))
 iRight = iRight + c.Width + 6
 End Sub
-Friend Overridable Function SetRoot_try(ByVal eiid As CEIID) As ETryOpenResult
-Return ETryOpenResult.OK
+Friend Overridable Function SetRoot_try(ByVal eiid As CEIID) As general.ETryOpenResult
+Return general.ETryOpenResult.OK
 End Function
 Friend Overridable Sub Event_Hidden() Implements ITab.Event_Hidden
 'This event is called when the tab is hidden.  E.G.:  a user selects another tab in the tab control.
@@ -106,8 +106,8 @@ Public Sub New(ByVal store As CStore, ByVal env As IEnv)
 m_store = store
 m_env = env
 End Sub
-Public Overridable Function Update_try(ByVal ua As CUpdateArgs) As ETryOpenResult
-Update_try = ETryOpenResult.OK
+Public Overridable Function Update_try(ByVal ua As CUpdateArgs) As general.ETryOpenResult
+Update_try = general.ETryOpenResult.OK
 End Function
 Friend Sub SetCmdManamgerReposotory(ByVal cmr As CCmdManager_Repository) Implements ITab.SetCmdManamgerReposotory
 m_cmr = cmr
@@ -125,8 +125,8 @@ Friend Overridable Sub Event_Removed() Implements ITab.Event_Removed
 End Sub
 Friend Overridable Sub Depopulate() Implements ITab.Depopulate
 End Sub
-Friend Overridable Function AboutToChange_val(ByVal ca As CChangeArgs) As EOpenResult Implements ITab.AboutToChange_val
-Return EOpenResult.OK
+Friend Overridable Function AboutToChange_val(ByVal ca As CChangeArgs) As general.EOpenResult Implements ITab.AboutToChange_val
+Return general.EOpenResult.OK
 End Function
 
 Friend Overridable Sub SetEditMode(ByVal EditMode As EEditMode, ByVal ReformatNow As EReformatNow) Implements ITab.SetEditMode

@@ -17,7 +17,7 @@ Friend MustInherit Class WTabUp_Page
     Friend Overridable Sub DoCommand_Val(ByVal sID As String, ByVal CmdId As Integer, ByVal context As Object) Implements UI_Commands.ICmdHandler.DoCommand_Val
     End Sub
 
-    Public ReadOnly Property p_sWinName() As String
+    Public ReadOnly Property p_sWinName() As String Implements UI_Commands.ICmdHandler.p_sWinName
         Get
             Return CType(Me, UI_Page.CMargined).p_sWinName
         End Get

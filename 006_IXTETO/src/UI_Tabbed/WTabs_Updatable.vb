@@ -46,7 +46,7 @@ Namespace UI_Tabbed
             End Get
         End Property
         'EDIT MODE functions
-        Dim m_EditMode As UI_General.EEditMode = UI_General.EEditMode.Normal
+        Protected m_EditMode As UI_General.EEditMode = UI_General.EEditMode.Normal
         ''' <summary>
         ''' Every tab control must implement ITab, or the cast throws. The control is invalidated
         ''' even when it is not reformatted.
@@ -233,7 +233,7 @@ Namespace UI_Tabbed
             End Select
 
         End Sub
-        Public ReadOnly Property p_sWinName() As String
+        Public ReadOnly Property p_sWinName() As String Implements UI_Commands.ICmdHandler.p_sWinName
             Get
                 ' This cast requires the container to derive from CMargined.
                 Return DirectCast(Me, UI_Page.CMargined).p_sWinName

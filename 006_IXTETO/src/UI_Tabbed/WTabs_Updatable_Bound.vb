@@ -59,6 +59,7 @@ Public Overridable Function GetHelpButton() As CHelpBtn
 Return Nothing
 End Function
 Protected m_HelpButton As CHelpBtn
+Protected m_postionalbleHelpButton As CPositionable
 Public Function AddHelpButton() As CPositionable
 m_HelpButton = GetHelpButton()
 If m_HelpButton IsNot Nothing Then

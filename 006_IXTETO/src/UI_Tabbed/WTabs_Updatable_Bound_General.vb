@@ -28,6 +28,11 @@ Namespace UI_Tabbed
         End Enum
         Private m_FCH As EFCH_Views
 
+        Public Sub New(ByVal store As Store.CStore, ByVal env As IEnv, ByVal EditMode As EEditMode)
+            MyBase.New(store, env)
+            SetEditMode(EditMode, EReformatNow.Yes)
+        End Sub
+
         Public Sub SetFrontAndCenterHelp(ByVal FCH As EFCH_Views)
             If m_FCH <> FCH Then 'Within the if statement so as to only set the help when the state changes
                 Select Case FCH

@@ -111,6 +111,10 @@ Namespace UI_Tabbed
             End Get
         End Property
 
+        Private m_postionalbleNewView As UI_Page.CPositionable
+        Private m_postionalbleNewTable As UI_Page.CPositionable
+        Private m_postionalbleRefresh As UI_Page.CPositionable
+
         Public Sub New(ByVal store As Store.CStore, ByVal env As calc.iEnv)
             MyBase.new(store, env)
 

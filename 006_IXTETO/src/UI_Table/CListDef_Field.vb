@@ -39,7 +39,7 @@ Friend Class CListDef_Field
     Public Overrides ReadOnly Property p_pdReal() As IPropDef
         Get
             If Not m_odRoot Is Nothing Then
-                p_pdReal = m_odRoot.p_PropDef(m_fid)
+                p_pdReal = m_odRoot.p_Prop(m_fid)
             End If
         End Get
     End Property
@@ -114,7 +114,7 @@ Friend Class CListDef_Field
     ''' </summary>
     Public Overrides Function DoIsVallid() As Boolean
         If Not m_odRoot Is Nothing Then
-            DoIsVallid = (Not (m_odRoot.p_PropDef(m_fid) Is Nothing))
+            DoIsVallid = (Not (m_odRoot.p_Prop(m_fid) Is Nothing))
         End If
     End Function
 
@@ -131,7 +131,7 @@ Friend Class CListDef_Field
     Friend Overrides Function GetListObjTypeWithCheck(ByVal env As IEnv) As IXTETO.Element.CElementType
         If Not m_odRoot Is Nothing Then
             Dim pd As IXTETO.calc.IPropDef
-            pd = m_odRoot.p_PropDef(m_fid)
+            pd = m_odRoot.p_Prop(m_fid)
             If Not pd Is Nothing Then
                 Dim odResult As IObjDef
                 odResult = pd.p_RefObjDef

@@ -132,7 +132,7 @@ Friend Class CListDef_Term
     ''' element type directly, or the host element type of a row context; otherwise it returns
     ''' Nothing.
     ''' </summary>
-    ReadOnly Property p_etList(ByVal env As IEnv) As IXTETO.Element.CElementType
+    Default ReadOnly Property p_etList(ByVal env As IEnv) As IXTETO.Element.CElementType
         Get
             Dim et_Renamed As IXTETO.Element.CElementType
             If (Not m_odRoot Is Nothing) And (Not m_termList Is Nothing) Then

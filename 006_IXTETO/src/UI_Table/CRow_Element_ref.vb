@@ -156,7 +156,7 @@ Namespace UI_Table
         End Function
 
 
-        Friend ReadOnly Property p_objGhost() As IXTETO.calc.IObj
+        Friend ReadOnly Property p_objGhost() As IXTETO.calc.IObj Implements IXTETO.calc.IObj.p_objGhost
             Get
                 Return p_eiidRowHost
             End Get
@@ -239,7 +239,7 @@ Namespace UI_Table
             End If
         End Sub
 
-        Public ReadOnly Property p_sInstanceTitle() As String
+        Public ReadOnly Property p_sInstanceTitle() As String Implements IXTETO.calc.IObj.p_sInstanceTitle
             Get
                 If p_eiidRowHost IsNot Nothing Then
                     Return p_eiidRowHost.p_sInstanceTitle
@@ -260,7 +260,7 @@ Namespace UI_Table
         ''' NoReadableSession, and other cell results are treated as OK.
         ''' </summary>
         Friend Function Update_try(ByVal ua As IXTETO.calc.CUpdateArgs, _
-                        ByVal cup As CColUpdatePattern, _
+                        ByVal cup As IXTETO.Element.CColUpdatePattern, _
                         ByVal RenderDataUpdatePolicy As IXTETO.Datagrid.ERenderDataUpdatePolicy _
                         ) As IXTETO.general.ETryOpenResult
             'do not reallocate cells as have to match columns nothing is deleted
@@ -313,6 +313,7 @@ Namespace UI_Table
         End Sub
 
 
+        Protected m_elementgridParent As WElementGrid
         Public Sub New(ByVal elementgridParent As WElementGrid)
             m_elementgridParent = elementgridParent
         End Sub
@@ -510,7 +511,7 @@ Namespace UI_Table
             MarkAsNonGarbage(idGarbageCollectionCycle)
         End Sub
 
-        Public ReadOnly Property p_ObjDef() As IXTETO.calc.IObjDef
+        Public ReadOnly Property p_ObjDef() As IXTETO.calc.IObjDef Implements IXTETO.calc.IObj.p_ObjDef
             Get
                 Return m_elementgridParent.m_ObjDef_RowContext
             End Get
@@ -526,7 +527,7 @@ Namespace UI_Table
             End Get
         End Property
 
-        Public ReadOnly Property p_sUniqueKey() As String
+        Public ReadOnly Property p_sUniqueKey() As String Implements IXTETO.calc.IObj.p_sUniqueKey
             Get
                 If p_eiidRowHost IsNot Nothing Then
                     ' The "r" prefix keeps row keys apart from the host's own key. Rows without a

@@ -500,7 +500,7 @@ Friend MustInherit Class CViewItem_Column
         ElseIf dtFix = calc.EDataType.D8 Then
             Return New UI_Format.CFormatterDate(sTypedFormat)
         ElseIf dtFix = calc.EDataType.Enumeration Then
-            Dim en As Element.CEnumType = m_store.m_dbs.m_DataDictionary.GetEnumType(dt.p_uidEnum)
+            Dim en As Element.CEnumType = m_store.m_dbs.m_DataDictionary.p_EnumType(dt.p_uidEnum)
             general.GAssert(Not en Is Nothing)
             Return New Store.CFormatter_CEnum(en)
         ElseIf dtFix = calc.EDataType.Float Then
@@ -513,7 +513,7 @@ Friend MustInherit Class CViewItem_Column
             Return New general.CFormatter_str(general.ETextControlSize.AsPerFormat, sTypedFormat, dt.p_StrLen)
 
         ElseIf dtFix = calc.EDataType.AggReference Or dtFix = calc.EDataType.Obj Then
-            Return New IXTETO.UI_Ref.CFormatter_BoundAgrRef(Me.m_store)
+            Return New IXTETO.UI_Ref.CFormatter_BoundAgrRef(Me.m_store, sTypedFormat)
 
         ElseIf dtFix = calc.EDataType.CompRefSolo Then
             Dim f As general.CFormatter = Nothing
@@ -530,7 +530,7 @@ Friend MustInherit Class CViewItem_Column
             ' sTypedFormat must not be Nothing here. A format that starts with "L" and contains
             ' "T" selects the implicit-link formatter.
             If sTypedFormat.Length > 0 AndAlso sTypedFormat(0) = "L"c And sTypedFormat.Contains("T") Then
-                Return New UI_Clause.CFormatter_ImplicitLink("")
+                Return New UI_Clause.CFormatter_ImplicitLink()
             Else
                 Return New IXTETO.UI_General.CFormatter_ObjList(sTypedFormat)
             End If

@@ -779,7 +779,7 @@ Namespace UI_Table
             If b Then
                 Dim id As Int32 = br.ReadInt32
                 If etContext IsNot Nothing Then
-                    m_pdBound = etContext(id)
+                    m_pdBound = etContext.p_Prop(id)
                 End If
             Else
                 m_pdBound = Nothing

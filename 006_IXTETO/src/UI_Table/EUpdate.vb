@@ -8,6 +8,11 @@ Namespace UI_Table
         None
         Calc
         Bind
+        CalcAndBind = Calc Or Bind
+        All = CalcAndBind
+        CalcsAndContent = CalcAndBind
+        Values = Calc
+        ValueSeperators = Bind
     End Enum
 
 End Namespace

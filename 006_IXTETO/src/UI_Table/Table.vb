@@ -424,6 +424,7 @@ Namespace UI_Table
             Return New CDataType(EDataType.Err)
         End Function
 
+        Protected m_elementgridParent As WElementGrid
         Friend Sub SetElementGridParent(ByVal elementgridParent As WElementGrid)
             m_elementgridParent = elementgridParent
         End Sub
@@ -677,7 +678,7 @@ Namespace UI_Table
             Return ceRi
         End Function
 
-        ReadOnly Property p_bIsVallid(ByVal db As IXTETO.Element.CDataBase) As Boolean
+        ReadOnly Property p_bIsVallid(ByVal db As IXTETO.Element.CDataBase) As Boolean Implements IXTETO.Element.ITryer.p_bIsVallid
             Get
                 ' Valid only while the root object exists and is not flagged invalid.
                 Return (m_objRoot IsNot Nothing) AndAlso (Not m_objRoot.p_IsFlagSet(IXTETO.calc.EObjFlags.Invallid))
@@ -876,11 +877,16 @@ Namespace UI_Table
         Public Sub SetName(ByVal sName As String)
             m_sObjDef = sName
         End Sub
+        Friend MustOverride ReadOnly Property p_odGhost() As IXTETO.calc.IObjDef Implements IXTETO.calc.IObjDef.p_odGhost
+        Default Public MustOverride ReadOnly Property p_Prop(ByVal id As Int32) As IXTETO.calc.IPropDef Implements IXTETO.calc.IObjDef.p_Prop
+        Default Public MustOverride ReadOnly Property p_Prop(ByVal sName As String) As IXTETO.calc.IPropDef Implements IXTETO.calc.IObjDef.p_Prop
+        Public MustOverride ReadOnly Property p_zPropDefs() As Collection Implements IXTETO.calc.IObjDef.p_zPropDefs
     End Class
 
     Partial Friend Class CWholeProp_GridList
         Implements calc.IPropDef
 
+        Private m_Grid As WElementGrid
         Public Sub New(ByVal grid As WElementGrid)
             m_Grid = grid
         End Sub

@@ -499,6 +499,7 @@ Friend Class WElementGrid_R_Calc : Inherits WElementGrid_R
   Public Sub ReloadWithNewTermSupplier(ByVal TermSuplier As ITermSuplier)
     SetTermSuplier(TermSuplier)
   End Sub
+  Private m_TermSupplier As ITermSuplier
   ''' <summary>
   ''' eldOld is the new definition, built before the supplier is replaced. With no supplier it stays
   ''' Nothing.
@@ -558,7 +559,7 @@ Friend Class WElementGrid_R_Calc : Inherits WElementGrid_R
   Public ReadOnly Property p_etDesignedRow() As IXTETO.Element.CElementType
     Get
       If Not m_eld Is Nothing Then
-        Return m_eld.p_etRow(m_env)
+        Return m_eld.p_etList(m_env)
       End If
     End Get
   End Property
@@ -623,7 +624,7 @@ Friend Class CColumn_Element : Inherits IXTETO.Datagrid.CColumn
     End Get
   End Property
 #End Region
-  Private m_egParent As WElementGrid
+  Friend m_egParent As WElementGrid
   Friend Overrides Function MakeNewItem() As Datagrid.CItem
     Return New CItem_Element
   End Function
@@ -682,7 +683,7 @@ Friend Class CColumn_Element : Inherits IXTETO.Datagrid.CColumn
 #End Region
   'does a standard check on the original datatype of the view item
   ' used as a marker to see if a backadd is going to change the type (flag to reread forget and so on)
-  Private m_dtAtCreation As New calc.CDataType(calc.EDataType.none)
+  Friend m_dtAtCreation As New calc.CDataType(calc.EDataType.none)
   Friend Sub ResetTypeAndFormat()
     Dim ev As CViewItem_Column_EV = p_ViewItem_EV
     If Not ev Is Nothing Then
@@ -713,6 +714,7 @@ Friend Class CObjDef_RowContext : Inherits CObjDef
     End Get
   End Property
   Private m_egParent As WElementGrid
+  Private m_etSubContext As IXTETO.Element.CElementType
   Private Sub NullInit(ByVal egParent As WElementGrid)
 
     m_egParent = egParent

@@ -146,7 +146,7 @@ Namespace UI_Table
       End If
     End Function
 
-    Public Shadows Function Update_try(ByVal ua As calc.CUpdateArgs, ByVal ColumnTypes As EUpdate) As ETryOpenResult
+    Public Overloads Function Update_try(ByVal ua As calc.CUpdateArgs, ByVal ColumnTypes As EUpdate) As ETryOpenResult
       Update_try = ETryOpenResult.OK
       Dim cup As CColUpdatePattern = MakeUpdatePattern(ua, ColumnTypes, ERenderDataUpdatePolicy.IfValueDifferent)
       If Not cup Is Nothing Then
@@ -251,7 +251,7 @@ Namespace UI_Table
     End Property
     Public Overloads ReadOnly Property p_RowHeader_Element(ByVal iRow As Integer) As CRow_Header
       Get
-        p_RowHeader_Element = DirectCast(MyBase.Item(iRow), CRow_Header)
+        p_RowHeader_Element = DirectCast(MyBase.p_RowHeader(iRow), CRow_Header)
       End Get
     End Property
 
@@ -347,7 +347,7 @@ Namespace UI_Table
                 zColsToBeReplaced.Add(col)
               Else
                 Changed_replace = True
-                AddExpectedBoundColumn(tagOld.p_pdHardBound.p_id, col.m_ind, col.p_width(CColumn.EWidthType.Aparrant), col.p_bIsMinized)
+                AddExpectedBoundColumn(tagOld.p_pdHardBound.p_id, col.m_ind, col.p_iWidth(CColumn.EWidthType.Aparrant), col.p_bIsMinized)
               End If
             End If
           Else

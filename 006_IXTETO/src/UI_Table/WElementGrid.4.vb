@@ -484,7 +484,7 @@ Namespace UI_Table
             Next
         End Sub
 
-        Public ReadOnly Property p_Col(pd As IPropDef) As CColumn_Element
+        Public Overloads ReadOnly Property p_Col(pd As IPropDef) As CColumn_Element
             Get
                 Dim ce, ceReturn As CColumn_Element
                 For Each ce In p_zColumns

@@ -683,7 +683,7 @@ Namespace UI_Table
          End If
       End Sub
 
-      Private Sub c_cbSummary_Event_OnSelectedItemChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+      Private Sub c_cbSummary_Event_OnSelectedItemChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cbSummary.Event_OnSelectedItemChanged
 
          ReviewSelectionSummary()
 
@@ -850,21 +850,6 @@ Namespace UI_Table
 #End Region
 
 #Region "collapse/expand"
-
-      ''' <summary>
-      ''' Flags showing the state of the collapsing.
-      ''' </summary>
-      <FlagsAttribute()> _
-      Friend Enum EHelpPanel
-         ''' <summary>
-         ''' None is a set bit (1) rather than 0, so it combines and tests like the other flags.
-         ''' </summary>
-         None = 1
-         ElementRows = 2
-         ChangeCrit = 4
-         Column = 8
-         Itemise = 16
-      End Enum
 
 #End Region
 

@@ -275,7 +275,7 @@ Namespace UI_Table
                 Dim colEiid As New Collection
                 ' The array covers every column including minimized ones, one slot per column for
                 ' each selected row.
-                Dim aValues(get_p_iNumColumns(CDataGrid.EIncludeMinimzed.Yes) - 1, cols.Count - 1) As CValueString
+                Dim aValues(p_iNumColumns(CDataGrid.EIncludeMinimzed.Yes) - 1, cols.Count - 1) As CValueString
                 Dim iCount As Integer = 0
                 Dim aString(cols.Count - 1) As String
                 ' Loop thru all Elements that contain at least one selected cell.
@@ -376,8 +376,8 @@ _Exit_function:
                 If iWidth = 1 And iHeigth = 1 Then
                     If iValueArrayWidth > 1 Then
                         iWidth = iValueArrayWidth
-                        If iXstart + iWidth > get_p_iNumColumns(CDataGrid.EIncludeMinimzed.Yes) Then
-                            iWidth = get_p_iNumColumns(CDataGrid.EIncludeMinimzed.Yes) - iXstart
+                        If iXstart + iWidth > p_iNumColumns(CDataGrid.EIncludeMinimzed.Yes) Then
+                            iWidth = p_iNumColumns(CDataGrid.EIncludeMinimzed.Yes) - iXstart
                         End If
 
                     End If
@@ -414,7 +414,7 @@ _Exit_function:
                                     Dim ceBoundChild As CViewItem_Column_EV_Bound_Child = CType(colI.p_ViewItem_EV, CViewItem_Column_EV_Bound_Child)
                                     If (ceBoundChild.m_pdBound.p_Flags And calc.EPropDefFlags.OnlyRead) = 0 Then
                                         ' Else field is not settable
-                                        Dim fieldImage As New CFieldImg(eiid.p_e.get_p_field(ceBoundChild.m_pdBound.p_id), EImgDepth.None, EImgStength.Stronge)
+                                        Dim fieldImage As New CFieldImg(eiid.p_e.p_field(ceBoundChild.m_pdBound.p_id), EImgDepth.None, EImgStength.Stronge)
                                         bFieldSetSucceded = False
                                         ' Id the value is not of the propper type a weak field is used.
                                         If fieldImage.SetWithObject(value.m_value, IXTETO.Element.CFieldImg.EStrictness.High) Then
@@ -459,7 +459,7 @@ _Exit_function:
                 Next
                 ' The transaction is abandoned if the commit fails, so a paste writes either every
                 ' queued field change or none. The result is True only when the commit reports OK.
-                Return m_store.Transaction_Commit_Att_Vali(tran, , ServerErrorMSg, CStore.ECommitFailureResponse.AbandonTransaction).p_NRC = eNRC.OK
+                Return m_store.Transaction_Commit_Att_Vali(tran, EVolume.Quiet, ServerErrorMSg, CStore.ECommitFailureResponse.AbandonTransaction).p_NRC = eNRC.OK
             End If
             Return True
         End Function
@@ -646,7 +646,7 @@ _Exit_function:
             End If
             ' The command state is read back after the toggle, so it matches what is actually
             ' deployed.
-            m_CmdManager(eCmdEnum.EnableColumnFilters) = Me.p_IsColumnFiltersDeployed
+            m_CmdManager(EFlatListToolBarindex.ColumnFilters) = Me.p_IsColumnFiltersDeployed
         End Sub
 
         Private Sub Cmd_TogleRowHeaderText()

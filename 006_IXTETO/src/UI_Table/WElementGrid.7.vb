@@ -364,8 +364,6 @@ Partial Friend Class WElementGrid
   End Class
 
 
-  Private Class COldLocation
-  End Class
 
 
   Public Class CBoundExpectaion
@@ -403,28 +401,6 @@ Partial Friend Class WElementGrid
     Public m_bMinimized As Boolean = False
 
   End Class
-
-  Private Structure CPaire
-
-
-    Sub New(ByVal eiid As CEIID, ByVal eiidPreferdSeniour As CEIID)
-      Me.m_eiid = eiid
-      Me.m_eiidPreferdSeniour = eiidPreferdSeniour
-    End Sub
-
-    ReadOnly Property p_sLocalInstKey As String
-      Get
-        ' A default CPaire holds Nothing in m_eiid, so reading this key on it throws a
-        ' NullReferenceException.
-        Return Me.m_eiid.p_sLocalInstKey
-      End Get
-    End Property
-
-
-    Private m_eiid As CEIID
-    Private m_eiidPreferdSeniour As CEIID
-
-  End Structure
 
   '------------------
   Public Class CUnique

@@ -38,6 +38,7 @@ Namespace UI_Table
             MyBase.MarkNonGarbage(idGarbageCollectionCycle)
         End Sub
 
+        Private m_FlattenedList As CListSupplier_Field
         ''' <summary>
         ''' Both constructors call this straight after the base constructor. The flattened list is
         ''' therefore in place before SetFdList runs, and it also serves as the grid's list maker.

@@ -103,13 +103,13 @@ Friend Module modTableTest
 		etUserObjects.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("Enum", EDataType.CompRefCol, etEnum), 98005))
 		
 		'write the changes to the database
-		ddi.ApplyChanges_Att_Vali(store, dd, EVolume.kVi, EErrorDisplayedToUser.No)
+		ddi.ApplyChanges_Att_Vali(store, dd, EVolume.Quiet, EErrorDisplayedToUser.No)
 
 	End Sub
 	
 	'give the refs, make field names and value sets to use
 	Private Sub SetTestValues(ByVal store As CStore, ByVal aEiidBBBs() As CEIID, ByVal refsEnum() As CEIID, ByVal e As CElement, ByVal i As Integer, ByVal MakeSub As EMakeSub, Optional ByVal eiidRef As CEIID = Nothing)
-		Dim typeEnum As CEnumTypeDef = e.m_dbs.m_DataDictionary.p_DataType(k_uidEnum)
+		Dim typeEnum As CEnumTypeDef = e.m_dbs.m_DataDictionary.p_EnumType(k_uidEnum)
 		
 		Dim startDate As Date = "2/Jan/2007"
 		' Row i is startDate plus i steps. One step is about 398.6 days (3.4436e14 ticks / 8.64e11
@@ -338,7 +338,7 @@ Friend Sub Change_Table_DataDesign_one(ByVal store As CStore)
 	ddi.DeleteElementTypeImg("etNT_B_")
 	
 	'write the changes to the database
-	ddi.ApplyChanges_Att_Vali(store, dd, EVolume.kVi, EErrorDisplayedToUser.No)
+	ddi.ApplyChanges_Att_Vali(store, dd, EVolume.Quiet, EErrorDisplayedToUser.No)
 End Sub
 
 ''' <summary>
@@ -380,7 +380,7 @@ Friend Sub Change_Table_DataDesign_two (ByVal store As CStore)
 	End If
 	
    'write the changes to the database
-    ddi.ApplyChanges_Att_Vali(store, dd, EVolume.kVi, EErrorDisplayedToUser.No)
+    ddi.ApplyChanges_Att_Vali(store, dd, EVolume.Quiet, EErrorDisplayedToUser.No)
 End Sub
 
 End Module

@@ -18,6 +18,7 @@ Friend Module modUITable
 	Friend Const k_sKeyWord_FilteredList As String = "VisibleElements"
 	Friend Const k_sKeyWord_RowCount As String = "NumberOfRows"
 	Friend Const k_sLink_Cmd_OpenSublist As String = "OpenSublist"
+	Friend Const k_sCheckType_ElementGrid_Selection As String = "ElementGrid_Selection"
 
 	'~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
 	'~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
@@ -81,13 +82,13 @@ Friend Module modUITable
 		cmANewToolbar.aAddCommand("Select All", CInt(EFlatListMenuItemIndex.SelectAll), - 1, ECmdType.Click, Keys.A Or Keys.Control, "")
 
         'Column Menu ============================
-        cmANewToolbar.aAddCommand("Delete Column", CInt(EFlatListMenuItemIndex.DeleteColumn), [Global].g_iImgIndex_ColumnHide, ECmdType.Click, Keys.Delete Or Keys.Shift, "")
-        cmANewToolbar.aAddCommand("Move Column Left", CInt(EFlatListMenuItemIndex.MoveColumnLeft), [Global].g_iImgIndex_ColumnLeft, ECmdType.Click, Keys.Left Or Keys.Alt, "")
-        cmANewToolbar.aAddCommand("Move Column Right", CInt(EFlatListMenuItemIndex.MoveColumnRight), [Global].g_iImgIndex_ColumnRight, ECmdType.Click, Keys.Right Or Keys.Alt, "")
-        cmANewToolbar.aAddCommand("Column Properties", CInt(EFlatListMenuItemIndex.ColumnProperties), [Global].g_iImgIndex_ColumnProperties, ECmdType.Click, Keys.P Or Keys.Control, "")
+        cmANewToolbar.aAddCommand("Delete Column", CInt(EFlatListMenuItemIndex.DeleteColumn), GenericUI.[Global].g_iImgIndex_ColumnHide, ECmdType.Click, Keys.Delete Or Keys.Shift, "")
+        cmANewToolbar.aAddCommand("Move Column Left", CInt(EFlatListMenuItemIndex.MoveColumnLeft), GenericUI.[Global].g_iImgIndex_ColumnLeft, ECmdType.Click, Keys.Left Or Keys.Alt, "")
+        cmANewToolbar.aAddCommand("Move Column Right", CInt(EFlatListMenuItemIndex.MoveColumnRight), GenericUI.[Global].g_iImgIndex_ColumnRight, ECmdType.Click, Keys.Right Or Keys.Alt, "")
+        cmANewToolbar.aAddCommand("Column Properties", CInt(EFlatListMenuItemIndex.ColumnProperties), GenericUI.[Global].g_iImgIndex_ColumnProperties, ECmdType.Click, Keys.P Or Keys.Control, "")
         ' The freeze commands have no shortcut.
-        cmANewToolbar.aAddCommand("Freeze Column", 20, [Global].g_iImgIndex_ColumnProperties, ECmdType.Click, Keys.None, "")
-        cmANewToolbar.aAddCommand("Unfreeze All Columns", 21, [Global].g_iImgIndex_ColumnProperties, ECmdType.Click, Keys.None, "")
+        cmANewToolbar.aAddCommand("Freeze Column", 20, GenericUI.[Global].g_iImgIndex_ColumnProperties, ECmdType.Click, Keys.None, "")
+        cmANewToolbar.aAddCommand("Unfreeze All Columns", 21, GenericUI.[Global].g_iImgIndex_ColumnProperties, ECmdType.Click, Keys.None, "")
 
         cmANewToolbar.AddSeparator("")
 
@@ -98,21 +99,21 @@ Friend Module modUITable
         cmANewToolbar.AddSeparator("")
 
         'Filter Menu ============================
-        cmANewToolbar.aAddCommand("Column Filters", CInt(EFlatListToolBarindex.kiToolBar_Filter), [Global].g_iImgIndex_FilterCols, ECmdType.Toggle, Keys.None, "Filter")
-        cmANewToolbar.aAddCommand("Reapply Filters", CInt(EFlatListToolBarindex.kiToolBar_Refilter), [Global].g_iImgIndex_Refilter, ECmdType.Click, Keys.F2, "Filter")
-        cmANewToolbar.AddHelpMenuItem(store, k_linkdescElementGrid_Filtering, CInt(EFlatListToolBarindex.kiToolbar_FilterHelp), "Filter", EEnableType.GlobalHelp)
+        cmANewToolbar.aAddCommand("Column Filters", CInt(EFlatListToolBarindex.ColumnFilters), GenericUI.[Global].g_iImgIndex_FilterCols, ECmdType.Toggle, Keys.None, "Filter")
+        cmANewToolbar.aAddCommand("Reapply Filters", CInt(EFlatListToolBarindex.ReapplyFilters), GenericUI.[Global].g_iImgIndex_Refilter, ECmdType.Click, Keys.F2, "Filter")
+        cmANewToolbar.AddHelpMenuItem(store, k_linkdescElementGrid_Filtering, CInt(EFlatListToolBarindex.HelpWithFilters), "Filter", EEnableType.GlobalHelp)
 
         'Sort Menu ============================
-        cmANewToolbar.aAddCommand("Reapply Sort Order", CInt(EFlatListToolBarindex.kiToolBar_Resort), [Global].g_iImgIndex_Resort, ECmdType.Click, Keys.F2, "Sort")
-        cmANewToolbar.aAddCommand("Edit Sort Order", CInt(EFlatListToolBarindex.kiToolBar_EditSortOrder), [Global].g_iImgIndex_SortProperties, ECmdType.Click, Keys.F6 Or Keys.Shift, "Sort")
-        cmANewToolbar.aAddCommand("Clear Sorts", CInt(EFlatListMenuItemIndex.SortClearAll), [Global].g_iImgIndex_ClearSorts, ECmdType.Click, Keys.None, "Sort")
+        cmANewToolbar.aAddCommand("Reapply Sort Order", CInt(EFlatListToolBarindex.ReapplySortOrder), GenericUI.[Global].g_iImgIndex_Resort, ECmdType.Click, Keys.F2, "Sort")
+        cmANewToolbar.aAddCommand("Edit Sort Order", CInt(EFlatListToolBarindex.EditSortOrder), GenericUI.[Global].g_iImgIndex_SortProperties, ECmdType.Click, Keys.F6 Or Keys.Shift, "Sort")
+        cmANewToolbar.aAddCommand("Clear Sorts", CInt(EFlatListMenuItemIndex.SortClearAll), GenericUI.[Global].g_iImgIndex_ClearSorts, ECmdType.Click, Keys.None, "Sort")
 
 
         'save As menu
         cmANewToolbar.aAddCommand("CSV File ...", CInt(EFlatListMenuItemIndex.FileSaveAsCsv), - 1, ECmdType.Click, Keys.None, "Save Table As")
         cmANewToolbar.aAddCommand("Text File (Tab Delimited) ...", CInt(EFlatListMenuItemIndex.FileSaveAsTxt), - 1, ECmdType.Click, Keys.None, "Save Table As")
 
-        cmANewToolbar.AddHelpMenuItem(store, k_linkdescElementGrid_Sorting, CInt(EFlatListToolBarindex.kiToolbar_SortingHelp), "Sort", EEnableType.GlobalHelp)
+        cmANewToolbar.AddHelpMenuItem(store, k_linkdescElementGrid_Sorting, CInt(EFlatListToolBarindex.HelpWithSorts), "Sort", EEnableType.GlobalHelp)
 
         'register the tool managers
         cmr.RegisterCmdManager(cmANewToolbar, "focus")
@@ -122,16 +123,16 @@ Friend Module modUITable
         Dim cmSpinTableToolbar As New CCmdManager(GenericUI.g_ilViews, "SpinTable", "Spin Table", GetType(ECmds_SpinTable))
 
         ' The column shortcuts match those of the element grid toolbar above.
-        cmSpinTableToolbar.aAddCommand("Delete Column", CInt(ECmds_SpinTable.kiCmdDeleteColumn_SpinTable), [Global].g_iImgIndex_ColumnHide, ECmdType.Click, Keys.Delete Or Keys.Shift, "")
-        cmSpinTableToolbar.aAddCommand("Move Column Left", CInt(ECmds_SpinTable.kiCmdMoveColumnLeft_SpinTable), [Global].g_iImgIndex_ColumnLeft, ECmdType.Click, Keys.Left Or Keys.Alt, "")
-        cmSpinTableToolbar.aAddCommand("Move Column Right", CInt(ECmds_SpinTable.kiCmdMoveColumnRight_SpinTable), [Global].g_iImgIndex_ColumnRight, ECmdType.Click, Keys.Right Or Keys.Alt, "")
-        cmSpinTableToolbar.aAddCommand("Column Properites", CInt(ECmds_SpinTable.kiCmdColumnProperties_SpinTable), - 1, ECmdType.Click, Keys.P Or Keys.Control, "")
+        cmSpinTableToolbar.aAddCommand("Delete Column", CInt(ECmds_SpinTable.ColDelete), GenericUI.[Global].g_iImgIndex_ColumnHide, ECmdType.Click, Keys.Delete Or Keys.Shift, "")
+        cmSpinTableToolbar.aAddCommand("Move Column Left", CInt(ECmds_SpinTable.ColLeft), GenericUI.[Global].g_iImgIndex_ColumnLeft, ECmdType.Click, Keys.Left Or Keys.Alt, "")
+        cmSpinTableToolbar.aAddCommand("Move Column Right", CInt(ECmds_SpinTable.ColRight), GenericUI.[Global].g_iImgIndex_ColumnRight, ECmdType.Click, Keys.Right Or Keys.Alt, "")
+        cmSpinTableToolbar.aAddCommand("Column Properites", CInt(ECmds_SpinTable.ColProperties), - 1, ECmdType.Click, Keys.P Or Keys.Control, "")
         cmSpinTableToolbar.AddSeparator("")
 
-        cmSpinTableToolbar.aAddCommand("Delete Row", CInt(ECmds_SpinTable.kiCmdDeleteRow_SpinTable), g_iImgIndex_RowDelete, ECmdType.Click, Keys.Delete Or Keys.Shift, "")
-        cmSpinTableToolbar.aAddCommand("Move Summary Row Up", CInt(ECmds_SpinTable.kiCmdMoveRowUp_SpinTable), g_iImgIndex_RowUp, ECmdType.Click, Keys.Up Or Keys.Alt, "")
-        cmSpinTableToolbar.aAddCommand("Move Summary Row Down", CInt(ECmds_SpinTable.kiCmdMoveRowDown_SpinTable), g_iImgIndex_RowDown, ECmdType.Click, Keys.Down Or Keys.Alt, "")
-        cmSpinTableToolbar.aAddCommand("Summary Row Properites", CInt(ECmds_SpinTable.kiCmdRowProperties_SpinTable), - 1, ECmdType.Click, Keys.P Or Keys.Control, "")
+        cmSpinTableToolbar.aAddCommand("Delete Row", CInt(ECmds_SpinTable.RowDelete), g_iImgIndex_RowDelete, ECmdType.Click, Keys.Delete Or Keys.Shift, "")
+        cmSpinTableToolbar.aAddCommand("Move Summary Row Up", CInt(ECmds_SpinTable.RowUp), g_iImgIndex_RowUp, ECmdType.Click, Keys.Up Or Keys.Alt, "")
+        cmSpinTableToolbar.aAddCommand("Move Summary Row Down", CInt(ECmds_SpinTable.RowDown), g_iImgIndex_RowDown, ECmdType.Click, Keys.Down Or Keys.Alt, "")
+        cmSpinTableToolbar.aAddCommand("Summary Row Properites", CInt(ECmds_SpinTable.RowProperties), - 1, ECmdType.Click, Keys.P Or Keys.Control, "")
 
         cmSpinTableToolbar.AddSeparator("")
 

@@ -279,7 +279,7 @@ Class CUserManager
     ''' Returns a fresh filtered collection on every call, so changing it leaves the registry
     ''' untouched.
     ''' </summary>
-    Default Public ReadOnly Property p_zUsers(Optional ByVal ActivationRequirements As EActivationRequirements = EActivationRequirements.Either) As Collection
+    Public ReadOnly Property p_zUsers(Optional ByVal ActivationRequirements As EActivationRequirements = EActivationRequirements.Either) As Collection
         Get
             Dim zUsers As New Collection()
             Dim user As CUser

@@ -11,6 +11,7 @@ Namespace UI_User
         DataDesign = &H4
         User = &H8
         CommissionSupervisor = &H10
+        FreezeData = CommissionSupervisor
         All = &H1F
     End Enum
 

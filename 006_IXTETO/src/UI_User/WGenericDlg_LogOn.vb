@@ -35,7 +35,7 @@ Namespace UI_User
             c_Logon = New WLogOn(store)
             c_Logon.InitUserList()
             If sUser = "" Then
-                sUser = GetSetting([Global].g_sAppName, [Global].g_sRegSecGeneral, "DefaultUser", "")
+                sUser = GetSetting(GenericUI.[Global].g_sAppName, GenericUI.[Global].g_sRegSecGeneral, "DefaultUser", "")
             End If
             If sUser = "" Then
                 sUser = modGeneral.g_sCurrentComputerUser

@@ -9,6 +9,7 @@ Imports IXTETO.Act_Shared
 Namespace UI_User
 Partial Class WGenericDlg_NewUser
     Inherits WGenericDlg_SafeFromGarbageCollection
+    Private c_NewUser As WNewUser
 
     Protected Overrides Sub OnActivated(ByVal e As System.EventArgs)
         MyBase.OnActivated(e)
@@ -102,6 +103,7 @@ End Class
 
 Partial Class WGenericDlg_ManageUsers
     Inherits WGenericDlg_SafeFromGarbageCollection
+    Private c_ManageUsers As WManageUsers
 
     'RelSource
     'Programming,

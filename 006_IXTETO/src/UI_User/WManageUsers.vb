@@ -10,6 +10,7 @@ Namespace UI_User
 ''' </summary>
 Friend Class WManageUsers
     Inherits CMargined
+    Private m_uiDefault As CUserImg
 
     Public ReadOnly Property p_bAllowDefaultUserCreation() As Boolean
         Get

@@ -92,6 +92,10 @@ Friend Class WExpression
     Protected c_hint As New Label
 
     Private m_uidThis As Int64 = 0
+    Private m_env As IEnv
+    Private m_dtRequired As calc.CDataType
+    Private m_ForceSymbolic As EForceSymbolic
+    Private m_odContext As calc.IObjDef
     Public Sub New( _
                                ByVal store As Store.CStore, _
                                ByVal env As IEnv, _
@@ -244,6 +248,7 @@ End Class
 Friend Class CPara_TermArg
     Inherits CPara_termbase
     Private WithEvents c_value As WValue
+    Friend m_arg As calc.CArgument
     Public ReadOnly Property p_bShowingError() As Boolean
         Get
             Return Me.c_value.p_bShowingError

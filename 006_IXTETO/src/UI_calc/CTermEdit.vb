@@ -5,7 +5,6 @@ Imports IXTETO.Parser
 Imports IXTETO.calc.modUICalc
 Imports IXTETO.UI_Commands
 Imports IXTETO.calc.CUpdateArgs
-Imports IXTETO.calc.EDataType
 Imports IXTETO.UI_General.EFinality
 Imports IXTETO.UI_General.modControl
 Imports IXTETO.UI_General.modUI_General
@@ -24,7 +23,7 @@ Namespace UI_calc
 		Public Event Event_PreferredHeightChanged As EventType_NoArgs Implements IMyControl.Event_PreferredHeightChanged
 		Public Event EditFinsihed As EventType_EditFinished Implements IEditable.EditFinsihed
 		Public Event EditStarted As EventType_NoArgs Implements IMyControl.EditStarted
-		Private Event Event_CalculationInvalidated1 As EventType_CalculationInvalidated Implements IEditable.Event_CalculationInvalidated
+		Friend Event Event_CalculationInvalidated As EventType_CalculationInvalidated Implements IEditable.Event_CalculationInvalidated
 		Public Event Event_EditValueChanged As EventType_NoArgs Implements IEditable.Event_EditValueChanged
 		Private Event Event_Navigate1 As EventType_Navigate Implements IEditable.Event_Navigate
 		Public Event Event_QueryText As EventType_QueryText Implements IEditable.Event_QueryText
@@ -35,7 +34,7 @@ Namespace UI_calc
 
 		Private WithEvents m_btnExp As New CBtn_Expression
 		Private WithEvents m_tbEdit As New CTextBox(BorderStyle.None)
-		Private m_EditExpression As WGenericDlg_EditExpression
+		Private m_EditExpression As ITermEdit
 		Private m_context As Object
 
 		Public Property p_EditContext() As Object Implements IEditable.p_EditContext
@@ -275,7 +274,7 @@ Namespace UI_calc
 
 					If Not dt Is Nothing And sError = "" Then
 						' if it is an object
-						If (dt.m_dt And (EDataType.ObjDef Or EDataType.ObjDefList Or EDataType.TableStruct)) <> EDataType.none Then
+						If (dt.m_dt And (EDataType.Obj Or EDataType.ObjCollection)) <> EDataType.none Then
 							' return the object def
 							objdef = Me.m_env.GetObjDef(dt.p_uidElementType, EGhost.No)
 						End If
@@ -459,7 +458,7 @@ Namespace UI_calc
 					' No error is read in the Final branch; only Validating rejects bad text.
 					' Committing through SetValue rewrites the box with the term's own syntax and
 					' resets the old-text baseline.
-					SetTermAndFormatWithoutRecalc( gMakeTermFromString(m_env, m_tbEdit.Text, p_dtcContext, ESyntaxType.none, "", Nothing, _
+					SetTermAndFormatWithoutRecalc( gMakeTermFromString(m_env, m_tbEdit.Text, p_dtcContext, ESyntaxType.Mathematical, "", Nothing, _
 						New CDataType(EDataType.Simple), p_dtcContext.p_uidElementType) , "")
 					' The term is stored before invalidation and EditFinished are raised, so
 					' listeners read the new p_term.
@@ -472,7 +471,7 @@ Namespace UI_calc
 		End Sub							
 		Protected Function OnCalcInvallidated_val() As EOpenResult
 			Dim argsVal As New CEventArgs_val
-			RaiseEvent Event_CalculationInvalidated1(Me, argsVal)
+			RaiseEvent Event_CalculationInvalidated(Me, argsVal)
 			' Handlers report their result through the args; that value is returned.
 			Return argsVal.m_eor
 		End Function
@@ -576,7 +575,7 @@ Namespace UI_calc
 			
 			Return ETryOpenResult.OK						' N/I
 		End Function
-		Public Shadows Property p_BorderStyle() As BorderStyle
+		Public Shadows Property p_BorderStyle() As BorderStyle Implements IEditable.p_BorderStyle
 			Get
 				Return MyBase.p_BorderStyle
 			End Get

@@ -21,8 +21,8 @@ Namespace UI_calc
         Public Event Event_EditValueChanged As IXTETO.general.EventType_NoArgs Implements UI_General.IEditable.Event_EditValueChanged
 
         Private WithEvents m_btnExp As UI_Page.CFlatButton
-        Public Event EditFinsihed(ByVal Sender As System.Object, ByVal e As UI_General.CEventArgs_EditFinished) Implements UI_General.IEditable.Event_EditFinished
-        Public Event EditStarted As IXTETO.general.EventType_NoArgs Implements UI_General.IEditable.Event_EditStarted
+        Public Event EditFinsihed(ByVal Sender As System.Object, ByVal e As UI_General.CEventArgs_EditFinished) Implements UI_General.IEditable.EditFinsihed
+        Public Event EditStarted As IXTETO.general.EventType_NoArgs Implements UI_General.IEditable.EditStarted
         Event Event_QueryText(ByVal sender As Object, ByVal e As UI_General.CEventArgs_QueryText) Implements UI_General.IEditable.Event_QueryText
 
         Private WithEvents m_tbEdit As UI_General.CTextBox = New UI_General.CTextBox(System.Windows.Forms.BorderStyle.None)
@@ -563,7 +563,7 @@ Namespace UI_calc
             Return IXTETO.general.ETryOpenResult.OK
         End Function
 
-        Public Overloads Property p_BorderStyle() As System.Windows.Forms.BorderStyle
+        Public Overloads Property p_BorderStyle() As System.Windows.Forms.BorderStyle Implements UI_General.IEditable.p_BorderStyle
             Get
 
                 Return MyBase.p_BorderStyle

@@ -242,7 +242,7 @@ Namespace UI_calc
                     If (dt IsNot Nothing) And sError = "" Then
                         ' Only object-like return types resolve to an object definition. Any other
                         ' type gives Nothing.
-                        If (dt.m_dt And (EDataType.CIMObject Or EDataType.CIMObjectProxy Or EDataType.Obj)) <> 0 Then
+                        If (dt.m_dt And (EDataType.Obj Or EDataType.ObjCollection)) <> 0 Then
                             p_RefObjDef = m_env.GetObjDef(CType(dt.p_uidElementType, Int64), EGhost.No)
                         End If
                     End If
@@ -558,7 +558,7 @@ Namespace UI_calc
 
 #Region " Border "
 
-        Public Overloads Property p_BorderStyle() As BorderStyle
+        Public Overloads Property p_BorderStyle() As BorderStyle Implements IEditable.p_BorderStyle
             Get
                 Return MyBase.p_BorderStyle
             End Get
@@ -575,7 +575,7 @@ Namespace UI_calc
             End Get
         End Property
 
-        Public ReadOnly Property p_FieldSize() As IXTETO.general.EFormatterSize Implements IXTETO.UI_General.IBinder.p_FieldSize
+        Public ReadOnly Property p_FieldSize() As IXTETO.general.EFormatterSize Implements IXTETO.UI_General.IEditable.p_FieldSize
             Get
                 Return IXTETO.general.EFormatterSize.SingleLine
             End Get

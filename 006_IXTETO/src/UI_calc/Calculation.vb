@@ -29,6 +29,7 @@ Namespace UI_calc
         Private m_bFormatEnabled As Boolean = False
         Private m_bProcessingInvallidatedTerm As Boolean = False
         Private m_bReviewingTerm As Boolean = False
+        Private m_ForceSymbolic As EForceSymbolic
 
         ''' <summary>
         ''' True when some term pair name is not referenced by the current term; always False while

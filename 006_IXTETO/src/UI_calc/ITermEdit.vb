@@ -8,5 +8,6 @@ Namespace UI_calc
         Sub ShowDialog(ByVal owner As System.Windows.Forms.Control)
         Sub Dispose_()
         Sub SetRequiredReturnType(ByVal dt As IXTETO.calc.CDataType)
+        ReadOnly Property GetTerm() As IXTETO.calc.CTerm
     End Interface
 End Namespace

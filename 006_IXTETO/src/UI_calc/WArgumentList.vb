@@ -1,7 +1,7 @@
 Imports System.Collections.ObjectModel
 Namespace UI_calc
 Friend Class WArgumentList
-    Inherits WPage_Paras
+    Inherits UI_Page.WPage_Paras
 
     Private m_store As IXTETO.Store.CStore
     Private m_env As IXTETO.calc.IEnv

@@ -32,11 +32,11 @@ Namespace UI_calc
         End Sub
 
         Public Event EditFinsihed(ByVal sender As Object, ByVal e As CEventArgs_EditFinished)
-        Public Event EditStarted(ByVal sender As Object, ByVal e As CEventArgs_EditStarted)
+        Public Event EditStarted(ByVal sender As Object, ByVal e As System.EventArgs)
 
         Public Event Event_CalculationInvalidated1(ByVal sender As Object, ByVal e As general.CEventArgs_val)
-        Public Event Event_EditValueChanged(ByVal sender As Object, ByVal e As CEventArgs_getValue)
-        Public Event Event_QueryText(ByVal sender As Object, ByVal e As CEventArgs_getText)
+        Public Event Event_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Public Event Event_QueryText(ByVal sender As Object, ByVal e As CEventArgs_QueryText)
 
         Public Function GetTerm() As CTerm
             Return m_term
@@ -258,7 +258,7 @@ Namespace UI_calc
                 m_odThis = Value
             End Set
         End Property
-        Private m_EditExpression As WGenericDlg_EditExpression
+        Private m_EditExpression As ITermEdit
         Private Sub c_btnExpressionEditor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles c_btnExpressionEditor.Click
             m_EditExpression = New WGenericDlg_EditExpression(m_store, m_env, "TermEdit", _
             m_term, p_odContext, p_odThis.p_id, _

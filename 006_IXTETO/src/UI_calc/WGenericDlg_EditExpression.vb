@@ -175,7 +175,7 @@ Friend Class WGenericDlg_EditExpression
     ''' <summary>
     ''' Same as p_term: Nothing while the expression is invalid.
     ''' </summary>
-    Public ReadOnly Property GetTerm() As CTerm
+    Public ReadOnly Property GetTerm() As CTerm Implements ITermEdit.GetTerm
         Get
             Return p_term
         End Get

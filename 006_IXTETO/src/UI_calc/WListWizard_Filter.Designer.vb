@@ -16,6 +16,7 @@ Partial Class WListWizard_Filter
   End Sub
 
 #Region "Windows Form Designer generated code"
+  Private components As System.ComponentModel.IContainer
 
   Friend WithEvents c_cbSorted As New UI_General.CCheckBox
   Friend WithEvents c_lblTitle As New general.CLabel

@@ -13,6 +13,7 @@ Partial Class WListWizard_RowType
 		End Try
 	End Sub
 
+	Private components As System.ComponentModel.IContainer
 	'NOTE: The following procedure is required by the Windows Form Designer
 	'It can be modified using the Windows Form Designer.  
 	'Do not modify it using the code editor.

@@ -62,6 +62,7 @@ Friend Class WListWizard_RowType
 		Next
 	End Sub
 
+    Private m_wiz As WGenericDlg_Wizard_ListExp
     Public Sub New(ByVal store As CStore, ByVal env As IEnv, ByVal wiz As WGenericDlg_Wizard_ListExp)
         ' This call is required by the Windows Form Designer.
         m_wiz = wiz

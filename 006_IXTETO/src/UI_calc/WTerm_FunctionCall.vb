@@ -26,6 +26,9 @@ Namespace UI_calc
         Private m_SymbolSuplier As ISymbolSuplier
 
         Private m_lblFunctionHint As New WLabel
+        Private m_lblFunction As Label
+        Private Const k_sReturnFunctionPlaceholder As String = "<Expression>"
+        Private m_function As CFunction
         Private WithEvents m_btnHelp As CFlatButton
 
         Private m_lblError As New WLabel
@@ -124,7 +127,7 @@ Namespace UI_calc
             m_lblFunction.AutoSize = True
             m_lblFunction.Anchor = AnchorStyles.Left Or AnchorStyles.Top
             m_lblFunction.TextAlign = ContentAlignment.MiddleRight
-            m_lblFunction.Font = New Font(Font.FontFamily, Font.Size * 1.3, Font.Unit)
+            m_lblFunction.Font = New Font(Font.FontFamily, CSng(Font.Size * 1.3), Font.Unit)
 
             Controls.Add(m_lblFunction)
 
@@ -134,7 +137,7 @@ Namespace UI_calc
             Controls.Add(m_lblFunctionHint)
 
             c_cmboFunctions = New CComboBox
-            c_cmboFunctions.Font = New Font(Font.FontFamily, Font.Size * 1.3, Font.Unit)
+            c_cmboFunctions.Font = New Font(Font.FontFamily, CSng(Font.Size * 1.3), Font.Unit)
             c_cmboFunctions.Anchor = AnchorStyles.Top Or AnchorStyles.Left
             c_cmboFunctions.DropDownStyle = ComboBoxStyle.DropDownList
             c_cmboFunctions.p_BorderStyle = BorderStyle.None

@@ -21,7 +21,7 @@ Namespace UI_calc
 
         Private WithEvents c_btnSubExp As CBtn_Expression = New CBtn_Expression
 
-        Private ReadOnly Property c_cmboTerm() As CCombo_Ref
+        Private WithEvents c_cmboTerm As CCombo_Ref
 
         Private WithEvents c_FunctionCall As WTerm_FunctionCall
 
@@ -434,7 +434,7 @@ Namespace UI_calc
 
                 Dim coll As Collection
                 If Not m_SymbolSuplier Is Nothing And Not Me.p_bIsolatedExp Then
-                    coll = Me.m_SymbolSuplier("")
+                    coll = Me.m_SymbolSuplier.p_zSymbols("")
                 End If
 
                 If m_ValueMode = EValueMode.NonFunc Then
@@ -555,24 +555,24 @@ Namespace UI_calc
 
         End Sub
 
-        Private Sub c_cmboTerm_Event_Navigate(ByVal sender As Object, ByVal e As CEventArgs_Navigate)
+        Private Sub c_cmboTerm_Event_Navigate(ByVal sender As Object, ByVal e As CEventArgs_Navigate) Handles c_cmboTerm.Event_Navigate
             e.m_NavSource = ENavSource.EditControl
             Me.OnNavigate(e)
         End Sub
 
-        Private Sub c_cmboTerm_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cmboTerm_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cmboTerm.SelectedValueChanged
             Me.OnTermChanged()
         End Sub
 
-        Private Sub c_cmboTerm_DropDown(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cmboTerm_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cmboTerm.DropDown
             c_cmboTerm.ForeColor = Color.Black
         End Sub
 
-        Private Sub c_cmboTerm_Event_ReturnPressed(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub c_cmboTerm_Event_ReturnPressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_cmboTerm.Event_ReturnPressed
             FocusOn(Me)
         End Sub
 
-        Private Sub c_cmboTerm_EditFinished(ByVal sender As Object, ByVal e As IXTETO.UI_General.CEventArgs_EditFinished)
+        Private Sub c_cmboTerm_EditFinished(ByVal sender As Object, ByVal e As IXTETO.UI_General.CEventArgs_EditFinished) Handles c_cmboTerm.EditFinished
             TextMightHaveChanged()
         End Sub
 

@@ -86,7 +86,7 @@ Module modUICalc
                             ' The field must belong to the filtered element type itself, not to
                             ' some other type.
                             If odRef.p_id = dtContext.p_uidElementType Then
-                                propdef = odRef.Item(.m_FieldRef.p_fidField)
+                                propdef = odRef.p_Prop(.m_FieldRef.p_fidField)
                                 If Not propdef Is Nothing Then
                                     Dim iParentFieldsOfThisType As Integer = 0
                                     If (propdef.p_Flags And IXTETO.Calc.EPropDefFlags.ParentProp) <> 0 Then
@@ -372,32 +372,32 @@ JustExit:
     Public Sub Init()
 
         modUICalc.g_iBm_ExpBtn = 0
-        modUICalc.g_bmlExpBtn.AddBitmapFromFile(modUICalc.g_iBm_ExpBtn, IXTETO.General.modGeneral.g_sIconPath & "\ExpBtn.ico")
+        modUICalc.g_bmlExpBtn.AddBitmapFromFile(modUICalc.g_iBm_ExpBtn, IXTETO.General.modGeneral.g_sIconPath & "/ExpBtn.ico")
 
 
         'imagelist creation from icons
         g_imagelistCalc = New ImageList()
 
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member_Soft.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member_Sublist_Object.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member_Soft_Sublist_Object.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member_Reference.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member_Soft_Reference.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\ParentContainer.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\ObjectListExtender.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\ObjectListMemebers.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member_SubList_Numbers.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member_Soft_SubList_Numbers.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Element_Instance.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member_List_Folder.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\MetaRef.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\ParentList.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member_none.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member_Soft_none.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Member.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\Element_Instance_Committed.ico"))
-        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "\MetaRef_committed.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member_Soft.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member_Sublist_Object.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member_Soft_Sublist_Object.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member_Reference.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member_Soft_Reference.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/ParentContainer.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/ObjectListExtender.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/ObjectListMemebers.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member_SubList_Numbers.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member_Soft_SubList_Numbers.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Element_Instance.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member_List_Folder.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/MetaRef.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/ParentList.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member_none.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member_Soft_none.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Member.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/Element_Instance_Committed.ico"))
+        g_imagelistCalc.Images.Add(Image.FromFile(IXTETO.General.modGeneral.g_sIconPath & "/MetaRef_committed.ico"))
     End Sub
 
     ''' <summary>

@@ -90,7 +90,7 @@ Namespace UI_calc
                 etNTol_D__img.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("agrTest_B", EDataType.AggReference, etNTol_B__img), 0))
 
                 'persist the change 
-                ddimg.ApplyChanges_Att_Vali(store, dd, EVolume.p_test, general.EErrorDisplayedToUser.No)
+                ddimg.ApplyChanges_Att_Vali(store, dd, EVolume.Quiet, general.EErrorDisplayedToUser.No)
             End With
 
         End Sub
@@ -212,7 +212,7 @@ Namespace UI_calc
                 etNTol_A_img.RemoveFieldDefImg("agrTest_B")
 
                 'persist the change 
-                ddimg.ApplyChanges_Att_Vali(store, dd, EVolume.p_test, general.EErrorDisplayedToUser.No)
+                ddimg.ApplyChanges_Att_Vali(store, dd, EVolume.Quiet, general.EErrorDisplayedToUser.No)
             End With
 
         End Sub

@@ -1,5 +1,6 @@
 Namespace backup
 Partial Friend Class WGenericDlg_BackupOptions : Inherits IXTETO.UI_General.WGenericDlg
+    Private c_BackupOptions As WBackupOptions
 
     Friend Overrides Sub SetWinName(ByVal sWinName As String)
         MyBase.SetWinName(sWinName)

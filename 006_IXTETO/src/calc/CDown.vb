@@ -21,6 +21,13 @@ Friend MustInherit Class CDown
 
     Friend MustOverride ReadOnly Property p_sReltype() As String
 
+    ''' <summary>
+    ''' Steps compare equal when they go down the same kind of relationship.
+    ''' </summary>
+    Friend Function CompareTo(ByVal other As CDown) As Boolean
+        Return Me.p_sReltype = other.p_sReltype
+    End Function
+
 
 End Class
 End Namespace

@@ -66,7 +66,7 @@ Namespace calc
             Return Nothing
         End Function
         Friend Function GetFieldDef(ByVal od As IObjDef, ByVal fder As EFieldDefErrorResponse) As IPropDef
-            Dim fd As IPropDef = od.fields(m_fidField)
+            Dim fd As IPropDef = od.p_Prop(m_fidField)
             If (fd Is Nothing And fder = EFieldDefErrorResponse.ThrowTermResolutionEx) Then
                 Throw New Exception_TermResolutionError("DotField: Field not found on parent type.")
             End If

@@ -185,7 +185,7 @@ Namespace calc
 								End If
 							ElseIf TransType = ETransType.VerifyParent Then
 								Dim pdOb As IPropDef
-								pdOb = ptObj.p_ObjDef.p_PropDef(m_FieldRef.p_fidField)
+								pdOb = ptObj.p_ObjDef.p_Prop(m_FieldRef.p_fidField)
 								If Not pdOb Is Nothing Then
 									' During parent verification, reaching a composite container
 									' on the very object being validated throws
@@ -250,7 +250,7 @@ Namespace calc
 			sDotFieldTypeName = ""
 			sFieldName = ""
 			sFieldType = ""
-			fldRef = odHost.p_PropDef(pid)
+			fldRef = odHost.p_Prop(pid)
 			If Not fldRef Is Nothing Then
 				sFieldName = fldRef.p_sName
 				dtFieldsDataType = fldRef.MakeDataType
@@ -259,9 +259,9 @@ Namespace calc
 			If Not (sFieldName = "") And Not (sHostName = "") And Not (dtFieldsDataType Is Nothing) Then
 				Select Case HintPart
 					Case EHintPart.Header
-						Hint = dtFieldsDataType.p_sName(env)
+						Hint = dtFieldsDataType.p_Display(env)
 					Case EHintPart.FullBody
-						Hint = "Property - '" & sHostName & "::" & sFieldName & "' - " & dtFieldsDataType.p_sName(env)
+						Hint = "Property - '" & sHostName & "::" & sFieldName & "' - " & dtFieldsDataType.p_Display(env)
 					Case EHintPart.BodyPart
 						Hint = "'" & sHostName & " :: " & sFieldName & "'"
 				End Select

@@ -32,7 +32,7 @@ Namespace calc
             If od IsNot Nothing Then
                 bWorksAbsoluteResolution = True
                 For Each fid In m_zfidsPath
-                    propdef = od.p_PropDef(fid)
+                    propdef = od.p_Prop(fid)
                     If propdef Is Nothing Then
                         bWorksAbsoluteResolution = False
                         Exit For
@@ -117,7 +117,7 @@ Namespace calc
                         sError = "Field has no reference type."
                         Return False
                     End If
-                    pd = od.p_PropDef(fid)
+                    pd = od.p_Prop(fid)
                     If pd Is Nothing Then
                         sError = "Row type not found."
                         Return False
@@ -237,7 +237,7 @@ Namespace calc
                 If rc = ETryOpenResult.OK Then
                     od = objContext.p_ObjDef
                     If od IsNot Nothing Then
-                        pd = od.p_PropDef(p_pid(index))
+                        pd = od.p_Prop(p_pid(index))
                         If pd IsNot Nothing Then
                             rc = objContext.GetPropertyValue_try(p_pid(index), ua, result)
                             ' A missing value or a failed read adds nothing, but a failed rc is
@@ -423,7 +423,7 @@ Namespace calc
                     rc = ""
                     GoTo DoneNoOp
                 End If
-                pd = od.p_PropDef(fid)
+                pd = od.p_Prop(fid)
                 If pd Is Nothing Then
                     rc = ""
                     GoTo DoneNoOp
@@ -465,7 +465,7 @@ DoneNoOp:
                     dt.m_dt = EDataType.Err
                     Exit While
                 End If
-                propdef = od.p_PropDef(x)
+                propdef = od.p_Prop(x)
                 If propdef Is Nothing Then
                     dt.m_dt = EDataType.Err
                     Exit While
@@ -773,9 +773,9 @@ DoneNoOp:
 
             Return sHint
         End Function
-        Friend Overrides Function DoMakeSyntax(ByVal env As IEnv, ByVal zNamedTerms As Collection, ByVal ExpType As CTerm.EExpType) As String
+        Friend Overrides Function DoMakeSyntax(ByVal env As IEnv, ByVal zNamedTerms As Collection, ByVal ExpType As EExpType) As String
             Dim vSyntax As String
-            vSyntax = m_termContext.MakeSyntax(env, zNamedTerms, CTerm.EExpType.SubExp, CTerm.ERecursiveCall.Yes)
+            vSyntax = m_termContext.MakeSyntax(env, zNamedTerms, EExpType.SubExp, CTerm.ERecursiveCall.Yes)
             ' An empty context syntax gets no leading dot.
             If vSyntax <> "" Then
                 vSyntax += "."

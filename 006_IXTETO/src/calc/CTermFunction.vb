@@ -180,12 +180,12 @@ Friend Class CTermFunction
       Case EFunctionType.Weeks
         m_function = New IXTETO.calc.functions.CFunc_Weeks
 
-      Case EFunctionType.Not
+      Case EFunctionType.Nott
         m_function = New IXTETO.calc.functions.CFunc_Not
 
       Case EFunctionType.ListCount
         m_function = New IXTETO.calc.functions.CFunc_ListCount
-      Case EFunctionType.Average
+      Case EFunctionType.Mean
         m_function = New IXTETO.calc.functions.CFunc_Mean
       Case EFunctionType.ListHighest
         m_function = New IXTETO.calc.functions.CFunc_ListHighest
@@ -202,19 +202,19 @@ Friend Class CTermFunction
       Case EFunctionType.Filter
         m_function = New IXTETO.calc.functions.CFunc_Filter
 
-      Case EFunctionType.Sine
+      Case EFunctionType.Sin
         m_function = New IXTETO.calc.functions.CFunc_Sin
       Case EFunctionType.Cos
         m_function = New IXTETO.calc.functions.CFunc_Cos
       Case EFunctionType.Tan
         m_function = New IXTETO.calc.functions.CFunc_Tan
-      Case EFunctionType.Arcsine
+      Case EFunctionType.ASin
         m_function = New IXTETO.calc.functions.CFunc_ASin
-      Case EFunctionType.Arccos
+      Case EFunctionType.ACos
         m_function = New IXTETO.calc.functions.CFunc_ACos
-      Case EFunctionType.Arctan
+      Case EFunctionType.ATan
         m_function = New IXTETO.calc.functions.CFunc_ATan
-      Case EFunctionType.Arctan2
+      Case EFunctionType.ATan2
         m_function = New IXTETO.calc.functions.CFunc_ATan2
 
       Case EFunctionType.Sinh
@@ -232,9 +232,9 @@ Friend Class CTermFunction
 
       Case EFunctionType.abs
         m_function = New IXTETO.calc.functions.CFunc_Abs
-      Case EFunctionType.toDegrees
+      Case EFunctionType.Degrees
         m_function = New IXTETO.calc.functions.CFunc_Degrees
-      Case EFunctionType.toRadions
+      Case EFunctionType.Radians
         m_function = New IXTETO.calc.functions.CFunc_Radions
       Case EFunctionType.Exp
         m_function = New IXTETO.calc.functions.CFunc_Exp
@@ -246,7 +246,7 @@ Friend Class CTermFunction
         m_function = New IXTETO.calc.functions.CFunc_RoundDown
       Case EFunctionType.Int
         m_function = New IXTETO.calc.functions.CFunc_Int
-      Case EFunctionType.Modulo
+      Case EFunctionType.Modulus
         m_function = New IXTETO.calc.functions.CFunc_Mod
       Case EFunctionType.Truncate
         m_function = New IXTETO.calc.functions.CFunc_Truncate
@@ -254,7 +254,7 @@ Friend Class CTermFunction
         m_function = New IXTETO.calc.functions.CFunc_Sign
       Case EFunctionType.isPositive
         m_function = New IXTETO.calc.functions.CFunc_IsPositive
-      Case EFunctionType.sqrRoot
+      Case EFunctionType.Sqrt
         m_function = New IXTETO.calc.functions.CFunc_SqrRoot
 
       Case EFunctionType.Ln
@@ -264,7 +264,7 @@ Friend Class CTermFunction
       Case EFunctionType.Log10
         m_function = New IXTETO.calc.functions.CFunc_Log10
 
-      Case EFunctionType.[If]
+      Case EFunctionType.Iff
         m_function = New IXTETO.calc.functions.CFunc_If
 
       Case EFunctionType.Now
@@ -276,16 +276,16 @@ Friend Class CTermFunction
         m_function = New IXTETO.calc.functions.CFunc_Contains
       Case EFunctionType.Sort
         m_function = New IXTETO.calc.functions.CFunc_Sort
-      Case EFunctionType.MemberLowest
+      Case EFunctionType.LowestMember
         m_function = New IXTETO.calc.functions.CFunc_MemberLowest
-      Case EFunctionType.MemberHighest
+      Case EFunctionType.HighestMember
         m_function = New IXTETO.calc.functions.CFunc_MemberHighest
 
       Case EFunctionType.FormatNumber
         m_function = New IXTETO.calc.functions.CFunc_FormatNumber
-      Case EFunctionType.FormataDateTime
+      Case EFunctionType.FormatDateTime
         m_function = New IXTETO.calc.functions.CFunc_FormatDateTime
-      Case EFunctionType.FormatDuration_
+      Case EFunctionType.FormatDuration
         m_function = New IXTETO.calc.functions.CFunc_FormatDuration
       Case EFunctionType.FormatFlag
         m_function = New IXTETO.calc.functions.CFunc_FormatFlag
@@ -297,7 +297,7 @@ Friend Class CTermFunction
         m_function = New IXTETO.calc.functions.CFunc_Right
       Case EFunctionType.Mid
         m_function = New IXTETO.calc.functions.CFunc_Mid
-      Case EFunctionType.Textlen
+      Case EFunctionType.TexLen
         m_function = New IXTETO.calc.functions.CFunc_TextLen
       Case EFunctionType.ToUpper
         m_function = New IXTETO.calc.functions.CFunc_ToUpper
@@ -306,7 +306,7 @@ Friend Class CTermFunction
 
       Case EFunctionType.WeekDay
         m_function = New IXTETO.calc.functions.CFunc_WeekDay
-      Case EFunctionType.WorkDay
+      Case EFunctionType.[Date]
         m_function = New IXTETO.calc.functions.CFunc_Date
       Case EFunctionType.Month
         m_function = New IXTETO.calc.functions.CFunc_Month
@@ -314,9 +314,9 @@ Friend Class CTermFunction
         m_function = New IXTETO.calc.functions.CFunc_Year
       Case EFunctionType.MonthDay
         m_function = New IXTETO.calc.functions.CFunc_MonthDay
-      Case EFunctionType.Heigest
+      Case EFunctionType.PairHighest
         m_function = New IXTETO.calc.functions.CFunc_Heigest
-      Case EFunctionType.Lowest
+      Case EFunctionType.PairLowest
         m_function = New IXTETO.calc.functions.CFunc_Lowest
     End Select
 
@@ -350,7 +350,7 @@ Friend Class CTermFunction
     Return m_function.Resolve_re_try(m_env, ua, m_ztermArguments, val, valThis, result, TransType)
   End Function
 
-  Friend Overrides Function DoMakeSyntax(ByVal env As Interfaces.IEnv, ByVal zNamedTerms As Microsoft.VisualBasic.Collection, ByVal ExpType As EExpType) As String
+  Friend Overrides Function DoMakeSyntax(ByVal env As IEnv, ByVal zNamedTerms As Microsoft.VisualBasic.Collection, ByVal ExpType As EExpType) As String
     Dim sArgs As String = ""
 
     For Each term In m_ztermArguments

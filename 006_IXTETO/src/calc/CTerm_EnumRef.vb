@@ -122,7 +122,7 @@ Public Class CTerm_EnumRef
     Return Not (m_objCache Is Nothing)
   End Function
 
-  Friend Overrides Function DoMakeSyntax(ByVal env As Interfaces.IEnv, ByVal zNamedTerms As Microsoft.VisualBasic.Collection, ByVal ExpType As EExpType) As String
+  Friend Overrides Function DoMakeSyntax(ByVal env As IEnv, ByVal zNamedTerms As Microsoft.VisualBasic.Collection, ByVal ExpType As EExpType) As String
     Dim sRes As String = ""
     ' Uses the env passed in for the lookup, while the type name always comes from m_env.
     If EnsureCache(env) Then

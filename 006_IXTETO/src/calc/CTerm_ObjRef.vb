@@ -151,7 +151,7 @@ Public Class CTerm_ObjRef
   Private m_uidObjDef As Int64 = 0
   Private m_idInstance As Int64
 
-  Friend Overrides Function DoMakeSyntax(ByVal env As Interfaces.IEnv, ByVal zNamedTerms As Microsoft.VisualBasic.Collection, ByVal ExpType As EExpType) As String
+  Friend Overrides Function DoMakeSyntax(ByVal env As IEnv, ByVal zNamedTerms As Microsoft.VisualBasic.Collection, ByVal ExpType As EExpType) As String
     Dim sRes As String = ""
     Dim tObjDef As IObjDef
 

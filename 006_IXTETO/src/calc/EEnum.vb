@@ -59,6 +59,18 @@ Namespace calc
         ''' CalcAndBind is 1 Or 2, which is 3.
         ''' </summary>
         CalcAndBind = Calculate Or Bind
+        Recalc = Calculate
+        OpAlloc_Calc_Bind = Calculate Or Bind
+        Update = &H20
+        RefreshDependentProps = &H40
+        ActivateSystemActivities = &H80
+        ValueWrite = &H100
+        StringWrite = &H200
+        ReferenceWrite = &H400
+        uflCurrent = &H800
+        uflDerived = &H1000
+        uflSticky = &H2000
+        All = -1
     End Enum
     <System.FlagsAttribute()> _
     Friend Enum EValueCollectionType
@@ -66,6 +78,7 @@ Namespace calc
         Number = &H1
         DateTime = &H2
         Duration = &H4
+        [String] = &H8
         ''' <summary>
         ''' -1 sets every bit, so And with any member is nonzero.
         ''' </summary>
@@ -111,6 +124,16 @@ Namespace calc
         ''' </summary>
         Simple = Number Or D8 Or Str Or Bool Or Enumeration Or Duration
         Mathematical = Duration Or D8 Or Float Or Int Or Str Or Bool Or Enumeration
+        [Variant] = &H2000
+        [Select] = &H20000
+        Text = Str
+        IntFloaOrNumberT = Number
+        GenericNumber = Number Or D8 Or Duration Or Enumeration
+        OnlyOrderables = Number Or Str Or D8 Or Duration
+        NotObjBits = Simple Or ValueCollection
+        AnyCalcOrNothingType = AnyCalcType Or [Nothing]
+        List = ObjCollection Or ValueCollection
+        CalcableCollection = Number Or Str Or D8 Or Duration
     End Enum
 
 End Namespace

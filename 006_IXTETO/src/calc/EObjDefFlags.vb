@@ -13,5 +13,8 @@ Namespace calc
         OverrideHiddenForParent = &H20
         NotBindabletoPage = &H40
         Enumeration = &H80
+        PropMevesReadOnly = &H100
+        HasNoGhost = &H200
+        IsReadOnly = OnlyRead
     End Enum
 End Namespace

@@ -3,7 +3,7 @@ Namespace calc
     ''' Flags attribute, so combined values print as member names.
     ''' </summary>
     <System.FlagsAttribute()> _
-    Friend Enum EPropDefFlags
+    Friend Enum EPropDefFlags As Long
         None = &H0
         OnlyRead = &H2
         Hidden = &H4
@@ -30,5 +30,38 @@ Namespace calc
         ''' &amp;H20000 still fits in the Int32 base type.
         ''' </summary>
         RestrictedEdit = &H20000
+        NonPersist = &H40000
+        [WriteOnly] = &H80000
+        CanApplyFilter = &H100000
+        ListFilter = &H200000
+        NoCopy = &H400000
+        NoNewOnSave = &H800000
+        Subtype = &H1000000
+        InferSubtypeFromMetaref = &H2000000
+        CommitNullValue = &H4000000
+        ResultParamOnly = &H8000000
+        PropDefFlag_Collections = &H10000000
+        PropDefFlag_Lookup = &H20000000
+        PropDefFlag_Obsolete = &H40000000
+        Inheriting = &H80000000L
+        PseudoWrite = &H100000000L
+        OnList = &H200000000L
+        LockedDesign = &H400000000L
+        ViewVisible = &H800000000L
+        CalcVisible = &H1000000000L
+        UserVisible = &H2000000000L
+        HardExpression = &H4000000000L
+        SpecialAlium = &H8000000000L
+        AffectOthers = &H10000000000L
+        AffectsDynLabel = &H20000000000L
+        StoredUpdateFirst = &H40000000000L
+        Designer_Augmented = &H80000000000L
+        IsInstSvc = &H100000000000L
+        VBA = &H200000000000L
+        weak = &H400000000000L
+        xml = &H800000000000L
+        [ReadOnly] = OnlyRead
+        Invisible = Hidden
+        Not_Persistent = NonPersist
     End Enum
 End Namespace

@@ -11,5 +11,6 @@ Namespace calc
         Mathematical = &H8
         Empty = &H10
         All = &H1F
+        ListMember = Equality Or Size
     End Enum
 End Namespace

@@ -22,6 +22,17 @@ Namespace calc
     Interface IPropDef
         Function MakeDataType() As CDataType
         Function p_bIsVallid() As Boolean
+        ReadOnly Property p_dt() As EDataType
+        ReadOnly Property p_Flags() As EPropDefFlags
+        ReadOnly Property p_id() As Int32
+        ReadOnly Property p_imgindIcon() As Int32
+        ReadOnly Property p_RefObjDef() As IObjDef
+        ReadOnly Property p_sHint() As String
+        ReadOnly Property p_sMarker() As String
+        ReadOnly Property p_sName() As String
+        ReadOnly Property p_sTypedFormat() As String
+        ReadOnly Property p_term() As CTerm
+        ReadOnly Property p_type() As EPropType
     End Interface
 
     ''' <summary>
@@ -111,6 +122,10 @@ Namespace calc
         Function GetPropertyValue_try(ByVal idPropDef As Int32, ByVal ua As CUpdateArgs, ByRef value As Object) As ETryOpenResult
         Sub MarkAsNonGarbage(ByVal idGarbageCollectionCycle As calc.CUpdateArgs)
         Function p_IsFlagSet(ByVal ObjFlags As EObjFlags) As Boolean
+        ReadOnly Property p_ObjDef() As IObjDef
+        ReadOnly Property p_objGhost() As IObj
+        ReadOnly Property p_sInstanceTitle() As String
+        ReadOnly Property p_sUniqueKey() As String
     End Interface
 
     ''' <summary>

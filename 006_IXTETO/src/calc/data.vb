@@ -44,7 +44,7 @@ Friend Class CPropDef_ObjRef
     Protected m_sHint As String = ""
     Protected m_FLags As EPropDefFlags = EPropDefFlags.None
 
-    Public Overloads ReadOnly Property p_sTypedFormat() As String
+    Public Overloads ReadOnly Property p_sTypedFormat() As String Implements IPropDef.p_sTypedFormat
         Get
             Return ""
         End Get
@@ -86,7 +86,7 @@ Friend Class CPropDef_ObjRef
     ''' <summary>
     ''' A negative stored index falls back to the fixed index 5.
     ''' </summary>
-    Public Overridable ReadOnly Property p_imgindIcon() As Integer
+    Public Overridable ReadOnly Property p_imgindIcon() As Integer Implements IPropDef.p_imgindIcon
         Get
             If m_imgindIcon >= 0 Then Return m_imgindIcon
             Return 5
@@ -97,56 +97,56 @@ Friend Class CPropDef_ObjRef
         Return m_DataType
     End Function
 
-    Public Overridable ReadOnly Property p_dt() As EDataType
+    Public Overridable ReadOnly Property p_dt() As EDataType Implements IPropDef.p_dt
         Get
             Return m_DataType.m_dt
         End Get
     End Property
 
-    Public Overridable ReadOnly Property p_id() As Integer
+    Public Overridable ReadOnly Property p_id() As Integer Implements IPropDef.p_id
         Get
             Return m_idPropDef
         End Get
     End Property
 
 
-    Public Overridable ReadOnly Property p_RefObjDef() As IObjDef
+    Public Overridable ReadOnly Property p_RefObjDef() As IObjDef Implements IPropDef.p_RefObjDef
         Get
             Return m_objdefRef
         End Get
     End Property
 
-    Public Overridable ReadOnly Property p_sName() As String
+    Public Overridable ReadOnly Property p_sName() As String Implements IPropDef.p_sName
         Get
             Return m_sPropDef
         End Get
     End Property
 
-    Public Overridable ReadOnly Property p_type() As EPropType
+    Public Overridable ReadOnly Property p_type() As EPropType Implements IPropDef.p_type
         Get
             Return EPropType.ObjRef
         End Get
     End Property
-    Public Overridable ReadOnly Property p_sHint() As String
+    Public Overridable ReadOnly Property p_sHint() As String Implements IPropDef.p_sHint
         Get
             Return m_sHint
         End Get
     End Property
 
 
-    ReadOnly Property p_term() As CTerm
+    ReadOnly Property p_term() As CTerm Implements IPropDef.p_term
         Get
             Return Nothing
         End Get
     End Property
 
-    Public ReadOnly Property p_Flags As EPropDefFlags
+    Public ReadOnly Property p_Flags As EPropDefFlags Implements IPropDef.p_Flags
         Get
             Return m_FLags
         End Get
     End Property
 
-    ReadOnly Property p_sMarker As String
+    ReadOnly Property p_sMarker As String Implements IPropDef.p_sMarker
         Get
             Return m_sPropDef
         End Get
@@ -173,13 +173,13 @@ Friend Class CPropDef
     Protected m_PropertyHardness As modCalc.EPropertyHardness = modCalc.EPropertyHardness.Soft
     Protected m_flags As EPropDefFlags = EPropDefFlags.None
 
-    Public ReadOnly Property p_sTypedFormat() As String
+    Public ReadOnly Property p_sTypedFormat() As String Implements IPropDef.p_sTypedFormat
         Get
             Return ""
         End Get
     End Property
 
-    Friend ReadOnly Property p_Flags As EPropDefFlags
+    Friend ReadOnly Property p_Flags As EPropDefFlags Implements IPropDef.p_Flags
         Get
             Return m_flags
         End Get
@@ -204,13 +204,13 @@ Friend Class CPropDef
         Return m_DataType
     End Function
 
-    Public Overridable ReadOnly Property p_dt() As EDataType
+    Public Overridable ReadOnly Property p_dt() As EDataType Implements IPropDef.p_dt
         Get
             Return m_DataType.m_dt
         End Get
     End Property
 
-    Public Overridable ReadOnly Property p_id() As Integer
+    Public Overridable ReadOnly Property p_id() As Integer Implements IPropDef.p_id
         Get
             Return m_idPropDef
         End Get
@@ -221,7 +221,7 @@ Friend Class CPropDef
     ''' Resolves a referenced definition only for object and collection data types and only when an
     ''' environment was given. Every other case returns Nothing.
     ''' </summary>
-    Public Overridable ReadOnly Property p_RefObjDef() As IObjDef
+    Public Overridable ReadOnly Property p_RefObjDef() As IObjDef Implements IPropDef.p_RefObjDef
         Get
             'NOTE: This was added to make this interface flexible enough to handle Pointers, which changes the interpretation of what some datatypes are pointing to.
             With m_DataType
@@ -235,13 +235,13 @@ Friend Class CPropDef
         End Get
     End Property
 
-    Public Overridable ReadOnly Property p_sName() As String
+    Public Overridable ReadOnly Property p_sName() As String Implements IPropDef.p_sName
         Get
             Return m_sPropDef
         End Get
     End Property
 
-    Public Overridable ReadOnly Property p_type() As EPropType
+    Public Overridable ReadOnly Property p_type() As EPropType Implements IPropDef.p_type
         Get
             'NOTE: This is where the interpretation of types is started - it needs to support at least Objects, as well as resolved Pointers.
             With m_DataType
@@ -260,25 +260,25 @@ Friend Class CPropDef
     End Property
 
 
-    Public Overridable ReadOnly Property p_imgindIcon() As Integer
+    Public Overridable ReadOnly Property p_imgindIcon() As Integer Implements IPropDef.p_imgindIcon
         Get
             Return GetIconImgIndexFromFieldType(m_DataType.m_dt, m_PropertyHardness)
         End Get
     End Property
 
-    Public ReadOnly Property p_sHint() As String
+    Public ReadOnly Property p_sHint() As String Implements IPropDef.p_sHint
         Get
             Return m_sHint
         End Get
     End Property
 
-    Friend Overridable ReadOnly Property p_term() As CTerm
+    Friend Overridable ReadOnly Property p_term() As CTerm Implements IPropDef.p_term
         Get
             Return Nothing
         End Get
     End Property
 
-    ReadOnly Property p_sMarker As String
+    ReadOnly Property p_sMarker As String Implements IPropDef.p_sMarker
         Get
             Return m_sPropDef
         End Get
@@ -298,7 +298,7 @@ Friend MustInherit Class CPropDef_2 'supports a bunch of data types that do not 
 
     Protected m_PropertyHardness As modCalc.EPropertyHardness = modCalc.EPropertyHardness.Soft
 
-    Public Overloads ReadOnly Property p_sTypedFormat() As String
+    Public Overloads ReadOnly Property p_sTypedFormat() As String Implements IPropDef.p_sTypedFormat
         Get
             Return ""
         End Get
@@ -307,7 +307,7 @@ Friend MustInherit Class CPropDef_2 'supports a bunch of data types that do not 
     ''' <summary>
     ''' Always read-only unless a subclass overrides it.
     ''' </summary>
-    Friend Overridable ReadOnly Property p_Flags As EPropDefFlags
+    Friend Overridable ReadOnly Property p_Flags As EPropDefFlags Implements IPropDef.p_Flags
         Get
             Return EPropDefFlags.OnlyRead
         End Get
@@ -342,7 +342,7 @@ Friend MustInherit Class CPropDef_2 'supports a bunch of data types that do not 
     End Sub
 
 
-    Public Overridable ReadOnly Property p_imgindIcon() As Integer
+    Public Overridable ReadOnly Property p_imgindIcon() As Integer Implements IPropDef.p_imgindIcon
         Get
             If m_imgindIcon >= 0 Then Return m_imgindIcon
             ' Only Hard and Soft are expected. Any other hardness stops but still falls through to
@@ -360,45 +360,46 @@ Friend MustInherit Class CPropDef_2 'supports a bunch of data types that do not 
         Return m_DataType
     End Function
 
-    Public Overridable ReadOnly Property p_dt() As EDataType
+    Public Overridable ReadOnly Property p_dt() As EDataType Implements IPropDef.p_dt
         Get
             Return m_DataType.m_dt
         End Get
     End Property
 
-    Public Overridable Overloads ReadOnly Property p_id() As Integer
+    Public Overridable Overloads ReadOnly Property p_id() As Integer Implements IPropDef.p_id
         Get
             Return m_idPropDef
         End Get
     End Property
 
 
-    Public Overridable ReadOnly Property p_RefObjDef() As IObjDef
+    Public Overridable ReadOnly Property p_RefObjDef() As IObjDef Implements IPropDef.p_RefObjDef
         Get
             Return Nothing
         End Get
     End Property
 
-    Public Overridable ReadOnly Property p_sName() As String
+    Public Overridable ReadOnly Property p_sName() As String Implements IPropDef.p_sName
         Get
             Return m_sPropDef
         End Get
     End Property
 
+    Public MustOverride ReadOnly Property p_type() As EPropType Implements IPropDef.p_type
 
-    Public ReadOnly Property p_sHint() As String
+    Public ReadOnly Property p_sHint() As String Implements IPropDef.p_sHint
         Get
             Return m_sHint
         End Get
     End Property
 
-    Friend Overridable ReadOnly Property p_term() As CTerm
+    Friend Overridable ReadOnly Property p_term() As CTerm Implements IPropDef.p_term
         Get
             Return Nothing
         End Get
     End Property
 
-    ReadOnly Property p_sMarker As String
+    ReadOnly Property p_sMarker As String Implements IPropDef.p_sMarker
         Get
             Return m_sPropDef
         End Get
@@ -943,7 +944,7 @@ Public Class CEnumTypeDef
         Get
             Dim s As String = i.ToString.Trim
             If m_zValsByVal.Contains(s) Then
-                Return CType(m_zValsByVal(s), CEnumVal).m_sName()
+                Return CType(m_zValsByVal(s), CEnumVal).m_sName
             Else
                 Return "---"
             End If

@@ -654,14 +654,14 @@ Friend Module modCalc
                         e = CType(v, CEnum)
                         et = env.p_EnumType(e.m_uidEnum)
                         If et Is Nothing Then Return 0
-                        If et.Values(e.m_nValue) Is Nothing Then
+                        If et.p_Val(e.m_nValue) Is Nothing Then
                             If e.m_nValue = 0 Then
                                 Return -1
                             Else
                                 Return 0
                             End If
                         Else
-                            Return et.Values(e.m_nValue).GetAparantStandinValue()
+                            Return et.p_Val(e.m_nValue).GetAparantStandinValue()
                         End If
                     Case k_sType_Duration
                         Dim d As System.TimeSpan
@@ -1055,17 +1055,17 @@ Friend Module modCalc
     ''' which fails the module's initialization.
     ''' </summary>
     Sub New()
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_subtract.ICO"))
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_add.ico"))
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_devide.ico"))
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_multiply.ico"))
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_ToThePower.ico"))
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_Equals.ico"))
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_GreaterThanOrEQual.ico"))
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_GreaterThan.ico"))
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_LessThanOrEqual.ico"))
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_LessThan.ico"))
-        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "\Operator_NotEquals.ico"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_subtract.ICO"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_add.ico"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_devide.ico"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_multiply.ico"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_ToThePower.ico"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_Equals.ico"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_GreaterThanOrEQual.ico"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_GreaterThan.ico"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_LessThanOrEqual.ico"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_LessThan.ico"))
+        g_imglistOps.Images.Add(Image.FromFile(g_sIconPath() & "/Operator_NotEquals.ico"))
 
 
         g_aMonths(0) = ""

@@ -12,7 +12,7 @@ Namespace general
     ''' A bitmap button that draws one picture from a CBitmapList, an optional one-pixel ring and a
     ''' raised or sunken edge. Clicks are reported through Evant_Clicked and the macro recorder.
     ''' </summary>
-    Public Class CBtn
+    Friend Class CBtn
         Inherits CMargined
 
         Friend Event Evant_Clicked As EventType_NoArgs
@@ -163,6 +163,7 @@ Namespace general
         End Property
 
         Private m_iBmpIndex As Integer = 0
+        Private m_BitMapList As CBitmapList
 
         Friend Property p_BitmapList() As CBitmapList
             Get

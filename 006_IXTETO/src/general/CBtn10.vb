@@ -6,7 +6,7 @@ Namespace general
     ''' <summary>
     ''' Draws its picture scaled to 10 by 10 pixels, whatever size the list's bitmaps are.
     ''' </summary>
-    Public Class CBtn10
+    Friend Class CBtn10
         Inherits CBtn
 
         Public Sub New()

@@ -193,6 +193,8 @@ Partial Friend Class CExtender
         p_ToolTip.SetToolTip(Me, tooltipDesc.m_sToolTip)
     End Sub
 
+    Private m_listboxParent As CListBox
+
     Sub New(ByVal listboxParent As CListBox)
         m_listboxParent = listboxParent
 

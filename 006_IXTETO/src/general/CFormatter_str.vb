@@ -39,7 +39,7 @@ Friend Class CFormatter_str
 
     End Property
 
-    Friend Overrides Function GetRenderer() As IXTETO.UI_PARA.IRenderer
+    Friend Overrides Function GetRenderer() As IRenderer
         If Me.p_Size = EFormatterSize.MultiLine Then
             Return New CParaLayout
         Else

@@ -18,7 +18,7 @@ Public Class CHashtable
     ''' Takes the value first and the key second, the reverse of Hashtable.Add. A duplicate key
     ''' throws ArgumentException.
     ''' </summary>
-    Public Sub Add(ByVal value As Object, ByVal key As String)
+    Public Overloads Sub Add(ByVal value As Object, ByVal key As String)
         MyBase.Add(key, value)
     End Sub
 

@@ -253,7 +253,7 @@ Friend Class CLabel
         ' Records the text as it was actually set, after any Boolean conversion.
         Me.m_OriginalText = Me.Text
     End Sub
-    Public ReadOnly Property p_Value() As Object Implements IXTETO.UI_General.IEditable.p_Value
+    Public ReadOnly Property p_Value() As Object Implements IXTETO.UI_General.IMyControl.p_Value
         Get
             Return Me.Text
         End Get

@@ -60,7 +60,7 @@ Namespace general
         End Property
 
 
-        Public ReadOnly Property p_iPreferredHeight() As Integer
+        Public ReadOnly Property p_iPreferredHeight() As Integer Implements IRenderer.p_iPreferredHeight
             Get
                 gAssert(m_iPreferedHeight >= 0)
                 ' Adds 2 pixels of padding. Example: a measured height of 30 is reported as 32.
@@ -327,7 +327,7 @@ Namespace general
         End Property
 
 
-        Public ReadOnly Property p_iPreferredHeight() As Integer
+        Public ReadOnly Property p_iPreferredHeight() As Integer Implements IRenderer.p_iPreferredHeight
             Get
                 Return m_iPreferredHeight
             End Get

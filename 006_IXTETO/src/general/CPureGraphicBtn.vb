@@ -42,6 +42,7 @@ Namespace general
             Return
         End Sub
 
+        Private c_ImageList As CBitmapList
         Friend Property p_ImageList() As CBitmapList
             Get
                 Return c_ImageList

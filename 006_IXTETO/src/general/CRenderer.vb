@@ -27,7 +27,7 @@ Namespace general
         End Property
 
 
-        Public Overridable ReadOnly Property p_iPreferredHeight() As Integer
+        Public Overridable ReadOnly Property p_iPreferredHeight() As Integer Implements IRenderer.p_iPreferredHeight
             Get
                 ' The stored value is returned as is, without the 2 that CTextLayout and
                 ' CLineLayout add.
@@ -389,7 +389,7 @@ Namespace general
             End Get
         End Property
 
-        Public ReadOnly Property p_iPreferredHeight() As Integer
+        Public ReadOnly Property p_iPreferredHeight() As Integer Implements IRenderer.p_iPreferredHeight
             Get
                 gAssert(m_iPreferedHeight >= 0)
                 ' This adds 2 to the stored height, e.g. a stored 13 reports 15. The assertion
@@ -582,6 +582,21 @@ Namespace general
         End Sub
 
 #Region "links"
+        ''' <summary>
+        ''' Lays out (and with bDraw draws) the text through CTextRender, which holds the line
+        ''' breaking and links. Returns the link at (iXat, iYat), if any.
+        ''' </summary>
+        Friend Function LayoutText(ByVal g As Graphics, ByVal bDraw As Boolean, ByVal f As Font, ByVal iFontHeight As Integer, ByVal brushText As Brush, _
+                ByVal tlx As Integer, ByVal tly As Integer, ByVal w As Integer, ByVal iXat As Integer, ByVal iYat As Integer) As String
+            Dim tr As New CTextRender()
+            tr.SetText(m_sText, g, f, iFontHeight, w)
+            Dim sLink As String = tr.LayoutText(g, bDraw, f, iFontHeight, brushText, tlx, tly, w, iXat, iYat)
+            m_iCurrentWorkingWidth = w
+            m_iPreferedWidth = tr.p_iPreferedWidth
+            m_iPreferedHeight = tr.p_iPreferedHeight
+            Return sLink
+        End Function
+
         Friend Shared Function MakeLink(ByVal sText As String, ByVal sLink As String) As String
             ' e.g. MakeLink("here", "L") gives "|L|here|", with the target first and the shown
             ' text second.
@@ -641,7 +656,7 @@ Namespace general
         End Property
 
 
-        Public ReadOnly Property p_iPreferredHeight() As Integer
+        Public ReadOnly Property p_iPreferredHeight() As Integer Implements IRenderer.p_iPreferredHeight
             Get
                 gAssert(m_iPreferedHeight >= 0)
                 Return m_iPreferedHeight + 2

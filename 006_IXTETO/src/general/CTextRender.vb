@@ -138,7 +138,7 @@ Namespace general
 		''' </summary>
 		Private m_iCurrentWorkingWidth As Integer = -1
 		Private m_bPreferedInvalid As Boolean = True
-		Public ReadOnly Property p_iPreferredHeight() As Integer
+		Public ReadOnly Property p_iPreferredHeight() As Integer Implements IRenderer.p_iPreferredHeight
 			Get
 				Return m_iPreferedHeight
 			End Get

@@ -158,6 +158,7 @@ Namespace general
         End Property
 
         Private m_iBmpIndex As Integer = 0
+        Private m_BitMapList As CBitmapList
 
         Friend Property p_BitmapList() As CBitmapList
             Get

@@ -2,7 +2,7 @@ Imports IXTETO.UI_General
 
 Namespace general
 
-	Partial Public Class WColProps
+	Partial Friend Class WColProps
 
 		Friend WithEvents GroupBox1 As New CGroupBox
 		Friend WithEvents c_chb_Link As New IXTETO.UI_General.CCheckBox

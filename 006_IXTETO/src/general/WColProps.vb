@@ -13,7 +13,7 @@ Imports IXTETO.general.modGeneral
 Namespace general
 
 
-	Partial Public Class WColProps
+	Partial Friend Class WColProps
 		Inherits CMargined
 
 		''' <summary>

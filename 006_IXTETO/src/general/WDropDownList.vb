@@ -147,6 +147,7 @@ Partial Class WDropDown
             m_listbox.Refresh()
         End If
     End Sub
+    Private m_listboxParent As CListBox
     ''' <summary>
     ''' A top-level drop-down has no parent list and reports False.
     ''' </summary>
@@ -608,7 +609,7 @@ Friend Class CBitmapList
         End If
     End Sub
 
-    Default Friend Property p_BitMap(ByVal index As Integer) As System.Drawing.Bitmap
+    Default Friend Property Item(ByVal index As Integer) As System.Drawing.Bitmap
         Get
             ' An index past either end returns Nothing.
             If index < m_bitmaps.Length Then

@@ -155,7 +155,7 @@ Friend Class WLabel
         ' applies.
         Text = value
     End Sub
-    Public ReadOnly Property p_Value() As Object Implements UI_General.IEditable.p_Value
+    Public ReadOnly Property p_Value() As Object Implements UI_General.IMyControl.p_Value
         Get
             Return Text
         End Get
@@ -215,7 +215,7 @@ Friend Class WLabel
     End Property
 #End Region
 #Region "Border"
-    Public Shadows Property p_BorderStyle() As System.Windows.Forms.BorderStyle
+    Public Shadows Property p_BorderStyle() As System.Windows.Forms.BorderStyle Implements UI_General.IEditable.p_BorderStyle
         Get
             Return MyBase.p_BorderStyle
         End Get
@@ -249,7 +249,7 @@ Friend Class WLabel
         OnFontSet()
         Invalidate()
     End Sub
-    Sub OnFontSet() Implements UI_General.IMyControl.OnFontSet
+    Sub OnFontSet()
         m_iFontHeight = Font.Height
         ' Stored directly without raising the event. UpdatePreferedHeight then compares against
         ' one line height, so the event fires only when the laid-out text needs a different

@@ -82,6 +82,11 @@ Namespace general
         Info = 4
         MoreInfo = 5
         Verbose = 6
+        Medium = 4
+        Log = 4
+        Preformance = 5
+        Details = 5
+        Debug = 7
     End Enum
 
 #Region "delegates"
@@ -102,6 +107,10 @@ Namespace general
 
     Friend Interface IColored
         ReadOnly Property p_color() As System.Drawing.Color
+    End Interface
+
+    Friend Interface IControl
+        ReadOnly Property p_control() As System.Windows.Forms.Control
     End Interface
 
     Friend Interface IEnable
@@ -193,6 +202,7 @@ Namespace general
         Sub Rennder(ByVal g As System.Drawing.Graphics, ByVal location As System.Drawing.Point, ByVal size As System.Drawing.Size, ByVal RenderInfo As CRenderInfo)
         Sub SetData(ByVal value As Object, ByVal g As System.Drawing.Graphics, ByVal iWidth As Integer, ByVal RenderInfo As CRenderInfo)
         ReadOnly Property p_bIsEmpty() As Boolean
+        ReadOnly Property p_iPreferredHeight() As Integer
         Sub CalculatePreferedHeight(ByVal g As System.Drawing.Graphics, ByVal w As Integer, ByVal RenderInfo As CRenderInfo)
         Function IsRenderableValueTheSame(ByVal value As Object) As Boolean
         Function GetSingleLineStraightTextVersion() As String

@@ -11,6 +11,7 @@ Module modDebug
    Private g_iIoWriteThrowCount As Integer = 0
    Private g_iIoCreationThrowCount As Integer = 0
    Friend g_bWaitFail As Boolean = False
+   Friend g_WTestIXTETO As IXTETO.test.WTestIXTETO
 
    ''' <summary>
    ''' iCount picks which later check fails. For example 3 makes the third DiskReadError_io call

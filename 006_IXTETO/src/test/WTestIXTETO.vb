@@ -483,7 +483,7 @@ Friend Class WTestIXTETO : Inherits System.Windows.Forms.Form : Implements TestS
         etiDispB.RemoveFieldDefImg("PERCENT")
         etiDispB.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New CFieldDesc("New_Str", EDataType.Str, 48), ddi, 0))
 
-        ddi.ApplyChanges_Att_Vali(g_wMain.g_store, g_wMain.g_store.m_dbs.m_DataDictionary, Element.EVolume.MainDatabase, EErrorDisplayedToUser.No)
+        ddi.ApplyChanges_Att_Vali(g_wMain.g_store, g_wMain.g_store.m_dbs.m_DataDictionary, Element.EVolume.Quiet, EErrorDisplayedToUser.No)
     End Sub
 
     ''' <summary>
@@ -516,7 +516,7 @@ Friend Class WTestIXTETO : Inherits System.Windows.Forms.Form : Implements TestS
         etiDispB2.RemoveFieldDefImg("DispDList")
         etiDispB2.RemoveFieldDefImg("Title")
 
-        ddi.ApplyChanges_Att_Vali(g_wMain.g_store, g_wMain.g_store.m_dbs.m_DataDictionary, Element.EVolume.MainDatabase, EErrorDisplayedToUser.No)
+        ddi.ApplyChanges_Att_Vali(g_wMain.g_store, g_wMain.g_store.m_dbs.m_DataDictionary, Element.EVolume.Quiet, EErrorDisplayedToUser.No)
     End Sub
 #End Region 'Test database
 
@@ -1314,7 +1314,7 @@ Friend Class WTestIXTETO : Inherits System.Windows.Forms.Form : Implements TestS
         edi = ddi.p_ElementTypeDefImg(2200438839020)
         If Not (edi Is Nothing) Then
             edi.RemoveTag("tag_NotInColumn")
-            ddi.ApplyChanges_Att_Vali(m_main.g_store, m_main.p_db.m_DataDictionary, Element.EVolume.MainDatabase, EErrorDisplayedToUser.No)
+            ddi.ApplyChanges_Att_Vali(m_main.g_store, m_main.p_db.m_DataDictionary, Element.EVolume.Quiet, EErrorDisplayedToUser.No)
         End If
 
     End Sub

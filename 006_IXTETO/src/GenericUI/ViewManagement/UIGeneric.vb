@@ -72,7 +72,7 @@ Namespace GenericUI.ViewManagement
 								If ((fd.p_Flags And EPropDefFlags.Hidden) = 0) And fd.p_etRefType IsNot Nothing Then
 									' Where this test on the referenced type is true, the entry
 									' opens a further popup level; otherwise it is a leaf.
-									If fd.p_etRefType(CElementType.EInclude.Solos) Then
+									If fd.p_etRefType.p_bContainsSublists(CElementType.EInclude.Solos) Then
 										zItems.Add(New CItemRcld_Popup(rcld2, fd.p_sName))
 									Else
 										zItems.Add(New CItemRcld(rcld2, fd.p_sName))
@@ -130,7 +130,7 @@ Namespace GenericUI.ViewManagement
 							zRefs = New Collection
 							zRefs.Add(fd)
 							sn = fd.p_sName
-							If fd.p_etRefType(CElementType.EInclude.None) Then
+							If fd.p_etRefType.p_bContainsSublists(CElementType.EInclude.None) Then
 								Me.Items.Add(New CItemRcld_Popup(New CRecursiveCompListDef(m_store.m_dbs, zRefs, -1), sn))
 							Else
 								Me.Items.Add(New CItemRcld(New CRecursiveCompListDef(m_store.m_dbs, zRefs, -1), sn))
@@ -557,7 +557,7 @@ Namespace GenericUI.ViewManagement
 			For Each bfr In c_fields.p_lbFields.items
 				' Items are matched by their unadorned text. The first match wins, and with no
 				' match the selection is left as it was.
-				If bfr.Text(CBoundFieldRep.EWithAdornemnts.No) = boundRcldBfr.Text(CBoundFieldRep.EWithAdornemnts.No) Then
+				If bfr.m_sName(CBoundFieldRep.EWithAdornemnts.No) = boundRcldBfr.m_sName(CBoundFieldRep.EWithAdornemnts.No) Then
 					c_fields.p_lbFields.SelectedItem = bfr
 					Return
 				End If
@@ -592,7 +592,7 @@ Namespace Datagrid
 
 		End Sub
 
-		Private m_colHost As CColumn
+		Friend m_colHost As CColumn
 		Public Sub New(ByVal env As IXTETO.calc.IEnv, ByVal colHost As CColumn, ByVal datagridParent As CDataGrid)
 			MyBase.New()
 			m_colHost = colHost
@@ -707,6 +707,7 @@ Namespace Datagrid
 
 	Friend Class CPanel_stripe
 		Inherits IXTETO.UI_Page.CMargined
+		Friend m_bDrawLeftMostLine As Boolean
 
 		Public Sub New()
 			MyBase.New()

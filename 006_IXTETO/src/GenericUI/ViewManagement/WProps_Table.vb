@@ -17,7 +17,7 @@ Namespace GenericUI.ViewManagement
 
         Friend WithEvents c_rbtnSummarize As New System.Windows.Forms.RadioButton
         Friend WithEvents c_rbtnCount As New System.Windows.Forms.RadioButton
-        Private WithEvents c_ArgList As New UI_calc.WArgumentList
+        Private WithEvents c_ArgList As UI_calc.WArgumentList
         Friend Overrides ReadOnly Property p_AutoPosition() As UI_General.EAutoPosition
             Get
                 Return UI_General.EAutoPosition.Centre
@@ -97,6 +97,7 @@ Namespace GenericUI.ViewManagement
         Friend Sub New(ByVal store As Store.CStore, ByVal etContext As Element.CElementType, ByVal sPropId As String, ByVal std As CSummaryTableDef, ByVal propertiesParent As WGenericDlg_EPContainer)
             MyBase.New(store, sPropId, "Analysis Table", propertiesParent)
             m_etContext = etContext
+            c_ArgList = New UI_calc.WArgumentList(store, store, Nothing, etContext, Nothing, Nothing, calc.EExtendableArguments.No, 0)
             Me.Controls.Add(c_ArgList)
             c_rbtnCount.Text = "Analysis Type Count"
             c_rbtnCount.Width = 300

@@ -113,11 +113,11 @@ Namespace calc.functions
             Return fResult
         End Function
 
-        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As general.CDataType
+        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As CDataType
             Return New CDataType(EDataType.Bool)
         End Function
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.List
             End Get
@@ -321,7 +321,7 @@ Namespace calc.functions
         ''' The result is a row of the same definition as the list's elements. When that cannot be
         ''' found, Nothing is returned.
         ''' </summary>
-        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As general.CDataType
+        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As CDataType
             Dim uctermRows As CTerm
             Dim odRowType As IObjDef
 
@@ -360,7 +360,7 @@ Namespace calc.functions
             InitializeArguments()
         End Sub
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.List
             End Get
@@ -393,7 +393,7 @@ Namespace calc.functions
             InitializeArguments()
         End Sub
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.List
             End Get

@@ -56,11 +56,11 @@ Namespace calc.functions
             Return fResult
         End Function
 
-        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As general.CDataType
+        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As CDataType
             Return New CDataType(EDataType.Str)
         End Function
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.String
             End Get
@@ -115,11 +115,11 @@ Namespace calc.functions
             Return fResult
         End Function
 
-        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As general.CDataType
+        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As CDataType
             Return New CDataType(EDataType.Str)
         End Function
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.String
             End Get
@@ -171,11 +171,11 @@ Namespace calc.functions
             Return fResult
         End Function
 
-        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As general.CDataType
+        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As CDataType
             Return New CDataType(EDataType.Str)
         End Function
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.String
             End Get
@@ -225,11 +225,11 @@ Namespace calc.functions
             Return fResult
         End Function
 
-        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As general.CDataType
+        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As CDataType
             Return New CDataType(EDataType.Str)
         End Function
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.String
             End Get
@@ -274,11 +274,11 @@ Namespace calc.functions
             Return fResult
         End Function
 
-        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As general.CDataType
+        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As CDataType
             Return New CDataType(EDataType.Str)
         End Function
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.String
             End Get
@@ -348,11 +348,11 @@ Namespace calc.functions
             Return fResult
         End Function
 
-        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As general.CDataType
+        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As CDataType
             Return New CDataType(EDataType.Str)
         End Function
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.String
             End Get
@@ -423,11 +423,11 @@ Namespace calc.functions
             Return fResult
         End Function
 
-        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As general.CDataType
+        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As CDataType
             Return New CDataType(EDataType.Str)
         End Function
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.String
             End Get
@@ -507,11 +507,11 @@ Namespace calc.functions
             Return fResult
         End Function
 
-        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As general.CDataType
+        Friend Overrides Function GetReturnType(ByVal zArgTerms As Collection(Of CTerm), ByVal env As IEnv, ByVal dtContext As CDataType, ByRef sError As String) As CDataType
             Return New CDataType(EDataType.Str)
         End Function
 
-        Friend Overrides ReadOnly Property p_FunctionCategory() As modCalc.EFunctionCategory
+        Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
             Get
                 p_FunctionCategory = EFunctionCategory.String
             End Get

@@ -883,7 +883,7 @@ ByVal val As Object, ByVal valThis As CResAssist, ByRef objectRet As Object, ByV
 
                 'Make sure the arguments are the same.
                 If sError = "" AndAlso _
-                            ((Not dtCondition.bIs(EBaseDataType.Bool) Or Not dt2nd3rd.bIs(EBaseDataType.Bool)) AndAlso _
+                            ((Not dtCondition.bIs(EDataType.Bool) Or Not dt2nd3rd.bIs(EDataType.Bool)) AndAlso _
                                         (dtCondition.m_dt <> EDataType.Nothing And dt2nd3rd.m_dt <> EDataType.Nothing) AndAlso _
                                                     Not dtCondition.IsExactlyTheSameAs(dt2nd3rd)) Then
                     ' Reached only when at least one type is not Bool, neither type is Nothing,

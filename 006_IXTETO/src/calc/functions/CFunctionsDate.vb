@@ -58,7 +58,7 @@ Class CFunc_TextLen
         Return New CDataType(EDataType.Float)
     End Function
 
-    Friend Overrides ReadOnly Property p_FunctionCategory() As IXTETO.calc.functions.EFunctionCategory
+    Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
         Get
 
             Return EFunctionCategory.String
@@ -123,7 +123,7 @@ Class CFunc_ToUpper
         Return New CDataType(EDataType.Str)
     End Function
 
-    Friend Overrides ReadOnly Property p_FunctionCategory() As IXTETO.calc.functions.EFunctionCategory
+    Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
         Get
 
             Return EFunctionCategory.String
@@ -185,7 +185,7 @@ Class CFunc_ToLower
         Return New CDataType(EDataType.Str)
     End Function
 
-    Friend Overrides ReadOnly Property p_FunctionCategory() As IXTETO.calc.functions.EFunctionCategory
+    Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
         Get
 
             Return EFunctionCategory.String
@@ -256,7 +256,7 @@ Class CFunc_WeekDay
         Return New CDataType(EDataType.Str)
     End Function
 
-    Friend Overrides ReadOnly Property p_FunctionCategory() As IXTETO.calc.functions.EFunctionCategory
+    Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
         Get
 
             Return EFunctionCategory.Time
@@ -315,7 +315,7 @@ Class CFunc_MonthDay
         Return New CDataType(EDataType.Int)
     End Function
 
-    Friend Overrides ReadOnly Property p_FunctionCategory() As IXTETO.calc.functions.EFunctionCategory
+    Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
         Get
 
             Return EFunctionCategory.Time
@@ -370,7 +370,7 @@ Class CFunc_Date
         Return New CDataType(EDataType.D8)
     End Function
 
-    Friend Overrides ReadOnly Property p_FunctionCategory() As IXTETO.calc.functions.EFunctionCategory
+    Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
         Get
 
             Return EFunctionCategory.Time
@@ -429,7 +429,7 @@ Class CFunc_Month
         Return New CDataType(EDataType.Int)
     End Function
 
-    Friend Overrides ReadOnly Property p_FunctionCategory() As IXTETO.calc.functions.EFunctionCategory
+    Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
         Get
 
             Return EFunctionCategory.Time
@@ -488,7 +488,7 @@ Class CFunc_Year
         Return New CDataType(EDataType.Int)
     End Function
 
-    Friend Overrides ReadOnly Property p_FunctionCategory() As IXTETO.calc.functions.EFunctionCategory
+    Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
         Get
 
             Return EFunctionCategory.Time

@@ -1,0 +1,2 @@
+<%-- Stands in for the activation web service (the licence server): see Service.vb. --%>
+<%@ WebService Class="ActivationService.Service, ActivationService" %>
