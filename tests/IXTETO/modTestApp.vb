@@ -13,7 +13,7 @@ Friend Module modTestApp
         Dim sUserFolder As String = Path.Combine(Path.GetTempPath(), "IXTETO_Tests_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(sUserFolder)
         Dim AppData As New CAppData
-        AppData.StartupPath = Path.GetDirectoryName(GetType(modTestApp).Assembly.Location)
+        AppData.StartupPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar)
         AppData.ExecutablePath = Path.Combine(AppData.StartupPath, "IXTETO.exe")
         AppData.UserAppDataPath = sUserFolder
         AppData.LocalUserAppDataPath = sUserFolder

@@ -399,7 +399,7 @@ Partial Friend MustInherit Class CDataGrid
 	End Function
 
 	'-------------------------------------------------------------------------------------------
-	Dim WithEvents m_suspenderSelectionClearance As IXTETO.General.CSuspender
+	Dim WithEvents m_suspenderSelectionClearance As New IXTETO.General.CSuspender
 	Private Sub m_suspenderSelectionClearance_Event_DoSuspendedAction(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_suspenderSelectionClearance.Event_DoSuspendedAction
 		ClearSelections()
 	End Sub

@@ -562,9 +562,9 @@ Friend MustInherit Class CSession_Disk
             fsAssociated = handle.Value
             fsAssociated.Close()
             Dim s As String = fsAssociated.Name
-            ' Keeps only the text after the last backslash, so "dir\x.ext" gives "x.ext". A path
+            ' Keeps only the text after the last backslash or slash, so "dir\x.ext" gives "x.ext". A path
             ' ending in a backslash is kept whole.
-            Dim i As Integer = s.LastIndexOf("\"c)
+            Dim i As Integer = s.LastIndexOfAny({"\"c, "/"c})
             If i >= 0 And i < s.Length - 1 Then
 
                 s = s.Substring(i + 1)

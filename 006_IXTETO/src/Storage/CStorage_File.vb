@@ -30,8 +30,8 @@ Friend Class CStorage_File
 
         If aFolders IsNot Nothing Then
             For Each sDir As String In aFolders
-                Dim i32LastIndex As Int32 = sDir.LastIndexOf("\"c) 'find last sepperator
-                ' Only names with at least two characters after the last backslash are kept. For
+                Dim i32LastIndex As Int32 = sDir.LastIndexOfAny({"\"c, "/"c}) 'find last sepperator
+                ' Only names with at least two characters after the last separator are kept. For
                 ' example, a folder named a is skipped and a folder named ab is kept.
                 If i32LastIndex >= 0 And i32LastIndex < sDir.Length - 2 Then
                     zBackupDirs.Add(sDir.Substring(i32LastIndex + 1))

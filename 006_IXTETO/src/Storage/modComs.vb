@@ -134,7 +134,8 @@ Module modComs
     Function IsSocketOK(ByVal socket As Socket) As Boolean
         IsSocketOK = False
         If Not (socket Is Nothing) Then
-            IsSocketOK = socket.IsBound And socket.Connected
+            ' A connected socket is bound; Mono reports IsBound False for an accepted one.
+            IsSocketOK = socket.Connected
         End If
     End Function
 

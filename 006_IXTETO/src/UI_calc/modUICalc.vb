@@ -524,7 +524,7 @@ JustExit:
     ''' </summary>
     Friend Function gMakeTermFromString(ByVal env As IXTETO.Calc.IEnv, ByVal sExp As String, ByVal dtContext As IXTETO.Calc.CDataType, ByVal SyntaxType As IXTETO.Parser.ESyntaxType, ByRef sError As String, ByVal zSymbolTerms As Collection, ByVal dtRequired As IXTETO.Calc.CDataType, ByVal uidThis As Long) As IXTETO.Calc.CTerm
         Dim exp As New IXTETO.Parser.SExpression(env, New IXTETO.Parser.SText(sExp), IXTETO.Parser.SExpression.EExpectingExpression.no)
-        If Not exp.p_bEmpty Then
+        If Not exp.p_bEmpty Or exp.p_bIsSyntaxError Then
             If Not exp.p_bIsSyntaxError Then
                 gMakeTermFromString = exp.MakeTerm(New IXTETO.Parser.CParseContext(dtContext, zSymbolTerms, SyntaxType, env, dtRequired, uidThis))
                 ' A parse that builds no term gets the parser's message, or "Syntax Error." if

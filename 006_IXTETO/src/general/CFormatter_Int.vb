@@ -59,7 +59,7 @@ Namespace general
         End Function
 
         Friend Overrides Function GetEmptyEditControl(ByVal AccessMode As EAccessMode) As UI_General.IMyControl
-            Dim tb As New UI_General.CNumberBox(m_sFormat)
+            Dim tb As New UI_General.CNumberBox(m_sFormat, Windows.Forms.BorderStyle.None)
             tb.p_TextBoxMode = UI_General.ETextBoxMode.Int
             tb.p_ReadOnly = AccessMode = EAccessMode.AccessReadOnly
 

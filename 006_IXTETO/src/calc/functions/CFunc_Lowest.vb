@@ -14,8 +14,8 @@ Namespace calc.functions
 
         Public Sub New()
             MyBase.New("Min", "Returns the lowest of the two arguments.", "10193", EExtendableArguments.No)
-            m_zArguments.Add(New CArgument(EDataType.GenericNumber, "Value1", "The 1st value.", -1))
-            m_zArguments.Add(New CArgument(EDataType.GenericNumber, "Value2", "The 2nd value.", -1))
+            m_zArguments.Add(New CArgument(EDataType.GenericNumber Or EDataType.Str, "Value1", "The 1st value.", -1))
+            m_zArguments.Add(New CArgument(EDataType.GenericNumber Or EDataType.Str, "Value2", "The 2nd value.", -1))
         End Sub
 
         Friend Overrides Function Resolve_re_try(ByVal env As IEnv, ByVal ua As CUpdateArgs, ByVal ztermArguments As ObjectModel.Collection(Of CTerm), ByVal val As Object, ByVal valThis As CResAssist, ByRef objectRet As Object, ByVal TransType As ETransType) As IXTETO.general.ETryOpenResult

@@ -1,0 +1,135 @@
+Imports System.IO
+Imports System.Messaging
+Imports CmdMessaging
+Imports IXTETO.Macro
+Imports IXTETO.UI_Commands
+Imports TestScript
+Imports Xunit
+
+''' <summary>
+''' Records acts through g_MacroManager into a macro file, then plays the file back as the master
+''' does: each act goes to this instance as a "DoAct" command message and g_MacroManager.Tick runs it.
+''' </summary>
+Public Class MacroTests
+    Implements IDisposable
+
+    Private Const k_sSlave As String = "SlaveFrameTest"
+
+    ''' <summary>
+    ''' Writes every recorded act to the macro file, as the master does with the acts it receives.
+    ''' </summary>
+    Private Class CFileRecorder : Implements IActRecorder
+        Friend m_bw As BinaryWriter
+        Public Sub Event_ActRecorded(ByVal act As CActt) Implements IActRecorder.Event_ActRecorded
+            act.WritToBw(m_bw)
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' A window that takes acts and commands, noting each one it is given.
+    ''' </summary>
+    Private Class CWin : Implements IActor, ICmdHandler
+        Friend m_zDone As New List(Of String)
+        Public Function DoAct(ByVal idAct As String, ByVal arg As CActArg, ByRef bufferAck As Byte()) As String Implements IActor.DoAct
+            If arg Is Nothing Then m_zDone.Add(idAct) Else m_zDone.Add(idAct & " " & arg.p_sDescription)
+            Return ""
+        End Function
+        Public Sub DoCommand_Val(ByVal sID As String, ByVal CmdId As Integer, ByVal context As Object) Implements ICmdHandler.DoCommand_Val
+            m_zDone.Add(sID & " " & CType(CmdId, ECmd).ToString)
+        End Sub
+        Public ReadOnly Property p_sWinName() As String Implements ICmdHandler.p_sWinName
+            Get
+                Return "WinA"
+            End Get
+        End Property
+    End Class
+
+    Public Sub New()
+        modReceiver.StopReceving()
+        modReceiver.FlushCmdMessageQueue()
+        modReceiver.SetLocalAddress(k_sSlave)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        g_MacroManager.SetMode(CMacroManager.EMode.None)
+        g_MacroManager.UnRegisterWindow("WinA")
+        modReceiver.FlushCmdMessageQueue()
+    End Sub
+
+    ''' <summary>
+    ''' Sends act to this instance as the master does and runs Tick until it is taken; returns the
+    ''' ack text the master receives.
+    ''' </summary>
+    Private Shared Function PlayAct(ByVal act As CActt, ByVal id As Integer) As String
+        Dim ms As New MemoryStream
+        act.WritToBw(New BinaryWriter(ms))
+        CmdMessaging.CmdMessaging.SendCmdMsg(New CCmdMsg("master", k_sSlave, "DoAct", "", ms.ToArray(), id))
+        Using q As New MessageQueue(".\private$\testcommands")
+            Dim dtEnd As Date = Date.Now.AddSeconds(10)
+            Do While Date.Now < dtEnd
+                g_MacroManager.Tick()
+                Try
+                    Dim msg As Message = q.Peek(TimeSpan.FromMilliseconds(100))
+                    msg.BodyStream.Position = 0
+                    Dim cm As New CCmdMsg(New BinaryReader(msg.BodyStream))
+                    If cm.m_sTo = "master" Then
+                        q.Receive()
+                        Assert.Equal(id, cm.m_id)
+                        Return cm.m_sText
+                    End If
+                Catch ex As MessageQueueException
+                End Try
+            Loop
+        End Using
+        Return "no ack"
+    End Function
+
+    <Fact>
+    Public Sub RecordedActsPlayBackFromMacroFile()
+        modTestApp.InitAppData()
+        Dim sMacroFile As String = Path.Combine(Path.GetTempPath(), "IXTETO_Macro_" & Guid.NewGuid.ToString("N") & ".mac")
+        Dim win As New CWin
+        Dim cmr As New CCmdManager_Repository(New WToolBarWindow)
+        Dim cm As New CCmdManager("FrameTestCmds", CType(Nothing, IToolBar), "Frame test", GetType(ECmd))
+        cmr.RegisterCmdManagerWithougToolBar(cm)
+        Dim cmd As CCmd = cm.aAddCommand("Find", ECmd.Find, -1, ECmdType.Click, Keys.None)
+        cmr.EnableCmdManager("FrameTestCmds", win)
+        cmd.p_bEnabled = True
+        g_MacroManager.SetCmdReposatory(cmr)
+
+        ' Record: scrolls in a row keep only the last one.
+        Dim rec As New CFileRecorder
+        rec.m_bw = New BinaryWriter(File.Create(sMacroFile))
+        g_MacroManager.SetActRecorder(rec)
+        g_MacroManager.SetMode(CMacroManager.EMode.Recording)
+        g_MacroManager.AddActorAct("WinA", k_sActId_Click, New CActArg_Int(3))
+        g_MacroManager.AddActorAct("WinA", k_sActId_Scroll, New CActArg_Int(1))
+        g_MacroManager.AddActorAct("WinA", k_sActId_Scroll, New CActArg_Int(2))
+        g_MacroManager.AddActorAct("WinA", k_sActId_Focus)
+        Assert.True(cmd.Execute())
+        g_MacroManager.SetActRecorder(Nothing)
+        rec.m_bw.Close()
+        Assert.Equal({"FrameTestCmds Find"}, win.m_zDone)
+
+        ' Play back.
+        win.m_zDone.Clear()
+        g_MacroManager.SetMode(CMacroManager.EMode.Playback)
+        g_MacroManager.RegisterWindow(win, "WinA")
+        modReceiver.StartRecieveing()
+        Dim zAcks As New List(Of String)
+        Using fs As FileStream = File.OpenRead(sMacroFile)
+            Dim br As New BinaryReader(fs)
+            Dim id As Integer = 1
+            Do While fs.Position < fs.Length
+                zAcks.Add(PlayAct(New CActt(br), id))
+                id += 1
+            Loop
+        End Using
+        File.Delete(sMacroFile)
+        Assert.Equal({"Click 3", "Scroll 2", "Focus", "FrameTestCmds Find"}, win.m_zDone)
+        Assert.All(zAcks, Sub(sAck) Assert.Equal("", sAck))
+
+        ' An act for a window that is not registered reports it to the master.
+        Assert.Equal("Target actor 'WinB' not found", PlayAct(New CActt(EActType.Actor, "WinB", True, k_sActId_Click, Nothing), 9))
+    End Sub
+End Class
