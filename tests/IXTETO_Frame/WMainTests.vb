@@ -28,10 +28,16 @@ Public Class WMainTests
     <Fact>
     Public Sub MainWindowStarts()
         modTestApp.InitAppData()
+        ' The saved window position and size come back as they were, not scaled to the font.
+        SaveSetting("IXTETO", "general", "StartPos_TL", "10")
+        SaveSetting("IXTETO", "general", "StartPos_TR", "20")
+        SaveSetting("IXTETO", "general", "StartPos_W", "700")
+        SaveSetting("IXTETO", "general", "StartPos_H", "500")
         Using ContinueEvaluationWhenShown()
             Dim w As New WMain
             w.Show()
             Assert.True(w.Visible)
+            Assert.Equal(New Rectangle(10, 20, 700, 500), w.Bounds)
             Dim menu As MenuStrip = w.Controls.OfType(Of MenuStrip)().First()
             Assert.Equal({"System", "Edit", "View", "Row", "Tools", "Help"}, menu.Items.Cast(Of ToolStripItem)().Select(Function(i) i.Text).ToArray())
             Assert.Equal("Getting started", w.m_zTutorials(0).ToString)

@@ -131,11 +131,6 @@ Namespace GenericUI
 
             m_BackUpManager = New backup.CBackupManager_Local(g_store)
 
-            ' Called after InitializeComponent, whose ClientSize would otherwise overwrite the
-            ' restored size. The designer sets StartPosition to Manual so this Location is
-            ' honoured.
-            ReinstateMainWindowPosition()
-
             With MainMenu1
                 .Location = New System.Drawing.Point(0, 0)
                 .Name = "MainMenu1"
@@ -394,6 +389,12 @@ Namespace GenericUI
         End Sub
 
         Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+
+            ' Called after InitializeComponent, whose ClientSize would otherwise overwrite the
+            ' restored size, and after the form is scaled to its font (which happens before
+            ' OnLoad), so the saved size is not scaled again on every start. The designer sets
+            ' StartPosition to Manual so this Location is honoured.
+            ReinstateMainWindowPosition()
 
             ' g_wMain is set only after the base OnLoad, so code run during base loading cannot
             ' reach this window through it.
