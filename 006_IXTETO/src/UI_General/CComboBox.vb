@@ -733,6 +733,9 @@ Namespace UI_General
                         p2 = Me.PointToScreen(New Drawing.Point(m_btn.Left, Me.Height - 1))
                     End If
 
+                    ' The button takes the mouse on every move over it, so it stays disabled while
+                    ' the list is shown, or a press in the list soon after could go to the button.
+                    m_btn.Enabled = False
                     m_menu.ShowSelf(p2, Width)
 
                 End If
@@ -763,6 +766,7 @@ Namespace UI_General
             ' m_bDroppedDown is cleared only here, so it follows every way the list can close.
             If m_menu.Visible = False Then
                 m_bDroppedDown = False
+                m_btn.Enabled = True
                 If m_bActive Then
                     FocusOnTextBox()
                 End If
