@@ -249,10 +249,11 @@ Namespace Datagrid
         End Sub
         Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
             ' The base class gets the key first. Navigation runs only if it declines, the key maps
-            ' to a navigation type and the grid has focus.
+            ' to a navigation type and the grid has focus. A cell editor, which also reaches here
+            ' first, navigates itself.
             If Not MyBase.ProcessCmdKey(msg, keyData) Then
                 Dim nav As IXTETO.UI_General.Navigation = IXTETO.UI_General.Navigation.Make(keyData)
-                If nav.m_NavType <> IXTETO.UI_General.ENavType.None AndAlso p_bIsFocused AndAlso IXTETO.UI_General.modUI_General.StandardCmdKeyNavigation(nav, AddressOf Act_Navigate) Then
+                If nav.m_NavType <> IXTETO.UI_General.ENavType.None AndAlso p_bIsFocused AndAlso Not p_bIsEditInProgress AndAlso IXTETO.UI_General.modUI_General.StandardCmdKeyNavigation(nav, AddressOf Act_Navigate) Then
                     Return True
                 End If
             Else

@@ -36,9 +36,6 @@ Friend Class CText : Inherits TextBox : Implements IWinName, IActor, IRender, IT
 
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
         MyBase.OnResize(e)
-        ' Collapsing and then selecting all leaves the whole text selected after every resize.
-        Me.Select(0, 0)
-        Me.SelectAll()
     End Sub
 
     Public Overrides Property SelectionLength() As Integer
@@ -373,6 +370,14 @@ Friend Class CText : Inherits TextBox : Implements IWinName, IActor, IRender, IT
 
     Protected Overrides Sub OnSizeChanged(ByVal e As System.EventArgs)
         MyBase.OnSizeChanged(e)
+        ' Collapsing and then selecting all leaves the whole text selected after every resize.
+        ' Mono sizes the text's view in the SizeChanged event, after OnResize, and scrolls to the
+        ' caret in steps of a third of the view's width, which never ends under 3 pixels, so the
+        ' selection is made here and only once the box has a real width.
+        If ClientSize.Width >= 3 Then
+            Me.Select(0, 0)
+            Me.SelectAll()
+        End If
     End Sub
 
     Protected Overrides Sub OnLocationChanged(ByVal e As System.EventArgs)
