@@ -458,6 +458,18 @@ Partial Friend Class WElementGrid
                     m_CmdManager.SetCmdEnableState(ECmd.FormatPainter, zRows.Count = 0)
 
                     m_CmdManager.SetCmdEnableState(ECmd.ColumShowMinimizedColumns, bMinimizedColumns)
+                    ' The grid's other registered commands have no ECmd name; each is enabled by
+                    ' what its handler acts on.
+                    m_CmdManager.SetCmdEnableState(EFlatListToolBarindex.MoveColumnDown, zColumns.Count = 1 And zRows.Count = 0)
+                    m_CmdManager.SetCmdEnableState(EFlatListToolBarindex.FreezeCol, zColumns.Count = 1 And zRows.Count = 0)
+                    m_CmdManager.SetCmdEnableState(EFlatListToolBarindex.UnfreezeCol, zColumns.Count = 1 And zRows.Count = 0)
+                    m_CmdManager.SetCmdEnableState(EFlatListToolBarindex.ColumnMinimized, zColumns.Count >= 1 And zRows.Count = 0)
+                    m_CmdManager.SetCmdEnableState(EFlatListToolBarindex.ReapplyFilters, bRows_And_Columns)
+                    m_CmdManager.SetCmdEnableState(EFlatListToolBarindex.ReapplySortOrder, p_zSortLevels.Count > 0)
+                    m_CmdManager.SetCmdEnableState(EFlatListToolBarindex.ClearSorts, p_zSortLevels.Count > 0)
+                    m_CmdManager.SetCmdEnableState(EFlatListToolBarindex.SaveAsCSV, bRows_And_Columns)
+                    m_CmdManager.SetCmdEnableState(EFlatListToolBarindex.SaveAsTSV, bRows_And_Columns)
+                    m_CmdManager.SetCmdEnableState(EFlatListToolBarindex.SelectAllRows, p_Rows.Count > 0)
                     Dim bRowLAndColumn As Boolean = zRows.Count = 0 And bNotInBLockSelectMode
 
 
