@@ -123,7 +123,7 @@ Friend Class WSheet_List
         Return New UI_Table.CView_Grid_Element(Me.m_store, Me, Me.m_etContext, vc)
     End Function
     Protected Overrides Function DoSetView_try(ByVal v As CView) As ixteto.general.ETryOpenResult
-        c_egPage.SetView(v, WElementGrid.EView_Components.TypeSpecific)
+        c_egPage.SetView(v, WElementGrid.EView_Components.All)
         Return ETryOpenResult.OK
     End Function
 

@@ -611,6 +611,8 @@ Namespace UI_Tabbed
 
       ElseIf eRes = IXTETO.general.ETryOpenResult.OK And ((ua.m_UpdateFlags And IXTETO.calc.EUpdateFlags.Initial) <> 0) Then
         'Just to finish off the initialisation phase.
+        m_ListSheet.c_egPage.ClearRows()
+        m_ListSheet.UnloadRows()
         eRes = Me.ReviewTabletSettings_try()
       End If
       If m_ListSheet IsNot Nothing Then
