@@ -621,7 +621,12 @@ Partial Class CTree
                 ' DestinationInvert ignores the screen source and inverts the pixels already
                 ' painted in the rectangle, so the caret shows on any background and vanishes on
                 ' the next repaint.
-                g.CopyFromScreen(m_caret.m_scsRect.Location, m_caret.m_scsRect.Location, m_caret.m_scsRect.Size, CopyPixelOperation.DestinationInvert)
+                ' Mono's X11 Graphics has no screen copy, so there the caret is drawn in the text colour.
+                Try
+                    g.CopyFromScreen(m_caret.m_scsRect.Location, m_caret.m_scsRect.Location, m_caret.m_scsRect.Size, CopyPixelOperation.DestinationInvert)
+                Catch ex As NotImplementedException
+                    g.FillRectangle(m_brushFore_UnSelected, m_caret.m_scsRect)
+                End Try
             End If
         End If
     End Sub
@@ -920,6 +925,27 @@ Partial Class CTree
 
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' A typed character goes into the text at the caret. Over a selection, beside a block that
+    ''' is not text, or after a font change at the bare caret (m_fdAtomic), it goes in as new text.
+    ''' </summary>
+    Sub InsertCharAtSelectionWithRecord(ByVal charInsert As Char)
+        Dim fd As IXTETO.modRtf.CFontDesc = Nothing
+        Dim InsertionPermission As IXTETO.Myrtf_NoteTree.EInsertionPermission = IXTETO.Myrtf_NoteTree.EInsertionPermission.None
+        If m_Selection Is Nothing And m_fdAtomic Is Nothing And Not p_nodeCaretAt Is Nothing Then
+            AnalysieInsertionPoint(p_nodeCaretAt.m_noteBoundTo, p_ceCaretOffset, fd, InsertionPermission)
+        End If
+        If InsertionPermission = IXTETO.Myrtf_NoteTree.EInsertionPermission.GoAhead Then
+            Dim URC As New CRecord_InsertChar(Me, Me, p_nodeCaretAt.p_sKey, p_ceCaretOffset, charInsert)
+            URC.Redo(central.ERecActions.UpdateAndSelect)
+            m_RecordCenter.AddAction(URC)
+        Else
+            Dim ct As New IXTETO.Myrtf_NoteTree.CContent_Text(charInsert.ToString)
+            If Not m_fdAtomic Is Nothing Then ct.p_FontDesc = m_fdAtomic
+            InsertContentAtSelectionWithRecord(ct)
+        End If
     End Sub
 
 

@@ -677,6 +677,119 @@ Partial Friend Class CTree
     End Sub
 #End Region
 
+#Region " Mouse "
+    ''' <summary>
+    ''' A block that captures the mouse takes the drag, a content that handles the press (a link, a
+    ''' check box) takes it whole, a press left of the face selects the node, and a press on the
+    ''' face puts the caret there and starts a content sweep.
+    ''' </summary>
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        MyBase.OnMouseDown(e)
+        m_pointMouseLastDownAt = e.Location
+        m_nodeDownOn = Nothing
+        m_MouseCaptor = Nothing
+        m_SweepMode = ESweepMode.None
+        Dim HitResult As CHitResult = Me.GetNodeHeaderHitAtDataPt(CtoD(e.Location))
+        If HitResult Is Nothing Then
+            DoClickOnNothing()
+        ElseIf Me.Focus Then
+            Dim node As CNode = HitResult.m_node
+            Dim args As New CMouseArgs(Me, e.Button, HitResult.m_scsrBlock, e.Location, node)
+            If HitResult.m_blkHit Is Nothing = False And HitResult.m_ActualBlockHit = EActualBlockHit.Yes Then
+                m_MouseCaptor = HitResult.m_blkHit.OnMouseDown(e, args)
+                If m_MouseCaptor Is Nothing = False Then
+                    m_SweepMode = ESweepMode.Captor
+                    Return
+                End If
+                If HitResult.m_cHit Is Nothing = False AndAlso HitResult.m_cHit.ProcessMouseDown(node.m_noteBoundTo, args) Then Return
+            End If
+            m_nodeDownOn = node
+            If HitResult.m_NodeHitBit = ENodeHitBit.Handle Then
+                SetPrimeSoloNodesSelection(node)
+                m_SweepMode = ESweepMode.SelectingNodeHandles
+            Else
+                SetCharacterEntryLocationFromNodeAndBe(node, HitResult.m_beHit)
+                m_epSweepContentDownAt = node.GetEndPoint(HitResult.m_beHit)
+                SetContentSelection(m_epSweepContentDownAt, m_epSweepContentDownAt)
+                m_SweepMode = ESweepMode.SelectingContent
+            End If
+            Me.Invalidate()
+        End If
+    End Sub
+
+    Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
+        MyBase.OnMouseMove(e)
+        m_scMouseLastAt = e.Location
+        DoOnMouseMove(e.Location, e.Button)
+    End Sub
+
+    ''' <summary>
+    ''' Ends the sweep or the capture; a sweep that selected nothing leaves only the caret.
+    ''' </summary>
+    Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
+        MyBase.OnMouseUp(e)
+        EndAutoScroll()
+        If m_MouseCaptor Is Nothing = False Then
+            Dim HitResult As CHitResult = Me.GetNodeHeaderHitAtDataPt(CtoD(e.Location))
+            If HitResult Is Nothing = False Then
+                m_MouseCaptor.OnMouseUp(e, New CMouseArgs(Me, e.Button, HitResult.m_scsrBlock, e.Location, HitResult.m_node))
+            End If
+            m_MouseCaptor = Nothing
+        End If
+        m_SweepMode = ESweepMode.None
+        ClearZeroLengthSelection()
+        OnAction()
+    End Sub
+#End Region
+
+#Region " Keys "
+    ''' <summary>
+    ''' Caret moves and edits at the caret; WMyRtf leaves the dialog keys to this control.
+    ''' Characters come through OnKeyPress.
+    ''' </summary>
+    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+        MyBase.OnKeyDown(e)
+        e.Handled = True
+        Select Case e.KeyCode
+            Case Keys.Left, Keys.Right, Keys.Up, Keys.Down, Keys.Home, Keys.End
+                ClearSelection()
+                Select Case e.KeyCode
+                    Case Keys.Left : MoveCaretLeft()
+                    Case Keys.Right : MoveCaretRight()
+                    Case Keys.Up : MoveCaretUp()
+                    Case Keys.Down : MoveCaretDown()
+                    Case Keys.Home : MoveCaretToStartOfLine()
+                    Case Keys.End : MoveCaretToEndOfLine()
+                End Select
+            Case Keys.Back, Keys.Delete
+                If m_Selection Is Nothing = False Then
+                    DeleteSelectionWithRecord()
+                ElseIf e.KeyCode = Keys.Back Then
+                    DeleteCharBeforeCaretViaRecord()
+                Else
+                    DeleteCharAfterCaretViaRecord()
+                End If
+            Case Keys.Return
+                If m_Selection Is Nothing = False Then DeleteSelectionWithRecord()
+                InsertReturnAtCaretWithRecord()
+            Case Keys.Tab
+                InsertTabAtSelection()
+            Case Else
+                e.Handled = False
+        End Select
+        If e.Handled Then OnAction()
+    End Sub
+
+    Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
+        MyBase.OnKeyPress(e)
+        If Char.IsControl(e.KeyChar) = False Then
+            InsertCharAtSelectionWithRecord(e.KeyChar)
+            e.Handled = True
+            OnAction()
+        End If
+    End Sub
+#End Region
+
 #Region " Refresh "
     Public Sub OnAction(Optional ByVal ClearAtomic As EClearAtomic = EClearAtomic.Yes)
 
