@@ -1609,6 +1609,8 @@ Friend Class CEditControl_BoundRef_File
         If Not m_CmdManager Is Nothing Then
             m_CmdManager.Enable(Me)
         End If
+        MyBase.OnEnter(e)
+        ReviewCmdEnabling()
     End Sub
 
     'This is called continuously when the window is entered including when changing focus
