@@ -30,6 +30,7 @@ Namespace UI_Tabbed
 
         Public Sub New(ByVal store As Store.CStore, ByVal env As IEnv, ByVal EditMode As EEditMode)
             MyBase.New(store, env)
+            AddViewButton()
             SetEditMode(EditMode, EReformatNow.Yes)
         End Sub
 

@@ -111,6 +111,18 @@ Namespace UI_Tabbed
             End Get
         End Property
 
+        ''' <summary>
+        ''' Add View and help show in view design mode, New Table and Refresh in storage design mode.
+        ''' </summary>
+        Friend Overrides Sub Reformat()
+            If m_btnRefesh IsNot Nothing Then
+                SetViewBtnVisibility(p_bAddViewMode)
+                m_btnNewTable.Visible = p_bAddTableMode
+                m_btnRefesh.Visible = p_bAddTableMode
+            End If
+            MyBase.Reformat()
+        End Sub
+
         Private m_postionalbleNewView As UI_Page.CPositionable
         Private m_postionalbleNewTable As UI_Page.CPositionable
         Private m_postionalbleRefresh As UI_Page.CPositionable
