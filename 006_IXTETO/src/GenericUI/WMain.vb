@@ -1100,10 +1100,10 @@ Namespace GenericUI
                 sFn = OpenFileDialog1.FileName
                 SaveSetting(g_sAppName, g_sRegSecGeneral, g_sRegKeyDBFile, sFn)
 
-                ' Splits at the last backslash and the last dot. For "C:\Data\Sales.x", sDBPath is
-                ' "C:\Data\" with the trailing backslash and sDBName is "Sales". A leading dot
-                ' (position 0) is kept.
-                iPos = sFn.LastIndexOf("\")
+                ' Splits at the last separator ("\" or "/") and the last dot. For "C:\Data\Sales.x",
+                ' sDBPath is "C:\Data\" with the trailing separator and sDBName is "Sales". A leading
+                ' dot (position 0) is kept.
+                iPos = sFn.LastIndexOfAny({"\"c, "/"c})
 
                 sDBPath = Strings.Left(sFn, iPos + 1)
                 sDBName = Strings.Right(sFn, Len(sFn) - (iPos + 1))

@@ -43,7 +43,7 @@ Friend Class CDBNames
         Get
             ' Puts back the separator removed in m_sFolderSystem, so file names can be appended
             ' directly.
-            Return Me.m_sFolderSystem & "\"
+            Return Me.m_sFolderSystem & IO.Path.DirectorySeparatorChar
         End Get
     End Property
     ''' <summary>

@@ -201,13 +201,13 @@ Friend Class CStorage_File
 
         Dim dbn As New CDBNames(GrandPath.m_sPath, sDatabase)
         ' The database name is appended directly to m_sPathSystem, and the folder is created if it
-        ' is missing. The reset path ends with a backslash.
+        ' is missing. The reset path ends with a separator.
         If Not dbn.DoesSystemPathEndWithDatabaseName() Then
             Dim sPathSystem As String = dbn.m_sPathSystem & dbn.p_sDbName
             If Not My.Computer.FileSystem.DirectoryExists(sPathSystem) Then
                 My.Computer.FileSystem.CreateDirectory(sPathSystem)
             End If
-            dbn.ResetSystemPath(sPathSystem & "\")
+            dbn.ResetSystemPath(sPathSystem & Path.DirectorySeparatorChar)
         End If
         Return New CGrandPath(dbn.m_sPathSystem, EStorage.Disk)
     End Function
