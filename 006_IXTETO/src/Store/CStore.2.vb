@@ -612,12 +612,15 @@ Partial Friend Class CStore
     End Sub
     ''' <summary>
     ''' The database is closed before the storage, and the connection members are cleared last.
+    ''' A partial connection has no database to send the disconnected notice, so it is sent here.
     ''' </summary>
     Friend Sub DisconnectFromDb_Val(Optional ByVal Volume As EVolume = EVolume.Load, Optional ByVal sReason As String = "")
 
+        Dim bPartial As Boolean = m_dbs Is Nothing AndAlso m_storageAttached IsNot Nothing
         EnsureDbClosed(Volume, sReason, ERaiseDisconnectedEvent.Yes)
         EnsureStorageDisconnected(sReason)
         ClearConnectionMembers()
+        If bPartial Then OnDbDisconnected()
 
     End Sub
     ''' <summary>
