@@ -132,4 +132,40 @@ Public Class MacroTests
         ' An act for a window that is not registered reports it to the master.
         Assert.Equal("Target actor 'WinB' not found", PlayAct(New CActt(EActType.Actor, "WinB", True, k_sActId_Click, Nothing), 9))
     End Sub
+
+    ''' <summary>
+    ''' Started as "SlaveFrameTest Record", the main window records for the master: its placement,
+    ''' held as a window change, goes out before the menu command that follows it.
+    ''' </summary>
+    <Fact>
+    Public Sub StartWithRecordArgumentsSendsActsToMaster()
+        modTestApp.InitAppData()
+        Dim pCommandLine As Reflection.PropertyInfo = GetType(ApplicationServices.ConsoleApplicationBase).GetProperty("InternalCommandLine", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        pCommandLine.SetValue(IXTETO.My.MyProject.Application, Array.AsReadOnly({k_sSlave, "Record"}))
+        Try
+            Using WMainTests.ContinueEvaluationWhenShown()
+                Dim w As New IXTETO.GenericUI.WMain
+                w.Show()
+                Assert.Equal(Color.LightPink, w.BackColor)
+                Dim tsiHelp As ToolStripMenuItem = w.Controls.OfType(Of MenuStrip)().First().Items.OfType(Of ToolStripMenuItem)().Last()
+                tsiHelp.DropDownItems.Cast(Of ToolStripItem)().First(Function(i) i.Text.StartsWith("Show 'Getting Started'")).PerformClick()
+                w.Close()
+            End Using
+        Finally
+            pCommandLine.SetValue(IXTETO.My.MyProject.Application, Array.AsReadOnly(New String() {}))
+        End Try
+        Dim zActs As New List(Of String)
+        Using q As New MessageQueue(".\private$\testcommands")
+            Try
+                Do
+                    Dim msg As Message = q.Receive(TimeSpan.FromMilliseconds(500))
+                    msg.BodyStream.Position = 0
+                    Dim cm As New CCmdMsg(New BinaryReader(msg.BodyStream))
+                    If cm.m_sTo = "master" Then zActs.Add(New CActt(New BinaryReader(New MemoryStream(cm.m_buffer))).m_idAct)
+                Loop
+            Catch ex As MessageQueueException
+            End Try
+        End Using
+        Assert.Equal({k_sActId_AlterWindow, k_sActId_Cmd}, zActs)
+    End Sub
 End Class

@@ -415,6 +415,7 @@ Namespace GenericUI
             Dim bCancelStartup As Boolean = False
 
             bCancelStartup = g_store.ProccessLicenceAndInstallationInformation(Me, EAllowQuit_Act.Yes)
+            If Not bCancelStartup Then ProcessCmdLineArgs(My.Application.CommandLineArgs)
 
             ' Auto-reconnect happens only outside macro modes, only when the last session ended
             ' logged on ("Ln"/"cac" written in OnClosing), and only when a recent connection

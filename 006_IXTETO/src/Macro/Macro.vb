@@ -389,6 +389,10 @@ Namespace Macro
                 sCmd = [Enum].GetName(cmd.m_CmdManager.m_CmdEnumType, cmd.m_idCmd).ToString
             End If
 
+            If m_actScrollCache IsNot Nothing Then
+                AddAct(m_actScrollCache)
+                m_actScrollCache = Nothing
+            End If
             AddAct(New CActt(EActType.Cmd, sCmdTarget, cmd.p_bAck, k_sActArgType_Cmd, New CActArg_Text(cmd.m_CmdManager.m_sID, sCmd)))
         End Sub
 

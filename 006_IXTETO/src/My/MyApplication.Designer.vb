@@ -26,5 +26,14 @@ Namespace My
             Global.IXTETO.general.PubGen.p_AppData = AppData
             Me.MainForm = Global.IXTETO.GenericUI.WMain
         End Sub
+
+        ''' <summary>
+        ''' Under Mono the message queue's connection threads would keep a macro instance running
+        ''' after its window has closed.
+        ''' </summary>
+        Protected Overrides Sub OnShutdown()
+            MyBase.OnShutdown()
+            If Global.CmdMessaging.modReceiver.GetLocalAddress() <> "" Then Global.System.Environment.Exit(0)
+        End Sub
     End Class
 End Namespace
