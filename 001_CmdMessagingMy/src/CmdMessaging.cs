@@ -361,7 +361,9 @@ namespace CmdMessaging
                     // check message is for local address - otherwise leave in queue
                     if ((sc.m_sTo == g_sLocalAddress))
                     {
-                        local.g_MessageQueue.Receive();
+                        // Under Mono's RabbitMQ another instance's peek holds the head for a moment, so
+                        // the peeked message is taken by its id, not as whatever is first.
+                        local.g_MessageQueue.ReceiveById(msg.Id);
                         if ((sc.m_sCmd == "Ping"))
                         {
                             CmdMessaging.SendAck(sc.m_id, sc.m_sFrom, "", null);
