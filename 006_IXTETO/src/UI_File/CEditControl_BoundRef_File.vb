@@ -656,7 +656,7 @@ Friend Class CEditControl_BoundRef_File
                                                         Try
 
 
-                                                            Dim ReadBuffer(FileStream.Length) As Byte
+                                                            Dim ReadBuffer(FileStream.Length - 1) As Byte
 
                                                             FileStream.Read(ReadBuffer, 0, FileStream.Length)
 
@@ -934,7 +934,7 @@ Friend Class CEditControl_BoundRef_File
 
                         Try
 
-                            Dim ReadBuffer(FileStream.Length) As Byte
+                            Dim ReadBuffer(FileStream.Length - 1) As Byte
 
                             FileStream.Read(ReadBuffer, 0, FileStream.Length)
 
@@ -1403,9 +1403,9 @@ Friend Class CEditControl_BoundRef_File
 
         If m_store.AffirmWritePermissions(EUserPermissions.none, CStore.EReviewWithUser.Yes) Then
             Dim sNattyErrorOpeningPathingGoingOn As String = ""
-            ' Forced path and Forced naming write the stored name, with no prefix, into the
-            ' checkout folder. No dialog is shown.
-            Me.MakeLocalCopy_Validator(EPathStrategy.Forced, EAccess.None, ENamingStrategy.Forced, sNattyErrorOpeningPathingGoingOn)
+            ' The user picks where the copy goes, starting from the last path used; the stored
+            ' name is offered with no prefix.
+            Me.MakeLocalCopy_Validator(EPathStrategy.UsersChoice, EAccess.None, ENamingStrategy.Forced, sNattyErrorOpeningPathingGoingOn)
         End If
 
         If p_bIsVallid() Then

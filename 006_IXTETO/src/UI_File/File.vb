@@ -202,11 +202,11 @@ Module modFile
             If sFullPath = "" Then Return Nothing
             Dim sName As String = Nothing
             Dim sExtension As String = Nothing
-            Dim sDrive As String = Nothing
+            Dim sNameDotExt As String = Nothing
             Dim sPath As String = Nothing
-            Call gSplitFilePath(sFullPath, sDrive, sPath, sName, sExtension)
+            Call gSplitFilePath(sFullPath, sPath, sName, sExtension, sNameDotExt)
 
-            fiRet.m_sName = sName
+            fiRet.m_sName = sNameDotExt
 
             fiRet.m_sCheckOutPath = eiidFile.p_e.p_fval_str(modFile.k_sField_File_CheckOutPath)
             Dim eiidCheckOutTo As Element.CEIID = eiidFile.p_e.p_field(modFile.k_sField_File_CheckedOutTo).p_eiidRef

@@ -80,9 +80,9 @@ Public Module modGenerlPublic
    End Sub
 
    Public Sub gSplitFilePath(ByVal sFilePath As String, ByRef sPath As String, ByRef sName As String, ByRef sExt As String, Optional ByRef sNameDotExt As String = "")
-      ' Only "\" is treated as a separator. "C:\a\b.txt" gives "C:\a\", "b.txt", "b" and "txt".
-      ' With no "\", sPath is "" and sNameDotExt is the whole input.
-      Dim i As Integer = sFilePath.LastIndexOf("\")
+      ' "\" and, for the paths Mono's dialogs return, "/" are separators. "C:\a\b.txt" gives
+      ' "C:\a\", "b.txt", "b" and "txt". With neither, sPath is "" and sNameDotExt is the whole input.
+      Dim i As Integer = sFilePath.LastIndexOfAny(New Char() {"\"c, "/"c})
       sPath = Left(sFilePath, i + 1)
       sNameDotExt = Right(sFilePath, Len(sFilePath) - (i + 1))
       i = sNameDotExt.LastIndexOf(".")
