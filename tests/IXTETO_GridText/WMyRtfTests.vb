@@ -41,6 +41,64 @@ Public Class WMyRtfTests
         Assert.Equal("Hi Alpha", rtf.p_PlainText)
     End Sub
 
+    ''' <summary>
+    ''' Raises a key or mouse event on the tree as Windows Forms does when the user types or clicks.
+    ''' </summary>
+    Private Shared Sub Raise(ByVal tree As CTree, ByVal sHandler As String, ByVal e As EventArgs)
+        tree.GetType().GetMethod(sHandler, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(tree, New Object() {e})
+    End Sub
+
+    Private Shared Function PointAtCe(ByVal tree As CTree, ByVal iNode As Integer, ByVal ce As Integer) As Point
+        Dim nd As CNode = tree.Nodes(iNode)
+        Dim pt As Point = nd.GetScdFromBe(nd.CeToBe(ce))
+        pt.Offset(tree.m_ptDataOffset)
+        pt.Offset(1, nd.p_scFontHeight \ 2)
+        Return pt
+    End Function
+
+    <Fact>
+    Public Sub TypedTextAndASweptWordMadeBoldAreKept()
+        InitAppData()
+        Dim f As New Form With {.Width = 500, .Height = 300}
+        Dim rtf As New WMyRtf With {.Dock = DockStyle.Fill}
+        f.Controls.Add(rtf)
+        f.Show()
+        rtf.p_PlainText = ""
+        Dim tree As CTree = TreeOf(rtf)
+        Dim ptStart As Point = PointAtCe(tree, 0, 0)
+        Raise(tree, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, ptStart.X, ptStart.Y, 0))
+        Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, ptStart.X, ptStart.Y, 0))
+        For Each ch As Char In "one twx"
+            Raise(tree, "OnKeyPress", New KeyPressEventArgs(ch))
+        Next
+        Raise(tree, "OnKeyDown", New KeyEventArgs(Keys.Back))
+        Raise(tree, "OnKeyPress", New KeyPressEventArgs("o"c))
+        Raise(tree, "OnKeyDown", New KeyEventArgs(Keys.Return))
+        For Each ch As Char In "three"
+            Raise(tree, "OnKeyPress", New KeyPressEventArgs(ch))
+        Next
+        Assert.Equal("one two" & vbCrLf & "three", rtf.p_PlainText)
+
+        ' a sweep over "two" selects it, and Bold acts on the selection
+        Dim ptFrom As Point = PointAtCe(tree, 0, 4)
+        Dim ptTo As Point = PointAtCe(tree, 0, 7)
+        Raise(tree, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, ptFrom.X, ptFrom.Y, 0))
+        Raise(tree, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, ptTo.X, ptTo.Y, 0))
+        Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, ptTo.X, ptTo.Y, 0))
+        Assert.Equal(CTree.ESelType.Content, tree.GetSelectionType())
+        rtf.AlterSelectionPropertiesWithRecord(New ObjectModel.Collection(Of CPropertyValue)({New CPropertyValue("Bold", True)}))
+
+        Dim rtfRead As New WMyRtf
+        rtfRead.SetBinary(rtf.GetBinary())
+        f.Close()
+        Assert.Equal("one two" & vbCrLf & "three", rtfRead.p_PlainText)
+        Dim sBold As String = ""
+        For Each c As IContent In TreeOf(rtfRead).Nodes(0).m_noteBoundTo.m_zContentItems
+            If c.p_FontDesc IsNot Nothing AndAlso c.p_FontDesc.m_chr.p_bBold Then sBold &= c.GetPlainTextVersion()
+        Next
+        Assert.Equal("two", sBold)
+    End Sub
+
     <Fact>
     Public Sub SaveAndReadBinary()
         InitAppData()
