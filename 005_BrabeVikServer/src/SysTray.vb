@@ -114,6 +114,8 @@ Public Class SysTray
 			SaveSetting(k_sServerAppName, k_sServerGeneral, k_sServerKey_Port, g_server.p_iPort.ToString)
 			SaveSetting(k_sServerAppName, k_sServerGeneral, k_sServerKey_Password, g_server.p_sPassword)
 		End If
+		' The icon leaves the tray while the display connection is still open.
+		c_NotifyIcon.Dispose()
 		Close()
 		' Assigning Nothing to the WithEvents field also detaches the Event_Listing and
 		' Event_StoppedListing handlers.
