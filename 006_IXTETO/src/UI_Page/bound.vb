@@ -557,6 +557,11 @@ Friend Class WGenericDlg_EPContainer_EditProperties
         ' back.
         tab.tag = p
 
+        ' The dialog grows until the page fits inside the shown tab, which would otherwise centre
+        ' it past its edges.
+        Dim cmaShown As CMargined_AutoPosition = c_tab.p_SelectedTab.p_control
+        Size = New Size(Width + Math.Max(0, p.Width - cmaShown.p_HGap), Height + Math.Max(0, p.Height - cmaShown.p_VGap))
+
     End Sub
 
     ''' <summary>
