@@ -178,6 +178,8 @@ Friend Class CFlatButton : Inherits CMargined
         p_bPaintBackground = True
 
         SetStyle(ControlStyles.StandardDoubleClick, False)
+        ' A disabled button takes its parent's back colour, which may be transparent.
+        SetStyle(ControlStyles.SupportsTransparentBackColor, True)
 
         If sToolTip <> "" Then
             p_ToolTip.ToolTipTitle = sText
