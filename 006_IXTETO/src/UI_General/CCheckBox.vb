@@ -161,6 +161,8 @@ Friend Class CCheckBox
         SetAllMargins(0)
         m_TextLayout.m_bExactPreferedWidth = True
         c_btnCheck.Size = New Size(12, 12)
+        ' The button draws its tick and ring in its display rectangle, which margins would shrink.
+        c_btnCheck.SetAllMargins(0)
         c_btnCheck.p_BitmapList = g_bmlCheckBox
         c_btnCheck.SetBorder(1, Color.Black)
         c_btnCheck.p_bIsRinged = True
@@ -224,7 +226,7 @@ Friend Class CCheckBox
                 gStop()
         End Select
 
-        m_TextLayout.Rennder(CreateGraphics, New Point(iTextLeftOffset, iTop), New Size(1000, Font.Height), m_RenderInfo)
+        m_TextLayout.Rennder(e.Graphics, New Point(iTextLeftOffset, iTop), New Size(1000, Font.Height), m_RenderInfo)
 
     End Sub
 
