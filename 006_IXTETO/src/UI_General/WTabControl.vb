@@ -82,7 +82,7 @@ Public Class WTabControl
 		' With no key given, the title is the key, so two tabs with the same title and no key
 		' clash.
 		If sKey = "" Then sKey = sTitle
-		Dim tp As New UI_Tabbed.WTab(Nothing, c, sTitle, sKey)
+		Dim tp As New UI_Tabbed.WTab(Me, c, sTitle, sKey)
 		' Collection.Add throws on a duplicate key.
 		m_zTabs.Add(tp, sKey)
 		tp.tag = objectTag

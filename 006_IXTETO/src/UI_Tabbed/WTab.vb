@@ -3,7 +3,7 @@ Namespace UI_Tabbed
     ''' One page of a tab strip: its control, title, key and the header rectangle the strip lays out.
     ''' </summary>
     Friend Class WTab
-        Private m_tabsParent As WTabs
+        Private m_tabsParent As UI_General.WTabControl
         Private m_control As Control
         Private m_sTitle As String
         Private m_sKey As String
@@ -13,7 +13,7 @@ Namespace UI_Tabbed
         Private m_colorFadeTop As Color
         Private m_colorFadeBottom As Color
 
-        Sub New(ByVal tabsParent As WTabs, ByVal c As Control, ByVal sTitle As String, ByVal sKey As String)
+        Sub New(ByVal tabsParent As UI_General.WTabControl, ByVal c As Control, ByVal sTitle As String, ByVal sKey As String)
             m_tabsParent = tabsParent
             m_control = c
             m_sTitle = sTitle
