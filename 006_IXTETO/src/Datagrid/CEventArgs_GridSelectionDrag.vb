@@ -201,10 +201,11 @@ End Class
 Friend Class CPrintRedoArgs
   Friend m_iRowAt As Integer = 0
   ''' <summary>
-  ''' SetCritera starts the walk at row 0; it is passed as the first argument of New.
+  ''' SetCritera starts the walk at row 1, as the print row that Print passes counts from 1; it is
+  ''' passed as the first argument of New.
   ''' </summary>
   Friend Enum EInitType
-    SetCritera = 0
+    SetCritera = 1
   End Enum
   Friend m_iPrintRow As Integer = 0
   ''' <summary>

@@ -1652,7 +1652,7 @@ Namespace GenericUI
 
                     ' The width passed is the printable area in hundredths of an inch, the
                     ' PageSettings unit.
-                    c_DbMain.MakeDocumentForPrinting(doc, CInt(doc.DefaultPageSettings.PrintableArea.Width))
+                    c_DbMain.MakeDocumentForPrinting(doc, CInt(GetPrintableArea(doc.DefaultPageSettings).Width))
                     Try
                         doc.Print()
                     Catch e As Exception
@@ -1675,7 +1675,7 @@ Namespace GenericUI
                 doc = New Printing.PrintDocument
                 doc.DefaultPageSettings = m_PageSetings
                 doc.PrinterSettings = m_PageSetings.PrinterSettings
-                c_DbMain.MakeDocumentForPrinting(doc, CInt(doc.DefaultPageSettings.PrintableArea.Width))
+                c_DbMain.MakeDocumentForPrinting(doc, CInt(GetPrintableArea(doc.DefaultPageSettings).Width))
 
                 PrintPreview.Document = doc
                 PrintPreview.ShowDialog()

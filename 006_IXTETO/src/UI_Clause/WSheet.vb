@@ -353,7 +353,20 @@ Namespace UI_Clause
         Protected Sub m_PrintDocument_EndPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles m_Print_PrintDocument.EndPrint
 
         End Sub
+        ''' <summary>
+        ''' Mono's printer graphics place and size text in points but the rest in hundredths of an
+        ''' inch, so the page is drawn on a bitmap of hundredths of an inch and that is printed.
+        ''' </summary>
         Private Sub m_PrintDocument_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles m_Print_PrintDocument.PrintPage
+            Using bmpPage As New Bitmap(e.MarginBounds.Right, e.MarginBounds.Bottom), g As Graphics = Graphics.FromImage(bmpPage)
+                Dim ePage As New System.Drawing.Printing.PrintPageEventArgs(g, e.MarginBounds, e.PageBounds, e.PageSettings)
+                PrintPageOn(ePage)
+                e.HasMorePages = ePage.HasMorePages
+                e.Graphics.DrawImage(bmpPage, New Rectangle(0, 0, bmpPage.Width, bmpPage.Height))
+            End Using
+        End Sub
+
+        Private Sub PrintPageOn(ByVal e As System.Drawing.Printing.PrintPageEventArgs)
             Dim bReportFinished As Boolean = False
 
             Dim top As Integer
@@ -367,10 +380,11 @@ Namespace UI_Clause
 
             ' PrintableArea is a RectangleF. Right and Bottom lie one past the last usable unit,
             ' which is why 1 is taken off.
-            left = CInt(e.PageSettings.PrintableArea.Left)
-            top = CInt(e.PageSettings.PrintableArea.Top)
-            right = CInt(e.PageSettings.PrintableArea.Right) - 1
-            bottom = CInt(e.PageSettings.PrintableArea.Bottom) - 1
+            Dim rectPrintable As RectangleF = GetPrintableArea(e.PageSettings)
+            left = CInt(rectPrintable.Left)
+            top = CInt(rectPrintable.Top)
+            right = CInt(rectPrintable.Right) - 1
+            bottom = CInt(rectPrintable.Bottom) - 1
 
             ' In landscape, the edges are swapped so that the clipping below compares against
             ' landscape axes.
@@ -776,10 +790,11 @@ Namespace UI_Clause
         ''' </summary>
         Public Function MakeDocumentForPrinting_try(ByVal pd As PrintDocument, ByVal iWidth As Int32, ByRef objectPrintRet As Object, ByVal ua As CUpdateArgs) As ETryOpenResult
             Dim vc As CViewCarrier = GetView(False)
+            ' The measurement graphics go into the global before the duplicate is made, since its
+            ' grids take them when they are parented. Mono lacks
+            ' PrinterSettings.CreateMeasurementGraphics, so a bitmap's serve.
+            g_graphicsPrintMeasurement = Graphics.FromImage(New Bitmap(1, 1))
             Dim shtPrint As WSheet = MakeDuplicateForPrinting()
-            ' The printer's measurement graphics go into the global before the duplicate is
-            ' rooted, viewed and updated.
-            g_graphicsPrintMeasurement = pd.PrinterSettings.CreateMeasurementGraphics
             MakeDocumentForPrinting_try = shtPrint.SetRoot__try(p_eiidHost, New CUpdateArgs(p_db.GetUpdateCycleId(EWithRecalculation.Yes), EUpdateFlags.Update Or EUpdateFlags.RefreshDependentProps Or EUpdateFlags.ActivateSystemActivities, Nothing))
             If MakeDocumentForPrinting_try = ETryOpenResult.OK Then
                 shtPrint.SetNameAndHint(p_sLabel, p_Hint)

@@ -575,7 +575,8 @@ Namespace general
 										End If
 
 										' // Work out the appropriate way to display the text.
-										iTotalTextWidth += iTextWidthWithoutTrailingSpaces
+										' The next word starts after this one's trailing spaces.
+										iTotalTextWidth += CInt(sizeWord2.Width)
 
 										iINextWord = iILineEnd
 										' Only a lone first word can overflow. It ends the line,

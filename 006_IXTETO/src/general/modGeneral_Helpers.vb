@@ -115,6 +115,15 @@ Public Module modGeneral
         Return o IsNot Nothing AndAlso t.IsInterface AndAlso t.IsInstanceOfType(o)
     End Function
 
+    ''' <summary>
+    ''' The page's printable area, upright as in PageSettings. Mono leaves PrintableArea empty, so
+    ''' there the whole paper stands for it.
+    ''' </summary>
+    Friend Function GetPrintableArea(ByVal ps As System.Drawing.Printing.PageSettings) As System.Drawing.RectangleF
+        If ps.PrintableArea.IsEmpty Then Return New System.Drawing.RectangleF(0, 0, ps.PaperSize.Width, ps.PaperSize.Height)
+        Return ps.PrintableArea
+    End Function
+
     Public Function gIsSet(ByVal iFlags As Integer, ByVal iFlag As Integer) As Boolean
         Return (iFlags And iFlag) = iFlag
     End Function
