@@ -1403,9 +1403,9 @@ Friend Class CEditControl_BoundRef_File
 
         If m_store.AffirmWritePermissions(EUserPermissions.none, CStore.EReviewWithUser.Yes) Then
             Dim sNattyErrorOpeningPathingGoingOn As String = ""
-            ' The user picks where the copy goes, starting from the last path used; the stored
-            ' name is offered with no prefix.
-            Me.MakeLocalCopy_Validator(EPathStrategy.UsersChoice, EAccess.None, ENamingStrategy.Forced, sNattyErrorOpeningPathingGoingOn)
+            ' Forced path and Forced naming write the stored name, with no prefix, into the
+            ' checkout folder. No dialog is shown.
+            Me.MakeLocalCopy_Validator(EPathStrategy.Forced, EAccess.None, ENamingStrategy.Forced, sNattyErrorOpeningPathingGoingOn)
         End If
 
         If p_bIsVallid() Then
