@@ -656,7 +656,7 @@ Friend Class CEditControl_BoundRef_File
                                                         Try
 
 
-                                                            Dim ReadBuffer(FileStream.Length) As Byte
+                                                            Dim ReadBuffer(FileStream.Length - 1) As Byte
 
                                                             FileStream.Read(ReadBuffer, 0, FileStream.Length)
 
@@ -934,7 +934,7 @@ Friend Class CEditControl_BoundRef_File
 
                         Try
 
-                            Dim ReadBuffer(FileStream.Length) As Byte
+                            Dim ReadBuffer(FileStream.Length - 1) As Byte
 
                             FileStream.Read(ReadBuffer, 0, FileStream.Length)
 
@@ -1609,6 +1609,8 @@ Friend Class CEditControl_BoundRef_File
         If Not m_CmdManager Is Nothing Then
             m_CmdManager.Enable(Me)
         End If
+        MyBase.OnEnter(e)
+        ReviewCmdEnabling()
     End Sub
 
     'This is called continuously when the window is entered including when changing focus
