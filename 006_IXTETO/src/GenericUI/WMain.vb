@@ -2395,14 +2395,14 @@ Namespace GenericUI
                             BluePrint = New UI_DataDesign.CBluePrint
                             zCreatedImgs = New Collections.ObjectModel.Collection(Of Element.CCreatedImg)
 
-                            bSuccess = BluePrint.Load(g_sTotorialsPath() & "\" & Tutorial.m_sTemplate, "")
+                            bSuccess = BluePrint.Load(IO.Path.Combine(g_sTotorialsPath(), Tutorial.m_sTemplate), "")
                             If bSuccess Then
                                 bSuccess = ApplyBluePrint(BluePrint, Element.EVolume.Quiet, zCreatedImgs)
                             End If
                             ' The data file is applied only after the blueprint succeeded, and it
                             ' uses the images created by that blueprint.
                             If bSuccess And Tutorial.m_sDataFile <> "" Then
-                                bSuccess = g_store.ApplyHomeChildren(g_sTotorialsPath() & "\" & Tutorial.m_sDataFile, zCreatedImgs) = EOpenResult.OK
+                                bSuccess = g_store.ApplyHomeChildren(IO.Path.Combine(g_sTotorialsPath(), Tutorial.m_sDataFile), zCreatedImgs) = EOpenResult.OK
                             End If
                         End If
 
@@ -2413,7 +2413,7 @@ Namespace GenericUI
                             ' The tutorial file path is quoted so that paths with spaces arrive as
                             ' one argument. EnableRaisingEvents is needed for
                             ' m_procTutorial_Exited to fire and clear the tutorial state.
-                            Me.m_procTutorial = Process.Start(PubGen.g_AppData.StartupPath & "\Tutorial.exe", Chr(34) & sTutorialFile & Chr(34))
+                            Me.m_procTutorial = Process.Start(IO.Path.Combine(PubGen.g_AppData.StartupPath, "Tutorial.exe"), Chr(34) & sTutorialFile & Chr(34))
                             Me.m_procTutorial.EnableRaisingEvents = True
 
                         Catch ex

@@ -24,7 +24,7 @@ Friend Class CTSMenuItem_Help
         IXTETO.general.modGeneral.SetFeedBackFlag(IXTETO.general.FBrabeVikFeatureFlags.MenuHelp)
         m_store.OnLink(New IXTETO.general.CEventArgs_Link(m_sHelpLink))
     End Sub
-    Friend Overridable Function InherentlyEnabled() As Boolean
+    Friend Overrides Function InherentlyEnabled() As Boolean
         ' Without a command, only the user's menu-help preference decides. An AllwaysOn command
         ' keeps the item on regardless of it.
         If m_cmdHelp Is Nothing Then
@@ -36,7 +36,7 @@ Friend Class CTSMenuItem_Help
     ''' <summary>
     ''' Visibility follows the same rule as InherentlyEnabled.
     ''' </summary>
-    Friend Overridable Function InherentlyVisible() As Boolean
+    Friend Overrides Function InherentlyVisible() As Boolean
         If m_cmdHelp Is Nothing Then
             Return IXTETO.UI_Help.modHelp.AreMenuHelpsWantedByUser()
         Else

@@ -51,7 +51,7 @@ Friend Class WGettingStarted
             g_reg.WriteSetting(EReg.ToldAboutReshowingGetttingStarted, True)
         End If
     End Sub
-    Private Sub c_cbTutorials_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub c_cbTutorials_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles c_lbTutorials.SelectedIndexChanged
         ReviewEnabling()
     End Sub
     Private Sub c_btnStartTutorial_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles c_btnStartTutorial.Click
