@@ -30,4 +30,29 @@ Public Class HelpTests
         modHelp.MakeAllHintsWanted()
         Assert.True(modHelp.IsHintDialogWantedByUser("FrameTestHint.txt"))
     End Sub
+
+    ''' <summary>
+    ''' Help, "Show Help Items on Every Menu" hides the "Help with ..." items of the other menus
+    ''' when unticked and shows them again when ticked.
+    ''' </summary>
+    <Fact>
+    Public Sub MenuHelpToggleHidesAndShowsHelpItems()
+        modTestApp.InitAppData()
+        Using WMainTests.ContinueEvaluationWhenShown()
+            Dim w As New IXTETO.GenericUI.WMain
+            w.Show()
+            Dim menu As MenuStrip = w.Controls.OfType(Of MenuStrip)().First()
+            Dim miSystem As ToolStripMenuItem = CType(menu.Items(0), ToolStripMenuItem)
+            Dim miHelpWith As CTSMenuItem_Help = miSystem.DropDownItems.OfType(Of CTSMenuItem_Help)().First()
+            Dim miToggle As ToolStripItem = CType(menu.Items(5), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Show Help Items on Every Menu")
+            For Each bWanted As Boolean In {False, True}
+                miToggle.PerformClick()
+                Assert.Equal(bWanted, modHelp.AreMenuHelpsWantedByUser())
+                miSystem.ShowDropDown()
+                Assert.Equal(bWanted, miHelpWith.Available)
+                miSystem.HideDropDown()
+            Next
+            w.Close()
+        End Using
+    End Sub
 End Class

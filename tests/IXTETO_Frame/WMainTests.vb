@@ -10,7 +10,7 @@ Public Class WMainTests
     ''' <summary>
     ''' Continues the evaluation once its dialog shows, as an unpaid user does.
     ''' </summary>
-    Private Shared Function ContinueEvaluationWhenShown() As Timer
+    Friend Shared Function ContinueEvaluationWhenShown() As Timer
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms
