@@ -44,4 +44,38 @@ Public Class WMainTests
             w.Close()
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The Getting Started panel: a tutorial picked from its list without the mouse enables Start,
+    ''' and Job Ticketing opens the shipped populated example with its rows beside the tutorial.
+    ''' </summary>
+    <Fact>
+    Public Sub GettingStartedPanelOpensTheWorkTicketsExample()
+        modTestApp.InitAppData()
+        Using ContinueEvaluationWhenShown()
+            Dim w As New WMain
+            w.Show()
+            Dim lbTutorials As ListBox = CType(w.Controls.Find("c_lbTutorials", True)(0), ListBox)
+            Dim btnStart As Button = CType(w.Controls.Find("c_btnStartTutorial", True)(0), Button)
+            Assert.False(btnStart.Enabled)
+            lbTutorials.SelectedIndex = 0
+            Assert.True(btnStart.Enabled)
+            CType(w.Controls.Find("Button1", True)(0), Button).PerformClick()
+            ' The tutorial viewer is still running a moment later (it ends when it cannot start).
+            Threading.Thread.Sleep(2000)
+            Assert.True(w.p_bTutorialMode)
+            Dim store As IXTETO.Store.CStore = w.g_store
+            Dim sRows As String = ""
+            Dim eRow As IXTETO.Element.CElement = Nothing
+            Dim idSession As Integer = store.m_dbs.StartReadSession_att()
+            Do While store.p_eUserObjectRoot.TryGetChildElement("Tickets", sRows.Split(";"c).Length - 1, eRow) = IXTETO.general.ETryOpenResult.OK
+                sRows &= eRow.p_fval_str("Customer") & " " & eRow.p_fval_int64("Hours").ToString & ";"
+            Loop
+            store.m_dbs.EndReadSession_att(idSession)
+            Assert.Equal("Harbour Dental 1;Harbour Dental 3;Kelp and Co 2;Kelp and Co 4;Mill Street Bakery 2;", sRows)
+            ' Disconnected first, so that the next start does not reconnect to the example.
+            w.DoCommand_Val("System", CInt(WMain.ECmdsSystem.cinc_DisconnectFromDatabase), Nothing)
+            w.Close()
+        End Using
+    End Sub
 End Class

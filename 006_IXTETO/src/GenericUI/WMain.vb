@@ -2387,7 +2387,7 @@ Namespace GenericUI
                         g_store.EnsureDbClosed(Element.EVolume.Quiet, "", Element.ERaiseDisconnectedEvent.Yes)
 
                     Else
-                        bSuccess = g_store.CreateNewDatabase_Att(New Storage.CGrandPath(PubGen.g_AppData.UserAppDataPath & "\IXTETO", Storage.EStorage.Disk), "Tutorial",
+                        bSuccess = g_store.CreateNewDatabase_Att(New Storage.CGrandPath(IO.Path.Combine(PubGen.g_AppData.UserAppDataPath, "IXTETO") & IO.Path.DirectorySeparatorChar, Storage.EStorage.Disk), "Tutorial",
                                 Nothing, EUserFeedBack.Quiet, k_sTutorUserName, Store.EAutoLogonType.Silent)
                         ' With an empty template name the tutorial database is created but no
                         ' blueprint or data file is applied.
