@@ -67,9 +67,11 @@ Public Class WMainTests
             Dim store As IXTETO.Store.CStore = w.g_store
             Dim sRows As String = ""
             Dim eRow As IXTETO.Element.CElement = Nothing
+            Dim i As Integer = 0
             Dim idSession As Integer = store.m_dbs.StartReadSession_att()
-            Do While store.p_eUserObjectRoot.TryGetChildElement("Tickets", sRows.Split(";"c).Length - 1, eRow) = IXTETO.general.ETryOpenResult.OK
+            Do While store.p_eUserObjectRoot.TryGetChildElement("Tickets", i, eRow) = IXTETO.general.ETryOpenResult.OK
                 sRows &= eRow.p_fval_str("Customer") & " " & eRow.p_fval_int64("Hours").ToString & ";"
+                i += 1
             Loop
             store.m_dbs.EndReadSession_att(idSession)
             Assert.Equal("Harbour Dental 1;Harbour Dental 3;Kelp and Co 2;Kelp and Co 4;Mill Street Bakery 2;", sRows)
