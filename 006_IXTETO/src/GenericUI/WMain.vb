@@ -415,6 +415,7 @@ Namespace GenericUI
             Dim bCancelStartup As Boolean = False
 
             bCancelStartup = g_store.ProccessLicenceAndInstallationInformation(Me, EAllowQuit_Act.Yes)
+            If Not bCancelStartup Then ProcessCmdLineArgs(My.Application.CommandLineArgs)
 
             ' Auto-reconnect happens only outside macro modes, only when the last session ended
             ' logged on ("Ln"/"cac" written in OnClosing), and only when a recent connection
@@ -1100,10 +1101,10 @@ Namespace GenericUI
                 sFn = OpenFileDialog1.FileName
                 SaveSetting(g_sAppName, g_sRegSecGeneral, g_sRegKeyDBFile, sFn)
 
-                ' Splits at the last backslash and the last dot. For "C:\Data\Sales.x", sDBPath is
-                ' "C:\Data\" with the trailing backslash and sDBName is "Sales". A leading dot
-                ' (position 0) is kept.
-                iPos = sFn.LastIndexOf("\")
+                ' Splits at the last separator ("\" or "/") and the last dot. For "C:\Data\Sales.x",
+                ' sDBPath is "C:\Data\" with the trailing separator and sDBName is "Sales". A leading
+                ' dot (position 0) is kept.
+                iPos = sFn.LastIndexOfAny({"\"c, "/"c})
 
                 sDBPath = Strings.Left(sFn, iPos + 1)
                 sDBName = Strings.Right(sFn, Len(sFn) - (iPos + 1))
@@ -1652,7 +1653,7 @@ Namespace GenericUI
 
                     ' The width passed is the printable area in hundredths of an inch, the
                     ' PageSettings unit.
-                    c_DbMain.MakeDocumentForPrinting(doc, CInt(doc.DefaultPageSettings.PrintableArea.Width))
+                    c_DbMain.MakeDocumentForPrinting(doc, CInt(GetPrintableArea(doc.DefaultPageSettings).Width))
                     Try
                         doc.Print()
                     Catch e As Exception
@@ -1675,7 +1676,7 @@ Namespace GenericUI
                 doc = New Printing.PrintDocument
                 doc.DefaultPageSettings = m_PageSetings
                 doc.PrinterSettings = m_PageSetings.PrinterSettings
-                c_DbMain.MakeDocumentForPrinting(doc, CInt(doc.DefaultPageSettings.PrintableArea.Width))
+                c_DbMain.MakeDocumentForPrinting(doc, CInt(GetPrintableArea(doc.DefaultPageSettings).Width))
 
                 PrintPreview.Document = doc
                 PrintPreview.ShowDialog()
@@ -2387,7 +2388,7 @@ Namespace GenericUI
                         g_store.EnsureDbClosed(Element.EVolume.Quiet, "", Element.ERaiseDisconnectedEvent.Yes)
 
                     Else
-                        bSuccess = g_store.CreateNewDatabase_Att(New Storage.CGrandPath(PubGen.g_AppData.UserAppDataPath & "\IXTETO", Storage.EStorage.Disk), "Tutorial",
+                        bSuccess = g_store.CreateNewDatabase_Att(New Storage.CGrandPath(IO.Path.Combine(PubGen.g_AppData.UserAppDataPath, "IXTETO") & IO.Path.DirectorySeparatorChar, Storage.EStorage.Disk), "Tutorial",
                                 Nothing, EUserFeedBack.Quiet, k_sTutorUserName, Store.EAutoLogonType.Silent)
                         ' With an empty template name the tutorial database is created but no
                         ' blueprint or data file is applied.
@@ -2395,14 +2396,14 @@ Namespace GenericUI
                             BluePrint = New UI_DataDesign.CBluePrint
                             zCreatedImgs = New Collections.ObjectModel.Collection(Of Element.CCreatedImg)
 
-                            bSuccess = BluePrint.Load(g_sTotorialsPath() & "\" & Tutorial.m_sTemplate, "")
+                            bSuccess = BluePrint.Load(IO.Path.Combine(g_sTotorialsPath(), Tutorial.m_sTemplate), "")
                             If bSuccess Then
                                 bSuccess = ApplyBluePrint(BluePrint, Element.EVolume.Quiet, zCreatedImgs)
                             End If
                             ' The data file is applied only after the blueprint succeeded, and it
                             ' uses the images created by that blueprint.
                             If bSuccess And Tutorial.m_sDataFile <> "" Then
-                                bSuccess = g_store.ApplyHomeChildren(g_sTotorialsPath() & "\" & Tutorial.m_sDataFile, zCreatedImgs) = EOpenResult.OK
+                                bSuccess = g_store.ApplyHomeChildren(IO.Path.Combine(g_sTotorialsPath(), Tutorial.m_sDataFile), zCreatedImgs) = EOpenResult.OK
                             End If
                         End If
 
@@ -2413,7 +2414,7 @@ Namespace GenericUI
                             ' The tutorial file path is quoted so that paths with spaces arrive as
                             ' one argument. EnableRaisingEvents is needed for
                             ' m_procTutorial_Exited to fire and clear the tutorial state.
-                            Me.m_procTutorial = Process.Start(PubGen.g_AppData.StartupPath & "\Tutorial.exe", Chr(34) & sTutorialFile & Chr(34))
+                            Me.m_procTutorial = Process.Start(IO.Path.Combine(PubGen.g_AppData.StartupPath, "Tutorial.exe"), Chr(34) & sTutorialFile & Chr(34))
                             Me.m_procTutorial.EnableRaisingEvents = True
 
                         Catch ex
