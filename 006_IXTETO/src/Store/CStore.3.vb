@@ -462,7 +462,7 @@ Partial Friend Class CStore
         Dim res As general.EOpenResult = general.EOpenResult.OK
 
         If Not eSibling Is Nothing Then
-            If eSibling.p_eParent Is eParent Then
+            If eSibling.p_eParent IsNot eParent Then
                 eSibling = Nothing
             End If
         End If
