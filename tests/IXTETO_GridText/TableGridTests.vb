@@ -1,0 +1,259 @@
+Imports IXTETO
+Imports IXTETO.general
+Imports IXTETO.Element
+Imports IXTETO.Store
+Imports IXTETO.UI_DataDesign
+Imports IXTETO.UI_Table
+Imports IXTETO.UI_Commands
+Imports IXTETO.Datagrid
+Imports Xunit
+
+''' <summary>
+''' A root table in the main window, used through its commands as the menus and keys run them,
+''' after connecting from the System menu as a user does.
+''' </summary>
+Public Class TableGridTests
+    Private Const k_uidRow As Long = 7740001
+    Private m_w As GenericUI.WMain
+    Private m_sFolder As String
+    Private m_sFileName As String
+
+    ''' <summary>
+    ''' Continues the evaluation, confirms the program's own dialogs and types m_sFileName into a
+    ''' file dialog.
+    ''' </summary>
+    Private Function AnswerDialogs() As Timer
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   If TypeOf f Is WActivationOptionsDlg Then
+                                       f.BeginInvoke(New Action(AddressOf CType(f, WActivationOptionsDlg).c_btnContinue.PerformClick))
+                                   ElseIf TypeOf f Is UI_General.WGenericDlg AndAlso f.Visible Then
+                                       CType(f, UI_General.WGenericDlg).DoOkClicked()
+                                   ElseIf f.Modal AndAlso f.AcceptButton IsNot Nothing AndAlso f.Visible Then
+                                       FindDescendants(f).OfType(Of ComboBox).First(Function(cb) cb.DropDownStyle = ComboBoxStyle.DropDown).Text = m_sFileName
+                                       f.AcceptButton.PerformClick()
+                                   Else
+                                       Continue For
+                                   End If
+                                   Exit For
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    Private Shared Function FindDescendants(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(cChild) {cChild}.Concat(FindDescendants(cChild)))
+    End Function
+
+    ''' <summary>
+    ''' Makes database Fruit with the table Fruits (Name, Qty) holding Apple 3, Banana 5 and
+    ''' Cherry 7, and connects to it.
+    ''' </summary>
+    Private Function Connect() As WElementGrid
+        m_sFolder = modTestApp.InitAppData()
+        m_w = New GenericUI.WMain
+        m_w.Show()
+        Dim store As CStore = m_w.g_store
+        Assert.True(store.CreateNewDatabase_Att(New Storage.CGrandPath(m_sFolder & "/", Storage.EStorage.Disk), "Fruit", Nothing, EUserFeedBack.Quiet, Environment.UserName, EAutoLogonType.Silent))
+        Dim sError As String = ""
+        Dim ddi As New CDataDictionaryImg(store.p_dd, store.m_dbs)
+        Dim etiRow As CElementTypeImg = ddi.AddElementTypeDefImg(New CElementTypeImg("Fruit", k_uidRow))
+        etiRow.p_bIsCommitable = True
+        etiRow.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("Name", calc.EDataType.Str, 32), 1))
+        etiRow.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("Qty", calc.EDataType.Int), 2))
+        ddi.p_ElementTypeDefImg(modNodes.k_uidEt_UserObjectRoot).AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("Fruits", calc.EDataType.CompRefCol, etiRow), 98001))
+        Assert.Equal(EOpenResult.OK, store.m_dbs.ChangeDataDesign_val(ddi, CDataBase.EWithValidation.Yes, sError))
+        Dim idSession As Integer = store.m_dbs.StartWriteSession(True)
+        For Each sRow As String In {"Apple=3", "Banana=5", "Cherry=7"}
+            Dim eRow As CElement = store.p_eUserObjectRoot.CreateNewChildElement_AW(store.p_dd.GetElementType(k_uidRow), "Fruits", -999)
+            eRow.p_fval_str("Name") = sRow.Split("="c)(0)
+            eRow.p_fval_int64("Qty") = CLng(sRow.Split("="c)(1))
+        Next
+        Assert.True(store.m_dbs.EndWriteSession(idSession))
+        Return Reconnect()
+    End Function
+
+    ''' <summary>
+    ''' Disconnects and connects again from the System menu, and gives focus to the table.
+    ''' </summary>
+    Private Function Reconnect() As WElementGrid
+        m_w.DoCommand_Val("System", CInt(GenericUI.WMain.ECmdsSystem.cinc_DisconnectFromDatabase), Nothing)
+        m_sFileName = m_sFolder & "/Fruit/Fruit.rhs"
+        m_w.DoCommand_Val("System", CInt(GenericUI.WMain.ECmdsSystem.cinc_ConnectToDisk), Nothing)
+        Dim eg As WElementGrid = FindDescendants(m_w).OfType(Of WElementGrid)().First()
+        Assert.True(FocusOn(eg))
+        Return eg
+    End Function
+
+    ''' <summary>
+    ''' Disconnects before closing, so that the next start does not reconnect.
+    ''' </summary>
+    Private Sub CloseMain()
+        m_w.DoCommand_Val("System", CInt(GenericUI.WMain.ECmdsSystem.cinc_DisconnectFromDatabase), Nothing)
+        m_w.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Runs a command as its menu item does; False when it is disabled.
+    ''' </summary>
+    Private Shared Function Run(ByVal eg As WElementGrid, ByVal sManager As String, ByVal idCmd As Integer) As Boolean
+        Return eg.m_CmdManager_Reposatory.GetCmdManager(sManager).p_cmd(idCmd).Execute(ERecordAct.No)
+    End Function
+
+    ''' <summary>
+    ''' The rows as shown, each as its cells in column order, e.g. "Apple 3;Banana 5;".
+    ''' </summary>
+    Private Shared Function Rows(ByVal eg As CDataGrid) As String
+        Dim sText As String = ""
+        For iRow As Integer = 0 To eg.p_iNumRows - 1
+            If eg.p_Row(iRow).p_bIsVisible Then
+                For iCol As Integer = 0 To eg.p_iNumColumns() - 1
+                    sText &= IIf(iCol > 0, " ", "") & CStr(eg.p_Cell(iCol, iRow).p_value)
+                Next
+                sText &= ";"
+            End If
+        Next
+        Return sText
+    End Function
+
+    ''' <summary>
+    ''' Selects row iRow as a click on its row header does.
+    ''' </summary>
+    Private Shared Sub SelectRow(ByVal eg As WElementGrid, ByVal iRow As Integer)
+        eg.ClearSelections()
+        eg.SetSelectedRows(iRow, iRow, ERowSelectionAction.DoSelect, CDataGrid.ERedoSelectedRowList.Yes)
+        eg.OnSelectionChanged(New CEventArgs_Selectable)
+    End Sub
+
+    Private Sub SetQty(ByVal eg As WElementGrid, ByVal iRow As Integer, ByVal iQty As Integer)
+        Dim fd As CFieldDef = m_w.g_store.p_dd.GetElementType(k_uidRow).p_FieldDef("Qty")
+        Assert.Equal(EOpenResult.OK, m_w.g_store.ChangeFieldViaTransaction_val(eg.p_RowEllement(iRow).p_eiidRowHost, fd, iQty))
+        Application.DoEvents()
+    End Sub
+
+    <Fact>
+    Public Sub RowsAreInsertedAtTheSelectionKeptThereDeletedAndFrozen()
+        Using AnswerDialogs()
+            Dim eg As WElementGrid = Connect()
+            SelectRow(eg, 1)
+            Assert.True(Run(eg, "ElementManageemnt", 3))
+            Assert.Equal("Apple 3; 0;Banana 5;Cherry 7;", Rows(eg))
+            eg = Reconnect()
+            Assert.Equal("Apple 3; 0;Banana 5;Cherry 7;", Rows(eg))
+            SelectRow(eg, 1)
+            Assert.True(Run(eg, "ElementManageemnt", 0))
+            Assert.Equal("Apple 3;Banana 5;Cherry 7;", Rows(eg))
+            ' Freeze Row(s) and Un-Freeze Row(s) on the selected row.
+            SelectRow(eg, 0)
+            Assert.True(Run(eg, "ElementManageemnt", 1))
+            Assert.True(eg.p_RowEllement(0).p_eiidRowHost.p_e(EElementFlags.FieldsCommitted))
+            SelectRow(eg, 0)
+            Assert.True(Run(eg, "ElementManageemnt", 2))
+            Assert.False(eg.p_RowEllement(0).p_eiidRowHost.p_e(EElementFlags.FieldsCommitted))
+            CloseMain()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ColumnCommandsActOnTheSelectedColumnAndTheSavedOrderComesBack()
+        Using AnswerDialogs()
+            Dim eg As WElementGrid = Connect()
+            eg.SetSelectedCol(eg.p_Col(0).p_sidPermanent)
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.MoveColumnDown))
+            Assert.Equal("3 Apple;5 Banana;7 Cherry;", Rows(eg))
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.FreezeCol))
+            Assert.True(eg.p_Col(0).m_bFrozen And eg.p_Col(1).m_bFrozen)
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.UnfreezeCol))
+            Assert.False(eg.p_Col(0).m_bFrozen)
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.ColumnMinimized))
+            Assert.True(eg.p_Col(1).p_bIsMinized)
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.MaximizeAll))
+            Assert.False(eg.p_Col(1).p_bIsMinized)
+            ' Save Table Settings, then the next connect shows the columns in the saved order.
+            Dim tablet As UI_Tabbed.WTablet_RootTable = FindDescendants(m_w).OfType(Of UI_Tabbed.WTablet_RootTable)().First()
+            Assert.Equal(EOpenResult.OK, tablet.WriteTabletViewToDb_val(Reports.EGlobality.Global))
+            eg = Reconnect()
+            Assert.Equal("Qty", eg.GetColumnHeaderText(0))
+            Assert.Equal("3 Apple;5 Banana;7 Cherry;", Rows(eg))
+            CloseMain()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ValuesShowInTheirOrderAfterReconnectingWithSavedSettings()
+        Using AnswerDialogs()
+            Connect()
+            ' The settings kept when the table closed are applied at this connect.
+            Dim eg As WElementGrid = Reconnect()
+            Assert.Equal("Apple 3;Banana 5;Cherry 7;", Rows(eg))
+            CloseMain()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SortIsReappliedAndClearedFiltersAreReapplied()
+        Using AnswerDialogs()
+            Dim eg As WElementGrid = Connect()
+            Assert.False(Run(eg, "ElementGrid", EFlatListToolBarindex.ReapplySortOrder))
+            ' Sorted by Qty with its sort button (descending first), a changed value is put in
+            ' place by Reapply Sort Order.
+            Dim col As CColumn = eg.Controls.OfType(Of WGrid)().First(Function(c) c.GetType Is GetType(WGrid)).p_col(1)
+            col.m_ColEventRep.OnSortChanged(New CEventArgs_ColEvents(col))
+            Assert.Equal("Cherry 7;Banana 5;Apple 3;", Rows(eg))
+            SetQty(eg, 2, 9)
+            SelectRow(eg, 0)
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.ReapplySortOrder))
+            Assert.Equal("Apple 9;Cherry 7;Banana 5;", Rows(eg))
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.ClearSorts))
+            Assert.Equal(0, eg.p_zSortLevels.Count)
+            Assert.False(Run(eg, "ElementGrid", EFlatListToolBarindex.ReapplySortOrder))
+            ' A typed "greater than 6" filter on Qty, reapplied after a value changes.
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.ColumnFilters))
+            Dim store As CStore = m_w.g_store
+            eg.p_Col(1).SetFilter(New calc.CTermCalc(store, New calc.CTermPassThru(store), calc.EMathsOp.GrThan, New calc.CTermLiteral(store, 6)), ">6")
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.ReapplyFilters))
+            Assert.Equal("Apple 9;Cherry 7;", Rows(eg))
+            SetQty(eg, 1, 1)
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.ReapplyFilters))
+            Assert.Equal("Apple 9;", Rows(eg))
+            CloseMain()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SelectAllCopyPasteUndoAndRedo()
+        Using AnswerDialogs()
+            Dim eg As WElementGrid = Connect()
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.SelectAllRows))
+            Assert.Equal(3, eg.GetSelectedRows().Count)
+            SelectRow(eg, 0)
+            Assert.True(Run(eg, "Edit", CCmdMgr_Edit.ECmd.Copy))
+            SelectRow(eg, 2)
+            Assert.True(Run(eg, "Edit", CCmdMgr_Edit.ECmd.Paste))
+            Assert.Equal("Apple 3;Banana 5;Apple 3;Cherry 7;", Rows(eg))
+            Assert.True(Run(eg, "ActionQue", 0))
+            Assert.Equal("Apple 3;Banana 5;Cherry 7;", Rows(eg))
+            Assert.True(Run(eg, "ActionQue", 1))
+            Assert.Equal("Apple 3;Banana 5;Apple 3;Cherry 7;", Rows(eg))
+            CloseMain()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SaveTableAsCsvAndTabDelimitedWritesTheRows()
+        Using AnswerDialogs()
+            Dim eg As WElementGrid = Connect()
+            ' The save dialog opens where the last saved file was; here the test's folder.
+            m_sFileName = m_sFolder & "/Fruits.csv"
+            SaveSetting("IXTETO", "general", "LastFilePath", m_sFileName)
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.SaveAsCSV))
+            Assert.Equal("Apple,3" & vbCrLf & "Banana,5" & vbCrLf & "Cherry,7", IO.File.ReadAllText(m_sFileName))
+            m_sFileName = m_sFolder & "/Fruits.txt"
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.SaveAsTSV))
+            Assert.Equal("Apple" & vbTab & "3" & vbCrLf & "Banana" & vbTab & "5" & vbCrLf & "Cherry" & vbTab & "7", IO.File.ReadAllText(m_sFileName))
+            CloseMain()
+        End Using
+    End Sub
+End Class
