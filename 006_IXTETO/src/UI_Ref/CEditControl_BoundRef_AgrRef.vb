@@ -299,6 +299,8 @@ Namespace UI_Ref
                 End If
             End If
             c_labelRef.Text = sRef
+            ' The label's height follows its text; OnResize alone ran before there was any.
+            c_labelRef.Height = c_labelRef.p_iPreferredHeight
         End Sub
 
         Private ReadOnly Property p_etReftype() As Element.CElementType
@@ -515,8 +517,9 @@ Namespace UI_Ref
         End Sub
 
         Protected Overrides Sub OnLostFocus(ByVal e As EventArgs)
-            ' While browsing or showing the drop-down, the edit stays open.
-            If Not m_bBrowseInProgress Then
+            ' While browsing or showing the drop-down, the edit stays open; so it does while the
+            ' focus has only moved to the label or the button, which Mono focuses on a click.
+            If Not m_bBrowseInProgress AndAlso Not ContainsFocus Then
                 p_bEditInProgress = False
             End If
         End Sub
