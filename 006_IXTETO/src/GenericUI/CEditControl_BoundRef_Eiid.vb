@@ -102,7 +102,8 @@ Namespace GenericUI
 
             Dim targetChanged As Boolean = False
             erOpen = SetTargetEiidAndEnsureLoaded_try(eiidTarget, targetChanged)
-
+            ' The version kept is the old target's; a new target is read afresh.
+            If targetChanged Then m_iLocalUpdateVersion = -1
 
             If erOpen = ETryOpenResult.OK Then erOpen = Event_TargetEiidSetAndOpened_try()
             If erOpen <> ETryOpenResult.OK Then
