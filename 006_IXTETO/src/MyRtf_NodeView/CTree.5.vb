@@ -689,6 +689,11 @@ Partial Friend Class CTree
         m_nodeDownOn = Nothing
         m_MouseCaptor = Nothing
         m_SweepMode = ESweepMode.None
+        ' The right button opens the context menu on the selection as it stands.
+        If e.Button = MouseButtons.Right Then
+            Me.Focus()
+            Return
+        End If
         Dim HitResult As CHitResult = Me.GetNodeHeaderHitAtDataPt(CtoD(e.Location))
         If HitResult Is Nothing Then
             DoClickOnNothing()
@@ -779,6 +784,18 @@ Partial Friend Class CTree
         End Select
         If e.Handled Then OnAction()
     End Sub
+
+    ''' <summary>
+    ''' Return, Tab, Up and Down act here before a page's paragraph takes them as navigation.
+    ''' </summary>
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        Select Case keyData
+            Case Keys.Return, Keys.Tab, Keys.Up, Keys.Down
+                OnKeyDown(New KeyEventArgs(keyData))
+                Return True
+        End Select
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
 
     Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
         MyBase.OnKeyPress(e)

@@ -749,6 +749,13 @@ Namespace Myrtf_NoteTree
                 Return r(0).GetBounds(g).Size
             Else
                 sText = sText.Substring(iFirst, iLen)
+                ' Mono's TextRenderer leaves trailing spaces out of the width; a letter after them
+                ' keeps them in, and its own width is taken off again.
+                If sText.EndsWith(" ") Then
+                    Dim szLetter As Size = TextRenderer.MeasureText(g, "x", f, Size.Empty, k_TextFormattingFlags)
+                    Dim sz As Size = TextRenderer.MeasureText(g, sText & "x", f, Size.Empty, k_TextFormattingFlags)
+                    Return New SizeF(sz.Width - szLetter.Width, sz.Height)
+                End If
                 Return TextRenderer.MeasureText(g, sText, f, Size.Empty, k_TextFormattingFlags)
             End If
         End Function

@@ -630,9 +630,9 @@ Friend Class CRichTextEditor
                 Me.m_cmRTF1.SetCmdEnableState(1, (rf.Contains("Allign")) And Not (Me.m_bWLabelMode))
                 Me.m_cmRTF1.SetCmdEnableState(4, (rf.Contains("Allign")) And Not (Me.m_bWLabelMode))
 
-                Me.m_cmRTF1.p_CmdToggledState(0) = rf.IsValue("Allign", EParaAligh.Right)
-                Me.m_cmRTF1.p_CmdToggledState(1) = rf.IsValue("Allign", EParaAligh.Mid)
-                Me.m_cmRTF1.p_CmdToggledState(4) = rf.IsValue("Allign", EParaAligh.Left)
+                Me.m_cmRTF1.p_CmdToggledState(0) = rf.IsValue("Allign", EParaAligh.Mid)
+                Me.m_cmRTF1.p_CmdToggledState(1) = rf.IsValue("Allign", EParaAligh.Left)
+                Me.m_cmRTF1.p_CmdToggledState(4) = rf.IsValue("Allign", EParaAligh.Right)
 
                 Me.m_cmRTF1.SetCmdEnableState(2, (rf.Contains("Indent")) And Not (Me.m_bWLabelMode))
                 Me.m_cmRTF1.SetCmdEnableState(3, (rf.Contains("Indent")) And Not (Me.m_bWLabelMode))
