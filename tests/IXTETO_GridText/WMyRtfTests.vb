@@ -99,6 +99,39 @@ Public Class WMyRtfTests
         Assert.Equal("two", sBold)
     End Sub
 
+    ''' <summary>
+    ''' The editor inside a row's page: a right click leaves the selection to the context menu,
+    ''' Return makes a new line before the page's paragraph can take it, and a run ending in a
+    ''' space is laid out with the space's width.
+    ''' </summary>
+    <Fact>
+    Public Sub InAPageTheEditorKeepsItsSelectionItsReturnAndItsSpaces()
+        InitAppData()
+        Dim f As New Form With {.Width = 500, .Height = 300}
+        Dim rtf As New WMyRtf With {.Dock = DockStyle.Fill}
+        f.Controls.Add(rtf)
+        f.Show()
+        rtf.p_PlainText = "one two"
+        Dim tree As CTree = TreeOf(rtf)
+        Dim ptFrom As Point = PointAtCe(tree, 0, 4)
+        Dim ptTo As Point = PointAtCe(tree, 0, 7)
+        Raise(tree, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, ptFrom.X, ptFrom.Y, 0))
+        Raise(tree, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, ptTo.X, ptTo.Y, 0))
+        Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, ptTo.X, ptTo.Y, 0))
+        Raise(tree, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, ptFrom.X, ptFrom.Y, 0))
+        Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, ptFrom.X, ptFrom.Y, 0))
+        Assert.Equal(CTree.ESelType.Content, tree.GetSelectionType())
+
+        Dim miProcessCmdKey As Reflection.MethodInfo = tree.GetType().GetMethod("ProcessCmdKey", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+        Assert.True(CBool(miProcessCmdKey.Invoke(tree, New Object() {New Message, Keys.Return})))
+        Assert.Equal("one " & vbCrLf, rtf.p_PlainText)
+
+        Using g As Graphics = tree.CreateGraphics()
+            Assert.True(CContent_Text.MyMeasureText(g, tree.Font, "one ", 0, 4, IXTETO.UI_General.EDisplayStyle.Screen).Width > CContent_Text.MyMeasureText(g, tree.Font, "one", 0, 3, IXTETO.UI_General.EDisplayStyle.Screen).Width)
+        End Using
+        f.Close()
+    End Sub
+
     <Fact>
     Public Sub SaveAndReadBinary()
         InitAppData()
