@@ -1,6 +1,11 @@
 Imports System.Net
 Imports System.Net.Sockets
+Imports IXTETO
+Imports IXTETO.Element
+Imports IXTETO.general
 Imports IXTETO.Storage
+Imports IXTETO.Store
+Imports IXTETO.UI_DataDesign
 Imports Xunit
 
 ''' <summary>
@@ -78,5 +83,61 @@ Public Class ServerTests
         Assert.False(server.StartListning(sError))
         Assert.StartsWith("Databases folder does not exist", sError)
         Assert.False(server.p_bIsListning)
+    End Sub
+    ''' <summary>
+    ''' A database made through BrabeVikServer, started as the README says, gets a table of two
+    ''' rows, which are there again after the client disconnects and connects.
+    ''' </summary>
+    <Fact>
+    Public Sub TableRowsOverTcp_KeptAcrossReconnect()
+        Dim sFolder As String = modTestApp.InitAppData()
+        Dim iPort As Integer = FreePort()
+        Dim sError As String = ""
+        Using server As Process = Process.Start(New ProcessStartInfo("mono", "BrabeVikServer.exe """ & sFolder & """ port=" & iPort.ToString) With {.UseShellExecute = False, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
+            Try
+                ' Waits until the server takes a client.
+                Dim dtEnd As Date = Date.Now.AddSeconds(20)
+                Dim conn As New CConnection_ToServer_Socket(Nothing)
+                Do Until conn.Connect(Dns.GetHostName(), "", iPort) OrElse Date.Now > dtEnd
+                    Threading.Thread.Sleep(200)
+                    conn = New CConnection_ToServer_Socket(Nothing)
+                Loop
+                conn.BeginDisconnect("")
+                Dim w As New GenericUI.WMain
+                GenericUI.[Global].g_wMain = w
+                w.SuspendViewUpdate()
+                Dim store As CStore = w.g_store
+                store.ReviewRunningRights(Now)
+                Dim GrandPath As New CGrandPath(Dns.GetHostName(), "", iPort)
+                Assert.True(store.CreateNewDatabase_Att(GrandPath, "TcpDb", Nothing, EUserFeedBack.Quiet, "User1", EAutoLogonType.Silent))
+
+                Dim ddi As New CDataDictionaryImg(store.p_dd, store.m_dbs)
+                Dim etiPerson As CElementTypeImg = ddi.AddElementTypeDefImg(New CElementTypeImg("Person", 7740001))
+                etiPerson.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("Name", calc.EDataType.Str, 32), 1))
+                ddi.p_ElementTypeDefImg(modNodes.k_uidEt_UserObjectRoot).AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("People", calc.EDataType.CompRefCol, etiPerson), 98001))
+                Assert.Equal(EOpenResult.OK, store.m_dbs.ChangeDataDesign_val(ddi, CDataBase.EWithValidation.Yes, sError))
+                Dim idSession As Integer = store.m_dbs.StartWriteSession(True)
+                For Each sName As String In {"Ann", "Bob"}
+                    store.p_eUserObjectRoot.CreateNewChildElement_AW(store.p_dd.GetElementType(7740001), "People", -999).p_fval_str("Name") = sName
+                Next
+                Assert.True(store.m_dbs.EndWriteSession(idSession))
+                store.LogOffAndDisconect_val(EVolume.Quiet)
+
+                Assert.Equal(EOpenResult.OK, store.ConnectToDatabase_att(GrandPath, "TcpDb", "User1", EAutoLogonType.Silent))
+                Dim sNames As String = ""
+                Dim ePerson As CElement = Nothing
+                Dim i As Integer = 0
+                idSession = store.m_dbs.StartReadSession_att()
+                Do While store.p_eUserObjectRoot.TryGetChildElement("People", i, ePerson) = ETryOpenResult.OK
+                    sNames &= ePerson.p_fval_str("Name") & ";"
+                    i += 1
+                Loop
+                store.m_dbs.EndReadSession_att(idSession)
+                Assert.Equal("Ann;Bob;", sNames)
+                store.LogOffAndDisconect_val(EVolume.Quiet)
+            Finally
+                server.Kill()
+            End Try
+        End Using
     End Sub
 End Class
