@@ -161,8 +161,6 @@ Friend Class CCheckBox
         SetAllMargins(0)
         m_TextLayout.m_bExactPreferedWidth = True
         c_btnCheck.Size = New Size(12, 12)
-        ' The button draws its tick and ring in its display rectangle, which margins would shrink.
-        c_btnCheck.SetAllMargins(0)
         c_btnCheck.p_BitmapList = g_bmlCheckBox
         c_btnCheck.SetBorder(1, Color.Black)
         c_btnCheck.p_bIsRinged = True

@@ -5,7 +5,8 @@ Imports TestScript
 Namespace UI_Page
     ''' <summary>
     ''' Base control with a border and four margins. The edges (p_LeftEdge ... p_BottomEdge) are the
-    ''' inside of the border plus the margins; the gaps are the room between them. Window names,
+    ''' inside of the border plus the margins; the gaps are the room between them. The margins start
+    ''' at zero, so DisplayRectangle is the whole control until a caller sets them. Window names,
     ''' macro acts, tooltip, context menu strip and positionable children are kept here.
     ''' </summary>
     Public Class CMargined
@@ -23,10 +24,10 @@ Namespace UI_Page
         Protected m_bDisposed As Boolean = False
 
         Private m_Count As New CMarginedCount
-        Private m_iLeftMargin As Integer = 4
-        Private m_iTopMargin As Integer = 4
-        Private m_iRightMargin As Integer = 4
-        Private m_iBottomMargin As Integer = 4
+        Private m_iLeftMargin As Integer = 0
+        Private m_iTopMargin As Integer = 0
+        Private m_iRightMargin As Integer = 0
+        Private m_iBottomMargin As Integer = 0
         Private m_iBorderWidth As Integer = 0
         Private m_colorBorder As Color = Color.Black
         Private m_3dBorder As E3dBorder = E3dBorder.None

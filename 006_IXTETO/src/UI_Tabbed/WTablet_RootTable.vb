@@ -857,9 +857,9 @@ Namespace UI_Tabbed
     End Function
     Public Sub SetRightSideClosedWidth()
       If p_bShouldShowExpander() = True Then
-        ' Leaves room for the expander. With Width 800 and an expander 20 wide, the left panel is
-        ' 780 wide.
-        c_pnlLeft.Width = Me.Width() - c_btnExpander.Width
+        ' Leaves room for the expander inside the margins. With a display width of 780 and an
+        ' expander 20 wide, the left panel is 760 wide.
+        c_pnlLeft.Width = Me.DisplayRectangle.Width - c_btnExpander.Width
       Else
         c_pnlLeft.Width = Me.Width()
       End If
