@@ -161,4 +161,28 @@ Public Class DesignModeTests
         Assert.NotNull(root.FindTabByViewName("Overview"))
         CloseMain(w)
     End Sub
+
+    ''' <summary>
+    ''' A table's closed row expander lies inside its parent and draws on its whole face; pressed,
+    ''' it opens the row panel, whose own Add View shows in view design mode.
+    ''' </summary>
+    <Fact>
+    Public Sub RowExpander_Shown_OpensRowPanel()
+        Dim w As GenericUI.WMain = StartMain(EEditMode.StorageAndView)
+        Using AnswerDialogs()
+            m_zAnswers = New Queue(Of String)({"Jobs"})
+            Click(RootTabs(w).m_btnNewTable)
+        End Using
+        w.Cmd_SetEditMode(EEditMode.View)
+        Dim tablet As WTablet_RootTable = Descendants(Of WTablet_RootTable)(w).First()
+        Dim btn As CBtn = Descendants(Of CBtn)(tablet).First(Function(b) b.p_BitmapList Is modTabbed.g_bmlTabletExpander)
+        Assert.True(btn.Visible AndAlso btn.Left >= 0 AndAlso btn.Right <= btn.Parent.Width)
+        Assert.Equal(btn.ClientRectangle, btn.DisplayRectangle)
+        Assert.Null(tablet.m_tabs)
+        For Each sHandler As String In {"OnMouseDown", "OnMouseUp"}
+            GetType(CBtn).GetMethod(sHandler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(btn, {New MouseEventArgs(MouseButtons.Left, 1, 2, 2, 0)})
+        Next
+        Assert.True(Button(tablet.m_tabs, "Add View").Visible)
+        CloseMain(w)
+    End Sub
 End Class
