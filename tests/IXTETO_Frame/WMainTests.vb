@@ -52,6 +52,8 @@ Public Class WMainTests
     <Fact>
     Public Sub GettingStartedPanelOpensTheWorkTicketsExample()
         modTestApp.InitAppData()
+        ' Shown while disconnected, whatever an earlier test left in the settings.
+        IXTETO.UI_General.g_reg.WriteSetting(IXTETO.general.EReg.HideGettingStarted, False)
         Using ContinueEvaluationWhenShown()
             Dim w As New WMain
             w.Show()
