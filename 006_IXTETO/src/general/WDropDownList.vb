@@ -73,6 +73,11 @@ Partial Class WDropDown
             Return True
         End If
 
+        ' F8 records the state of the list (and of its opened sub-lists) as a check state.
+        If keyData = Keys.F8 Then
+            OnF8()
+            Return True
+        End If
         Return False
 
     End Function
