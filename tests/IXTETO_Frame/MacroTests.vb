@@ -168,4 +168,60 @@ Public Class MacroTests
         End Using
         Assert.Equal({k_sActId_AlterWindow, k_sActId_Cmd}, zActs)
     End Sub
+
+    ''' <summary>
+    ''' F8 pressed on a named combo's list records the combo's state as a check state, the same
+    ''' state the combo answers with when the act is played back to it.
+    ''' </summary>
+    <Fact>
+    Public Sub F8OnDropDownListRecordsCheckState()
+        modTestApp.InitAppData()
+        Dim cbo As New IXTETO.UI_General.CComboBox
+        cbo.Items.Add("apple")
+        cbo.Items.Add("pear")
+        cbo.SetWinName("ComboT")
+        Dim rec As New CFileRecorder
+        Dim ms As New MemoryStream
+        rec.m_bw = New BinaryWriter(ms)
+        g_MacroManager.SetActRecorder(rec)
+        g_MacroManager.SetMode(CMacroManager.EMode.Recording)
+        Dim menu As Object = GetType(IXTETO.UI_General.CComboBox).GetProperty("m_menu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(cbo)
+        Assert.True(CBool(menu.GetType().GetMethod("ProcessCmdKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu, New Object() {New System.Windows.Forms.Message, Keys.F8})))
+        g_MacroManager.SetActRecorder(Nothing)
+        cbo.ClearWinName()
+
+        ' A window change held from an earlier test may come first.
+        ms.Position = 0
+        Dim br As New BinaryReader(ms)
+        Dim act As CActt = Nothing
+        Do While ms.Position < ms.Length
+            act = New CActt(br)
+        Loop
+        Assert.Equal("CheckState", act.m_idAct)
+        Assert.Equal("ComboT", act.m_sTarget)
+        Assert.True(act.m_bAckRequired)
+        Dim cs As New CCheckState(New BinaryReader(New MemoryStream(act.m_bufferArg)))
+        Assert.Equal({"", "apple", "pear"}, cs.p_zSubStates.Cast(Of CCheckState)().Select(Function(c) c.p_sDescription))
+        Dim bufferAck As Byte() = Nothing
+        Assert.Equal("", cbo.DoAct("CheckState", New CActArg_Text(act.m_textArg, CType(Nothing, BinaryReader)), bufferAck))
+        Assert.Equal(act.m_bufferArg, bufferAck)
+    End Sub
+
+    ''' <summary>
+    ''' A page in a tab strip, such as a table's, is named under the strip by its tab's key, so the
+    ''' acts inside it reach it in playback; a removed tab's page gives its name up.
+    ''' </summary>
+    <Fact>
+    Public Sub TabPagesAreNamedUnderTheirStrip()
+        Dim tabs As New IXTETO.UI_Tabbed.WTabs
+        tabs.AddTabWithKey(New IXTETO.UI_General.CPanel, "Alpha", "12")
+        tabs.SetWinName("TabsT")
+        tabs.AddTabWithKey(New IXTETO.UI_General.CPanel, "Beta", "13")
+        Assert.True(g_MacroManager.IsWinRegistered("TabsT.12"))
+        Assert.True(g_MacroManager.IsWinRegistered("TabsT.13"))
+        tabs.RemoveTab(tabs.GetTabByName("Alpha"), IXTETO.UI_Tabbed.WTabs.EWithTearDown.Yes)
+        Assert.False(g_MacroManager.IsWinRegistered("TabsT.12"))
+        tabs.ClearWinName()
+        Assert.False(g_MacroManager.IsWinRegistered("TabsT.13"))
+    End Sub
 End Class

@@ -43,7 +43,30 @@ Namespace UI_Tabbed
 
         Friend Overrides Sub Event_TabAdded(ByVal t As WTab)
             MyBase.Event_TabAdded(t)
+            SetTabWinName(t)
             RaiseEvent Event_TabHasBeenAdded(Me, New EventArgs)
+        End Sub
+
+        ''' <summary>
+        ''' A tab's page is named after this strip and the tab's key, so "X" and key "12" give
+        ''' "X.12"; until the strip has a name its pages stay unnamed.
+        ''' </summary>
+        Private Sub SetTabWinName(ByVal t As WTab)
+            If p_sWinName <> "" AndAlso TypeOf t.p_control Is UI_General.IWinName Then DirectCast(t.p_control, UI_General.IWinName).SetWinName(p_sWinName & "." & t.p_sKey)
+        End Sub
+
+        Public Overrides Sub SetWinName(ByVal sWinName As String)
+            MyBase.SetWinName(sWinName)
+            For Each t As WTab In p_zTabs
+                SetTabWinName(t)
+            Next
+        End Sub
+
+        Public Overrides Sub ClearWinName()
+            MyBase.ClearWinName()
+            For Each t As WTab In p_zTabs
+                If TypeOf t.p_control Is UI_General.IWinName Then DirectCast(t.p_control, UI_General.IWinName).ClearWinName()
+            Next
         End Sub
 
         Friend Overloads Sub SelectTab(ByVal t As WTab)
@@ -68,6 +91,7 @@ Namespace UI_Tabbed
             p_zTabs.Remove(t.p_sKey)
             If t Is m_tabRevealed Then m_tabRevealed = Nothing
             If TypeOf t.p_control Is ITab Then DirectCast(t.p_control, ITab).Event_Removed()
+            If TypeOf t.p_control Is UI_General.IWinName Then DirectCast(t.p_control, UI_General.IWinName).ClearWinName()
             If WithTearDown = EWithTearDown.Yes Then TearDownAndDispose_ControlTree(t.p_control)
             If bSelected AndAlso p_zTabs.Count > 0 Then SelectTab(DirectCast(p_zTabs(1), WTab).p_sKey)
             Reformat()
