@@ -2953,7 +2953,9 @@ Namespace GenericUI
         End Sub
 
         Private Sub c_RecTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_RecTimer.Tick
-            Macro.g_MacroManager.Tick()
+            ' Posted, not called: Mono fires no timer while its own handler runs, and a played act
+            ' can open a modal dialog whose later acts need the ticks that come meanwhile.
+            BeginInvoke(New MethodInvoker(AddressOf Macro.g_MacroManager.Tick))
 
         End Sub
 
