@@ -340,6 +340,7 @@ namespace CmdMessaging
         {
             System.Messaging.Message msg;
             CCmdMsg sc = null;
+            string sIdPeeked = null;
             while (((sc == null) 
                         & (m_bThreadRunning == true)))
             {
@@ -359,10 +360,18 @@ namespace CmdMessaging
                     msg.Formatter = new CFormatter_ScriptCmd();
                     sc = ((CCmdMsg)(msg.Body));
                     // check message is for local address - otherwise leave in queue
-                    if ((sc.m_sTo == g_sLocalAddress))
+                    // Under Mono's RabbitMQ a peek holds the head from the other receivers for a
+                    // moment, and they see the message behind it. So a message is taken only once
+                    // two peeks a moment apart both show it first, and by its id; a receiver that
+                    // sees someone else's message waits before peeking again.
+                    if ((sc.m_sTo == g_sLocalAddress) & (msg.Id != sIdPeeked))
                     {
-                        // Under Mono's RabbitMQ another instance's peek holds the head for a moment, so
-                        // the peeked message is taken by its id, not as whatever is first.
+                        sIdPeeked = msg.Id;
+                        sc = null;
+                        System.Threading.Thread.Sleep(50);
+                    }
+                    else if ((sc.m_sTo == g_sLocalAddress))
+                    {
                         local.g_MessageQueue.ReceiveById(msg.Id);
                         if ((sc.m_sCmd == "Ping"))
                         {
@@ -373,6 +382,7 @@ namespace CmdMessaging
                     else
                     {
                         sc = null;
+                        System.Threading.Thread.Sleep(100);
                     }
                 }
             }

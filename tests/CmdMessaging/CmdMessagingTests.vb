@@ -77,6 +77,42 @@ Public Class CmdMessagingTests
         tPeer.Join()
     End Sub
 
+    ''' <summary>
+    ''' Another instance's receiver, in an application domain of its own so that it has its own
+    ''' address and receiving thread.
+    ''' </summary>
+    Private Shared Sub StartOtherInstance()
+        modReceiver.SetLocalAddress("TestPeer")
+        modReceiver.StartRecieveing()
+    End Sub
+
+    Private Shared Sub StopOtherInstance()
+        modReceiver.StopReceving()
+    End Sub
+
+    ''' <summary>
+    ''' Messages sent in bursts to this instance arrive in the order sent while another instance
+    ''' also reads the queue, as a recording instance does beside the master.
+    ''' </summary>
+    <Fact>
+    Public Sub MessagesArriveInOrderWhileAnotherInstanceReads()
+        Dim peer As AppDomain = AppDomain.CreateDomain("Peer", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        peer.DoCallBack(AddressOf StartOtherInstance)
+        Try
+            Thread.Sleep(500)
+            For i As Integer = 0 To 29
+                CmdMessaging.CmdMessaging.SendCmdMsg(New CCmdMsg("Other", k_sSelf, "RecAct", i.ToString, Nothing))
+                If i Mod 2 = 1 Then Thread.Sleep(5)
+            Next
+            For i As Integer = 0 To 29
+                Assert.Equal(i.ToString, WaitForCmdMsg().m_sText)
+            Next
+        Finally
+            peer.DoCallBack(AddressOf StopOtherInstance)
+            AppDomain.Unload(peer)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub WaitWithNobodyAnsweringTimesOut()
         Dim buffer As Byte() = Nothing
