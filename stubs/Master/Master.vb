@@ -72,6 +72,9 @@ Module modMaster
                     If act.m_idAct = "CheckState" Then
                         Dim arg As New CActArg_CheckState(act.m_textArg, New BinaryReader(New MemoryStream(act.m_bufferArg)))
                         Dim cr As ECompareResult = CompareCheckState(arg, bufferAck)
+                        ' Under Mono a closed dialog's window goes only when its thread next reads
+                        ' its window messages, which this console loop otherwise never does.
+                        System.Windows.Forms.Application.DoEvents()
                         m_twOut.WriteLine("check state '" & arg.p_sText0 & "': " & cr.ToString)
                         If cr = ECompareResult.Failed_Abort Then Exit Do
                     End If
