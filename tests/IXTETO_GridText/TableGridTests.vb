@@ -157,6 +157,31 @@ Public Class TableGridTests
     End Sub
 
     <Fact>
+    Public Sub NewTableDialogMakesARowTypeThatCanBeFrozen()
+        Using AnswerDialogs()
+            Connect()
+        End Using
+        Dim store As CStore = m_w.g_store
+        Dim etRoot As CElementType = store.p_dd.GetElementType(modNodes.k_uidEt_UserObjectRoot)
+        ' The dialog of the New Table button; Can be Frozen shows under its Advanced button.
+        Dim vip As New UI_IntegralDd.CViewItemProperties_Storage(store, etRoot, etRoot.MakeListOfUsedMarkers(""), UI_IntegralDd.EVisibleAs.Tab, Nothing)
+        Using dlg As New UI_IntegralDd.WGenericDlg_EPContainer_ViewItem(store, store, vip, "NewDataField", UI_IntegralDd.WGenericDlg_EPContainer_ViewItem.EPropertyDlgMode.Create)
+            Dim pd As UI_IntegralDd.WPropertyDesign = FindDescendants(dlg).OfType(Of UI_IntegralDd.WPropertyDesign)().First()
+            ' Mono leaves a window made before its parent out of that parent, so the box must
+            ' have none yet, or Advanced would show it nowhere.
+            Assert.False(pd.c_cbCommittableRow.IsHandleCreated)
+            pd.c_tbFieldMarker.Text = "Nuts"
+            pd.c_tbFieldMarker.OnTextChangedConditionaly()
+            pd.c_cbCommittableRow.p_checked = True
+            Assert.Equal(EOpenResult.OK, vip.ApplyFieldDefPropertyChangesToDataDictionary_Val(EErrorDisplayedToUser.No))
+        End Using
+        Assert.True(store.p_dd.GetElementType("Nuts").p_bCommitable)
+        Using AnswerDialogs()
+            CloseMain()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ColumnCommandsActOnTheSelectedColumnAndTheSavedOrderComesBack()
         Using AnswerDialogs()
             Dim eg As WElementGrid = Connect()

@@ -178,8 +178,11 @@ Friend Class CCheckBox
 
 
     Private Sub RedoText()
-        ' The preferred width measured here is what OnPaint uses to right-align the label.
-        m_TextLayout.SetText(Text, CreateGraphics, Font, Font.Height, 10000)
+        ' The preferred width measured here is what OnPaint uses to right-align the label. A
+        ' bitmap's graphics measure it: CreateGraphics makes the box's window before the box has a
+        ' parent, and Mono leaves such a window out of a parent made later, so a box first shown
+        ' after that (Can be Frozen, under Advanced) never appears.
+        m_TextLayout.SetText(Text, Graphics.FromImage(New Bitmap(1, 1)), Font, Font.Height, 10000)
         m_iTextWidth = m_TextLayout.p_iPreferedWidth
     End Sub
     Public Overrides Property Text() As String

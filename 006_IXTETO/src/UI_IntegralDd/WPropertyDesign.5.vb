@@ -71,7 +71,8 @@ Namespace UI_IntegralDd
             '----------------------------------------------------------------
             'Advanced Button
             '----------------------------------------------------------------
-            InitializeControl(c_btnAdvancedRowType, 8, "c_btnAdvancedRowType", right - w_advanced, top, w_advanced, 21, "Advanced >>")
+            ' 23 high: Mono leaves out a button's text that does not fit 4 px inside each edge.
+            InitializeControl(c_btnAdvancedRowType, 8, "c_btnAdvancedRowType", right - w_advanced, top, w_advanced, 23, "Advanced >>")
             top = c_btnAdvancedRowType.Bottom + edge_margin
 
             '----------------------------------------------------------------
