@@ -182,6 +182,27 @@ Public Class TableGridTests
     End Sub
 
     <Fact>
+    Public Sub SummaryRowDialogShowsItsConditionAndName()
+        Using AnswerDialogs()
+            Connect()
+        End Using
+        Dim store As CStore = m_w.g_store
+        ' The dialog of a spin table's Add Row, for a summary row counting Fruit rows: each page
+        ' takes the dialog's width.
+        Using dlg As New UI_Spin.WGenericDlg_EPContainer_New_NHC_SpinCondition(store, store, store.p_dd.GetElementType(k_uidRow))
+            For Each sPage As String In {"Condition", "NameAndHint"}
+                Assert.True(dlg.GetPropertiesParagraph(sPage).Width > 200, sPage)
+            Next
+            ' No label has made its window before its parent (see the test above): an error
+            ' label shown later would appear nowhere.
+            Assert.DoesNotContain(FindDescendants(dlg).OfType(Of WLabel)(), Function(l) l.IsHandleCreated)
+        End Using
+        Using AnswerDialogs()
+            CloseMain()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ColumnCommandsActOnTheSelectedColumnAndTheSavedOrderComesBack()
         Using AnswerDialogs()
             Dim eg As WElementGrid = Connect()

@@ -46,6 +46,9 @@ Friend Class WProps_NameAndHint
 		MyBase.New(store, sID, "Name and hint.", parentProperties)
 		SetAllMargins(0)
 		c_ParaSettings.Init(store, sNameProperty, sHintProperty)
+		' The page is centred in its tab with the settings' designed width (it had none, so it
+		' was 0 wide and the tab looked empty).
+		Width = c_ParaSettings.Width
 		c_ParaSettings.Dock = DockStyle.Fill
 		Me.Controls.Add(c_ParaSettings)
 		c_ParaSettings.m_NameLabling = NameLabeling

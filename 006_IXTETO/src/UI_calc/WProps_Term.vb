@@ -23,6 +23,16 @@ Namespace UI_calc
             Height = 300
         End Sub
 
+        ''' <summary>
+        ''' The page has no width of its own: like the expression editor's own dialog, it fills its
+        ''' tab (centred, it was 0 wide and the tab looked empty).
+        ''' </summary>
+        Friend Overrides ReadOnly Property p_AutoPosition() As UI_General.EAutoPosition
+            Get
+                Return UI_General.EAutoPosition.Fill
+            End Get
+        End Property
+
         Public Overrides Sub SetWinName(ByVal sWinName As String)
             MyBase.SetWinName(sWinName)
             c_Exp.SetWinName(sWinName & ".Exp")

@@ -21,7 +21,10 @@ Friend Class WLabel
         Or ControlStyles.UserPaint, True)
         m_ft = New CTextLayout()
 
-        m_ft.EnsureWorkingWidth(CreateGraphics(), Font, m_iFontHeight, Width)
+        ' The text is measured on a bitmap's graphics here and below: CreateGraphics makes the
+        ' label's window before the label has a parent, and Mono leaves such a window out of a
+        ' parent made later, so a label first shown after that never appears.
+        m_ft.EnsureWorkingWidth(Graphics.FromImage(New Bitmap(1, 1)), Font, m_iFontHeight, Width)
         Height = Font.Height
         m_RenderInfo.ClearFlags()
         ' OnFontSet must run before the first paint, because Rennder asserts that m_iFontHeight is
@@ -83,7 +86,7 @@ Friend Class WLabel
             End While
             ' The text is laid out again at the current width, and the new preferred height may
             ' raise Event_PreferredHeightChanged.
-            m_ft.SetText(Value, CreateGraphics(), Font, m_iFontHeight, Width)
+            m_ft.SetText(Value, Graphics.FromImage(New Bitmap(1, 1)), Font, m_iFontHeight, Width)
             SetPreferedHeight(m_ft.p_iPreferredHeight)
         End Set
     End Property
@@ -105,7 +108,7 @@ Friend Class WLabel
 
     Private Sub WLabel_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' Keeps the layout width equal to Width so the text re-flows on resize.
-        m_ft.EnsureWorkingWidth(CreateGraphics, Font, m_iFontHeight, Width)
+        m_ft.EnsureWorkingWidth(Graphics.FromImage(New Bitmap(1, 1)), Font, m_iFontHeight, Width)
     End Sub
     Protected Overrides Sub OnForeColorChanged(ByVal e As EventArgs)
         ' The base class is not called, so ForeColorChanged is not raised.
@@ -204,7 +207,7 @@ Friend Class WLabel
 
     Private Sub UpdatePreferedHeight()
         ' Measures at the current width and raises the height event only if the result changed.
-        m_ft.CalculatePreferedHeight(CreateGraphics, Font, m_iFontHeight, Width)
+        m_ft.CalculatePreferedHeight(Graphics.FromImage(New Bitmap(1, 1)), Font, m_iFontHeight, Width)
         SetPreferedHeight(m_ft.p_iPreferredHeight)
     End Sub
 
