@@ -134,6 +134,12 @@ Public Class DesignModeTests
             Assert.Equal("Jobs to do", tab.p_sTitle)
             Assert.True(tab.p_width > iWidth)
 
+            ' A table added beside it keeps its name on its tab while that tab is not shown.
+            m_zAnswers = New Queue(Of String)({"Tasks"})
+            Click(root.m_btnNewTable)
+            Assert.NotNull(root.GetTabByName("Tasks"))
+            root.SelectTab(tab)
+
             m_zAnswers = New Queue(Of String)({"No"})
             Click(Button(w, "Delete Table"))
             Assert.NotNull(root.GetTabByName("Jobs to do"))

@@ -58,10 +58,11 @@ Namespace UI_Tabbed
         End Sub
 
         ''' <summary>
-        ''' A changed title is redrawn at the parent's next layout.
+        ''' A changed title is redrawn at the parent's next layout. An empty one (a table's tab not
+        ''' yet shown has no name) leaves the title the tab was made with.
         ''' </summary>
         Friend Sub EnsureTitle(ByVal sTitle As String)
-            If m_sTitle <> sTitle Then
+            If sTitle <> "" AndAlso m_sTitle <> sTitle Then
                 m_sTitle = sTitle
                 If m_tabsParent IsNot Nothing Then
                     m_tabsParent.Reformat()
