@@ -20,4 +20,11 @@ Friend Module modTestApp
         PubGen.p_AppData = AppData
         Return sUserFolder
     End Function
+
+    ''' <summary>
+    ''' Every control inside c, children before their own children.
+    ''' </summary>
+    Friend Function FindDescendants(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(cChild) {cChild}.Concat(FindDescendants(cChild)))
+    End Function
 End Module

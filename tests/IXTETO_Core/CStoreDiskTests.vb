@@ -66,13 +66,6 @@ Public Class CStoreDiskTests
         Return sRows
     End Function
 
-    Private Shared Sub AddDescendants(ByVal c As Control, ByVal zAll As List(Of Control))
-        For Each cChild As Control In c.Controls
-            zAll.Add(cChild)
-            AddDescendants(cChild, zAll)
-        Next
-    End Sub
-
     ''' <summary>
     ''' Answers the restore dialogs as a user would: picks the first backup listed, then confirms
     ''' each message box. Notes the number of backups listed and every message shown.
@@ -82,9 +75,7 @@ Public Class CStoreDiskTests
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms
                                    If TypeOf f Is UI_General.WGenericDlg AndAlso f.Visible Then
-                                       Dim zAll As New List(Of Control)
-                                       AddDescendants(f, zAll)
-                                       For Each c As Control In zAll
+                                       For Each c As Control In FindDescendants(f).ToList()
                                            If TypeOf c Is CListBox Then
                                                m_zShown.Add("backups " & CType(c, CListBox).items.Count.ToString)
                                                CType(c, CListBox).SelectedIndex = 0

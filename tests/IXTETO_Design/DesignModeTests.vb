@@ -19,17 +19,8 @@ Public Class DesignModeTests
     Private m_zAnswers As New Queue(Of String)
     Private m_zShown As New List(Of String)
 
-    Private Shared Sub AddDescendants(ByVal c As Control, ByVal zAll As List(Of Control))
-        For Each cChild As Control In c.Controls
-            zAll.Add(cChild)
-            AddDescendants(cChild, zAll)
-        Next
-    End Sub
-
     Private Shared Function Descendants(Of T As Control)(ByVal c As Control) As List(Of T)
-        Dim zAll As New List(Of Control)
-        AddDescendants(c, zAll)
-        Return zAll.OfType(Of T)().ToList()
+        Return FindDescendants(c).OfType(Of T)().ToList()
     End Function
 
     ''' <summary>

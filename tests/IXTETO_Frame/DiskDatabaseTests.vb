@@ -33,10 +33,6 @@ Public Class DiskDatabaseTests
         Return t
     End Function
 
-    Private Shared Function FindDescendants(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(cChild) {cChild}.Concat(FindDescendants(cChild)))
-    End Function
-
     ''' <summary>
     ''' Starts the main window as the program does, past the evaluation dialog.
     ''' </summary>

@@ -43,10 +43,6 @@ Public Class TableGridTests
         Return t
     End Function
 
-    Private Shared Function FindDescendants(ByVal c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(cChild) {cChild}.Concat(FindDescendants(cChild)))
-    End Function
-
     ''' <summary>
     ''' Makes database Fruit with the table Fruits (Name, Qty) holding Apple 3, Banana 5 and
     ''' Cherry 7, and connects to it.
