@@ -97,10 +97,9 @@ Public Class UnA_WActivationDlg
                     Case EActivationResult.ServerNotFound
                         If MsgBoxResult.Yes = MsgBox("Unable to connect to the activation server over the internet." & vbNewLine & _
                         "Do you want to activate manually?", MsgBoxStyle.YesNo, "Unable to find the activation server.") Then
-                            ' The form is hidden rather than closed, because StartManualActivation
-                            ' sets this form's DialogResult and closes it itself when activation
-                            ' succeeds.
-                            Me.Hide()
+                            ' The form stays open under the manual activation dialog, because
+                            ' StartManualActivation sets this form's DialogResult and closes it
+                            ' itself when activation succeeds; on Close the user is back here.
                             StartManualActivation(sValidatedLicenceKey)
                         End If
                 End Select
