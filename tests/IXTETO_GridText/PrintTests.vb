@@ -16,8 +16,10 @@ Public Class PrintTests
         Return New calc.CUpdateArgs(store.p_db.GetUpdateCycleId(EWithRecalculation.Yes), calc.EUpdateFlags.Bind Or calc.EUpdateFlags.Calculate Or calc.EUpdateFlags.Initial)
     End Function
 
-    <Fact>
-    Public Sub PreviewShowsEveryRowOnOnePage()
+    ''' <summary>
+    ''' The table AAAs of a new disk database (modTableTest's seven rows), shown in a sheet.
+    ''' </summary>
+    Private Shared Function MakeTableSheet() As WSheet_List
         Dim sFolder As String = InitAppData()
         Dim wMain As New GenericUI.WMain
         GenericUI.Global.g_wMain = wMain
@@ -28,6 +30,12 @@ Public Class PrintTests
         Dim sheet As New WSheet_List(store, 0, store.p_eUserObjectRoot.p_et.p_FieldDef("AAAs"), EDisplayStyle.Screen, EEditMode.Normal)
         Assert.Equal(ETryOpenResult.OK, sheet.SetRoot__try(store.p_eUserObjectRoot.p_Eiid, MakeUpdateArgs(store)))
         Assert.Equal(ETryOpenResult.OK, sheet.Update_try(MakeUpdateArgs(store)))
+        Return sheet
+    End Function
+
+    <Fact>
+    Public Sub PreviewShowsEveryRowOnOnePage()
+        Dim sheet As WSheet_List = MakeTableSheet()
 
         ' a 10 mm left margin, as Page Setup leaves it
         Dim doc As New PrintDocument
@@ -53,6 +61,31 @@ Public Class PrintTests
             Assert.Equal(sheet.c_egPage.GetColumnHeaderText(iCol), eg.GetColumnHeaderText(iCol))
         Next
     End Sub
+
+    ''' <summary>
+    ''' The print copy lists the rows in the order of the sort on screen.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintCopyFollowsTheSortOnScreen()
+        Dim sheet As WSheet_List = MakeTableSheet()
+        ' sorted on intTest with its column's sort button (descending first)
+        Dim col As Datagrid.CColumn = sheet.c_egPage.Controls.OfType(Of Datagrid.WGrid)().First(Function(c) c.GetType Is GetType(Datagrid.WGrid)).p_col(7)
+        col.m_ColEventRep.OnSortChanged(New Datagrid.CEventArgs_ColEvents(col))
+        Assert.Equal("400000;300000;200000;100000;0;-100000;-200000;", Rows(sheet.c_egPage))
+
+        Dim doc As New PrintDocument
+        Dim shtPrint As WSheet_List = CType(sheet.MakeDocumentForPrinting(doc, CInt(GetPrintableArea(doc.DefaultPageSettings).Width)), WSheet_List)
+        Assert.Equal(Rows(sheet.c_egPage), Rows(shtPrint.c_egPage))
+    End Sub
+
+    ' intTest of each row, in the grid's order
+    Private Shared Function Rows(ByVal eg As Datagrid.CDataGrid) As String
+        Dim sText As String = ""
+        For iRow As Integer = 0 To eg.p_iNumRows - 1
+            sText &= CStr(eg.p_Cell(7, iRow).p_value) & ";"
+        Next
+        Return sText
+    End Function
 
     ''' <summary>
     ''' The page header is laid out word by word: each word is followed by its spaces.

@@ -94,6 +94,9 @@ Friend Class WSheet_List
         ' The print copy keeps the same field, so it picks the same grid kind. It always uses
         ' Print style and Normal edit mode, whatever the screen mode is.
         Dim result As New WSheet_List(m_store, -1, c_egPage.p_fdReal, EDisplayStyle.Print, EEditMode.Normal)
+        ' It starts unloaded, as the screen table does before its view is set, so its first update
+        ' filters and sorts the rows by the view it is given.
+        result.UnloadRows()
         ' The hint is empty because the sheet name serves as the hint.
         result.SetNameAndHint(c_egPage.p_fdReal.p_sName, "")
         result.p_IsNameVisible = True
