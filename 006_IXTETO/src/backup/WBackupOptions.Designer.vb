@@ -22,7 +22,7 @@ Partial Public Class WBackupOptions
     Me.c_cbNotParticipating.AutoSize = True
     Me.c_cbNotParticipating.Location = New System.Drawing.Point(23, 43)
     Me.c_cbNotParticipating.Name = "c_cbNotParticipating"
-    Me.c_cbNotParticipating.Size = New System.Drawing.Size(252, 17)
+    Me.c_cbNotParticipating.Size = New System.Drawing.Size(426, 17)
     Me.c_cbNotParticipating.TabIndex = 0
     Me.c_cbNotParticipating.Text = "Disable local participation in Automatic Backup"
     '
