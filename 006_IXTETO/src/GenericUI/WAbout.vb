@@ -18,6 +18,9 @@ Namespace GenericUI
             ClientSize = New Size(320, 120)
             c_lblName.Text = Application.ProductName & "  " & Application.ProductVersion
             c_lblName.SetBounds(12, 12, 296, 20)
+            ' The name label takes the width of its whole line and the form grows to hold it.
+            c_lblName.AutoSize = True
+            AutoSize = True
             c_lblBuild.SetBounds(12, 40, 296, 20)
             c_btnOK.Text = "OK"
             c_btnOK.DialogResult = DialogResult.OK
