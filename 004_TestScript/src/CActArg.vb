@@ -29,6 +29,7 @@ End Class
 ''' <summary>
 ''' One or more texts. Each is written as its length, ":" and the text, separated by commas, so
 ''' texts holding commas or colons read back whole. For example ("Default", "") gives "7:Default,0:".
+''' A text that was not given reads as empty.
 ''' </summary>
 Public Class CActArg_Text : Inherits CActArg
     Public m_asText() As String
@@ -52,6 +53,7 @@ Public Class CActArg_Text : Inherits CActArg
 
     Public Property p_sText(Optional ByVal i As Integer = 0) As String
         Get
+            If i >= m_asText.Length Then Return ""
             Return m_asText(i)
         End Get
         Set(ByVal value As String)
@@ -67,13 +69,13 @@ Public Class CActArg_Text : Inherits CActArg
 
     Public ReadOnly Property p_sText1() As String
         Get
-            Return m_asText(1)
+            Return p_sText(1)
         End Get
     End Property
 
     Public ReadOnly Property p_sText2() As String
         Get
-            Return m_asText(2)
+            Return p_sText(2)
         End Get
     End Property
 

@@ -224,4 +224,73 @@ Public Class MacroTests
         tabs.ClearWinName()
         Assert.False(g_MacroManager.IsWinRegistered("TabsT.13"))
     End Sub
+
+    ''' <summary>
+    ''' Records the acts done in DoActs, calls Reset and plays back the acts for sTarget as the
+    ''' master does; each must be acknowledged with ''.
+    ''' </summary>
+    Private Shared Sub RecordAndPlayBack(ByVal sTarget As String, ByVal DoActs As Action, ByVal Reset As Action)
+        Dim rec As New CFileRecorder
+        Dim ms As New MemoryStream
+        rec.m_bw = New BinaryWriter(ms)
+        g_MacroManager.SetActRecorder(rec)
+        g_MacroManager.SetMode(CMacroManager.EMode.Recording)
+        DoActs()
+        g_MacroManager.SetActRecorder(Nothing)
+        Reset()
+        g_MacroManager.SetMode(CMacroManager.EMode.Playback)
+        modReceiver.StartRecieveing()
+        ms.Position = 0
+        Dim br As New BinaryReader(ms)
+        Dim id As Integer = 1
+        Do While ms.Position < ms.Length
+            Dim act As New CActt(br)
+            ' A window change held from an earlier test may come first.
+            If act.m_sTarget = sTarget Then Assert.Equal("", PlayAct(act, id))
+            id += 1
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' A pick in a drop-down list, recorded with the item's index and text, picks the same item
+    ''' when played back.
+    ''' </summary>
+    <Fact>
+    Public Sub ListPickPlaysBack()
+        modTestApp.InitAppData()
+        Dim cbo As New IXTETO.UI_General.CComboBox
+        cbo.Items.Add("apple")
+        cbo.Items.Add("pear")
+        cbo.SetWinName("ComboT")
+        Dim menu As Object = GetType(IXTETO.UI_General.CComboBox).GetProperty("m_menu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(cbo)
+        Dim list As Control = menu.GetType().GetProperty("m_listbox", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(menu)
+        RecordAndPlayBack("ComboT.m_menu.list", Sub()
+                                                    CType(list, IXTETO.general.CListBox).SelectedIndex = 1
+                                                    GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list, {EventArgs.Empty})
+                                                    Assert.Equal("pear", cbo.Text)
+                                                End Sub, Sub() cbo.Text = "")
+        cbo.ClearWinName()
+        Assert.Equal("pear", cbo.Text)
+    End Sub
+
+    ''' <summary>
+    ''' A click on a three-part button, such as New Table, raises its Click once when played back.
+    ''' </summary>
+    <Fact>
+    Public Sub TriButtonClickPlaysBack()
+        modTestApp.InitAppData()
+        Dim btn As New IXTETO.UI_Page.CTriButton("New Table", Color.Green, 80)
+        btn.SetWinName("BtnT")
+        Dim iClicks As Integer = 0
+        AddHandler btn.Click, Sub() iClicks += 1
+        Dim e As New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)
+        ' A mouse click as Mono raises it: down, Click, up.
+        RecordAndPlayBack("BtnT", Sub()
+                                      For Each sHandler As String In {"OnMouseDown", "OnClick", "OnMouseUp"}
+                                          GetType(Control).GetMethod(sHandler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(btn, {If(sHandler = "OnClick", EventArgs.Empty, e)})
+                                      Next
+                                  End Sub, Sub() iClicks = 0)
+        btn.ClearWinName()
+        Assert.Equal(1, iClicks)
+    End Sub
 End Class

@@ -327,6 +327,15 @@ Partial Friend Class CTriButton : Inherits CMargined
         MyBase.OnMouseMove(e)
     End Sub
 
+    ''' <summary>
+    ''' The click is recorded before its handlers run, so a dialog that they open records its acts
+    ''' after it; playback raises it again through DoAct's "Click".
+    ''' </summary>
+    Protected Overrides Sub OnClick(ByVal e As System.EventArgs)
+        RecordMacroClick()
+        MyBase.OnClick(e)
+    End Sub
+
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
         MyBase.OnMouseUp(e)
         Capture = False
