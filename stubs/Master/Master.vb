@@ -52,7 +52,8 @@ Module modMaster
     End Sub
 
     ''' <summary>
-    ''' Acts that need no ack are only sent; a check state is compared with the state in its ack.
+    ''' Acts that need no ack are only sent; a check state is compared with the state in its ack;
+    ''' a dialog's opening is not sent.
     ''' Playback stops when the user aborts the script in the check error dialog.
     ''' </summary>
     Private Sub Play(ByVal sFile As String, ByVal sSlave As String)
@@ -62,6 +63,11 @@ Module modMaster
             Dim br As New BinaryReader(fs)
             Do While fs.Position < fs.Length
                 Dim act As New CActt(br)
+                If act.m_idAct = "OpenDlg" Then
+                    ' Notes a dialog that the act before it opened; that act, played, opens it again.
+                    m_twOut.WriteLine("not sent: " & act.p_sDescription)
+                    Continue Do
+                End If
                 Dim ms As New MemoryStream
                 act.WritToBw(New BinaryWriter(ms))
                 Dim cm As New CCmdMsg(CmdMessaging.CmdMessaging.k_sAddress_Master, sSlave, "DoAct", "", ms.ToArray())
