@@ -208,7 +208,7 @@ Public Class MacroTests
     End Sub
 
     ''' <summary>
-    ''' A page in a tab strip, such as a table's, is named under the strip by its tab's key, so the
+    ''' A page in a tab strip, such as a table's, is named under the strip by its tab's title, so the
     ''' acts inside it reach it in playback; a removed tab's page gives its name up.
     ''' </summary>
     <Fact>
@@ -217,12 +217,12 @@ Public Class MacroTests
         tabs.AddTabWithKey(New IXTETO.UI_General.CPanel, "Alpha", "12")
         tabs.SetWinName("TabsT")
         tabs.AddTabWithKey(New IXTETO.UI_General.CPanel, "Beta", "13")
-        Assert.True(g_MacroManager.IsWinRegistered("TabsT.12"))
-        Assert.True(g_MacroManager.IsWinRegistered("TabsT.13"))
+        Assert.True(g_MacroManager.IsWinRegistered("TabsT.Alpha"))
+        Assert.True(g_MacroManager.IsWinRegistered("TabsT.Beta"))
         tabs.RemoveTab(tabs.GetTabByName("Alpha"), IXTETO.UI_Tabbed.WTabs.EWithTearDown.Yes)
-        Assert.False(g_MacroManager.IsWinRegistered("TabsT.12"))
+        Assert.False(g_MacroManager.IsWinRegistered("TabsT.Alpha"))
         tabs.ClearWinName()
-        Assert.False(g_MacroManager.IsWinRegistered("TabsT.13"))
+        Assert.False(g_MacroManager.IsWinRegistered("TabsT.Beta"))
     End Sub
 
     ''' <summary>

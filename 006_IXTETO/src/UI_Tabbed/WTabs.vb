@@ -48,11 +48,12 @@ Namespace UI_Tabbed
         End Sub
 
         ''' <summary>
-        ''' A tab's page is named after this strip and the tab's key, so "X" and key "12" give
-        ''' "X.12"; until the strip has a name its pages stay unnamed.
+        ''' A tab's page is named after this strip and the tab's title, so "X" and title "Fruits"
+        ''' give "X.Fruits" (a key, such as a table's field id, differs between the recording and
+        ''' the playing instance); until the strip has a name its pages stay unnamed.
         ''' </summary>
         Private Sub SetTabWinName(ByVal t As WTab)
-            If p_sWinName <> "" AndAlso TypeOf t.p_control Is UI_General.IWinName Then DirectCast(t.p_control, UI_General.IWinName).SetWinName(p_sWinName & "." & t.p_sKey)
+            If p_sWinName <> "" AndAlso TypeOf t.p_control Is UI_General.IWinName Then DirectCast(t.p_control, UI_General.IWinName).SetWinName(p_sWinName & "." & t.p_sTitle)
         End Sub
 
         Public Overrides Sub SetWinName(ByVal sWinName As String)
