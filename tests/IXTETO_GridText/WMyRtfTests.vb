@@ -100,6 +100,41 @@ Public Class WMyRtfTests
     End Sub
 
     ''' <summary>
+    ''' "bold" made bold, then a sweep from its end into "ital" made italic: the text stays as it
+    ''' was typed and only " ital" is italic. The sweep starts on the right of the "d", at the end
+    ''' of the bold run.
+    ''' </summary>
+    <Fact>
+    Public Sub ASweepFromTheEndOfAFormattedRunKeepsTheText()
+        InitAppData()
+        Dim f As New Form With {.Width = 500, .Height = 300}
+        Dim rtf As New WMyRtf With {.Dock = DockStyle.Fill}
+        f.Controls.Add(rtf)
+        f.Show()
+        rtf.p_PlainText = "bold italic."
+        Dim tree As CTree = TreeOf(rtf)
+        For Each sweep As Object() In {New Object() {0, 4, "Bold", 0}, New Object() {4, 10, "Italics", -2}}
+            Dim ptFrom As Point = PointAtCe(tree, 0, sweep(0))
+            ptFrom.Offset(sweep(3), 0)
+            Dim ptTo As Point = PointAtCe(tree, 0, sweep(1))
+            Raise(tree, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, ptFrom.X, ptFrom.Y, 0))
+            Raise(tree, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, ptTo.X, ptTo.Y, 0))
+            Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, ptTo.X, ptTo.Y, 0))
+            rtf.AlterSelectionPropertiesWithRecord(New ObjectModel.Collection(Of CPropertyValue)({New CPropertyValue(sweep(2), True)}))
+        Next
+
+        Dim rtfRead As New WMyRtf
+        rtfRead.SetBinary(rtf.GetBinary())
+        f.Close()
+        Assert.Equal("bold italic.", rtfRead.p_PlainText)
+        Dim sItalic As String = ""
+        For Each c As IContent In TreeOf(rtfRead).Nodes(0).m_noteBoundTo.m_zContentItems
+            If c.p_FontDesc IsNot Nothing AndAlso c.p_FontDesc.m_chr.p_bItalics Then sItalic &= c.GetPlainTextVersion()
+        Next
+        Assert.Equal(" ital", sItalic)
+    End Sub
+
+    ''' <summary>
     ''' The editor inside a row's page: a right click leaves the selection to the context menu,
     ''' Return makes a new line before the page's paragraph can take it, and a run ending in a
     ''' space is laid out with the space's width.

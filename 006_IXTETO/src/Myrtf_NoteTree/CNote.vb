@@ -395,14 +395,20 @@ Friend Class CNote
     Return CopyAllContent(Me.m_zContentItems)
   End Function
   ''' <summary>
-  ''' Copies the tail after ceFrom, then keeps the first ceTo - ceFrom positions of that tail. With
-  ''' ceFrom 2 and ceTo 6, that is 4 positions of the tail.
+  ''' Copies the tail after ceFrom, then keeps the tail's positions up to ceTo. The tail starts at
+  ''' ceFrom, or at the next piece (ceFrom + 1) when ceFrom is a piece's final position, so the
+  ''' positions kept are ceTo less the note's positions left out of the tail. With pieces "bold"
+  ''' and " italic.", ceFrom 4 and ceTo 11 keep 6 positions of the tail, " itali".
   ''' </summary>
   Public Function CopyContentBetweenCe(ByVal ceFrom As Integer, ByVal ceTo As Integer, ByVal EnsureNotEmpty As CNote.EEnsureNotEmpty) As Collection(Of IContent)
     'Text After Second Cut
     If ceTo > ceFrom Then
       Dim zLowP As Collection(Of IContent) = Me.CopyContentAfterCe(ceFrom, CNote.EEnsureNotEmpty.No)
-      Return CopyContentBeforeCe(zLowP, ceTo - ceFrom, EnsureNotEmpty)
+      Dim ceTailAt As Integer = Me.p_exactLen
+      For Each c As IContent In zLowP
+        ceTailAt -= c.p_exactLen
+      Next
+      Return CopyContentBeforeCe(zLowP, ceTo - ceTailAt, EnsureNotEmpty)
     Else
       ' An empty or reversed range copies nothing, apart from the optional empty text piece.
       Dim zC As New Collection(Of IContent)
