@@ -284,6 +284,23 @@ Public Class TableGridTests
     End Sub
 
     <Fact>
+    Public Sub PastedRowsShowInTheirCopiedOrder()
+        Using AnswerDialogs()
+            Dim eg As WElementGrid = Connect()
+            eg.ClearSelections()
+            eg.SetSelectedRows(0, 2, ERowSelectionAction.DoSelect, CDataGrid.ERedoSelectedRowList.Yes)
+            eg.OnSelectionChanged(New CEventArgs_Selectable)
+            Assert.True(Run(eg, "Edit", CCmdMgr_Edit.ECmd.Copy))
+            SelectRow(eg, 2)
+            Assert.True(Run(eg, "Edit", CCmdMgr_Edit.ECmd.Paste))
+            Assert.Equal("Apple 3;Banana 5;Apple 3;Banana 5;Cherry 7;Cherry 7;", Rows(eg))
+            eg = Reconnect()
+            Assert.Equal("Apple 3;Banana 5;Apple 3;Banana 5;Cherry 7;Cherry 7;", Rows(eg))
+            CloseMain()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SaveTableAsCsvAndTabDelimitedWritesTheRows()
         Using AnswerDialogs()
             Dim eg As WElementGrid = Connect()

@@ -261,8 +261,10 @@ Namespace UI_Table
 
         Protected Sub EventHandler_Action_PostInitialElementCreation_PreSessionClosure(eiidNew As CEIID)
             ' This runs before the creation session closes, so the location is recorded before the
-            ' new row can be re-added. The new element is then selected on the next update.
+            ' new row can be re-added. The new element is then selected on the next update. The
+            ' next element of the same paste is expected below this one, so the rows keep its order.
             AddExpectedLoccation(m_eiidExpectedRowAbove, m_iExpected_Row, eiidNew)
+            m_eiidExpectedRowAbove = eiidNew
             m_eiddSelectAtNextUpdate = eiidNew
         End Sub
 
