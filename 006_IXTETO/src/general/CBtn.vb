@@ -331,7 +331,10 @@ Namespace general
 
             ' Capture is taken on every move so that moves keep arriving after the cursor leaves.
             ' The outside branch below relies on this to release capture and fall back to Flat.
-            If Not (Me.Capture) Then Me.Capture = True
+            ' Not on the move Mono sends at the point of release once the capture is let go: it
+            ' comes after the click has opened a menu over the button, which then took the menu's
+            ' first click.
+            If Not (Me.Capture) AndAlso e.Location <> m_ptUp Then Me.Capture = True
 
             ' While a press is held, dragging off the button shows Proud and dragging back on
             ' shows Sunk.
@@ -372,6 +375,7 @@ Namespace general
             UpdateMousePressState(e)
 
             If Me.Capture Then Me.Capture = False
+            m_ptUp = e.Location
 
             Select Case m_style
                 Case FlatStyle.Flat, FlatStyle.Popup
@@ -427,6 +431,7 @@ Namespace general
         End Sub
 
         Dim m_bMouseDown As Boolean = False
+        Dim m_ptUp As Point = New Point(-1, -1)
         Dim m_bTakesFocus As Boolean = False
 
         Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
