@@ -1259,7 +1259,9 @@ Namespace Element
                   End If
 
                   ' If this is called with no update cycle info.. the cached value is returned as is.
-                  If ua IsNot Nothing AndAlso ua.RequiresRecalc(cpvc.m_idCycle) Then
+                  ' A value never worked out is worked out on first use, even in a pass that only
+                  ' binds (a row added on connect), so the stored inputs are shown, not Nothing.
+                  If ua IsNot Nothing AndAlso (ua.RequiresRecalc(cpvc.m_idCycle) Or cpvc.m_idCycle = 0) Then
                      toR = t.Resolve_try(Me.m_eiid, New CResAssist(Me.m_eiid), ua, sError, value)
                      If toR = ETryOpenResult.OK Then
                         cpvc.m_cache = value
