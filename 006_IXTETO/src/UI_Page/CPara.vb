@@ -549,8 +549,10 @@ Friend MustInherit Class CPara
                 Case UI_Clause.EParaLayout.TopDown
                     ' A stacked layout reserves the label and hint heights plus ten text lines for
                     ' the data control. For example, overhead 20, label 15, hint 15 and font
-                    ' height 13 give 20 + 15 + 15 + 130 = 180.
-                    Return p_VOverhead + c_lblName.p_iPreferredHeight + c_lblHint.p_iPreferredHeight + Font.Height * 10
+                    ' height 13 give 20 + 15 + 15 + 130 = 180. The overhead is the margins' alone:
+                    ' after a layout p_TopEdge lies under the body, so p_VOverhead would hold the
+                    ' whole height and an autosized paragraph would grow at every reformat.
+                    Return Height - p_VMarginGap + c_lblName.p_iPreferredHeight + c_lblHint.p_iPreferredHeight + Font.Height * 10
                 Case Else
                     gStop()
             End Select
