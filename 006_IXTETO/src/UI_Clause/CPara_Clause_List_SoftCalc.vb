@@ -83,6 +83,10 @@ Namespace UI_Clause
 			End Get
 		End Property
 
+        Public Overrides Function GetVip(ByVal env As Calc.IEnv) As CViewItemProperties
+            Return New CViewItemProperties_View(m_store, env, p_etContexxt, p_ppe_Parent, p_ppe_Parent.MakeListOfUsedMarkers(p_sPropertyMarker), _
+                  p_sPropertyMarker, p_sHint, p_sTypedFormat, Me, c_main.p_termList, UI_INTEGRALDD.EVisibleAs.Paragraph, Me)
+        End Function
         Public Overrides ReadOnly Property p_PropertyType() As UI_INTEGRALDD.EPropertyType
             Get
                 Return UI_INTEGRALDD.EPropertyType.view_Calc_table

@@ -246,6 +246,10 @@ Friend Class CPara_Clause_SoftCalc
         End Get
     End Property
 
+	Public Overrides Function GetVip(ByVal env As calc.IEnv) As UI_IntegralDd.CViewItemProperties
+		Return New UI_IntegralDd.CViewItemProperties_View(m_store, env, p_etContexxt, p_ppe_Parent, p_ppe_Parent.MakeListOfUsedMarkers(p_sPropertyMarker), p_sPropertyMarker, p_sHint, m_TermEdit.p_sTypedFormat, Me, m_TermEdit.p_term, UI_IntegralDd.EVisibleAs.Paragraph, Me)
+	End Function
+
 	Public Overrides ReadOnly Property p_PropertyType As UI_IntegralDd.EPropertyType
 		Get
 			Return UI_IntegralDd.EPropertyType.view_Calc_value

@@ -546,6 +546,10 @@ Friend Class CPara_Clause_Simple_Input
         End Get
     End Property
 
+    Public Overrides Function GetVip(ByVal env As calc.IEnv) As UI_IntegralDd.CViewItemProperties
+        Return New UI_IntegralDd.CViewItemProperties_View(m_store, env, p_etContexxt, p_ppe_Parent, p_ppe_Parent.MakeListOfUsedMarkers(p_sPropertyMarker), p_sPropertyMarker, p_sHint, p_sTypedFormat, m_InputDesc, UI_IntegralDd.EVisibleAs.Paragraph)
+    End Function
+
     Public Overrides ReadOnly Property p_PropertyType() As UI_IntegralDd.EPropertyType
         Get
             Return UI_IntegralDd.EPropertyType.Input

@@ -112,6 +112,10 @@ Namespace UI_Sparse
             Return (MyBase.GetObjDef(idObjDef))
         End Function 'GetObjDef
 
+        Public Overrides Function GetVip(ByVal env As calc.IEnv) As UI_IntegralDd.CViewItemProperties
+            Return New UI_IntegralDd.CViewItemProperties_View(m_store, env, p_etContexxt, p_ppe_Parent, p_ppe_Parent.MakeListOfUsedMarkers(p_sPropertyMarker), p_sPropertyMarker, p_sHint, "", Me, Nothing, UI_IntegralDd.EVisibleAs.Paragraph, Me)
+        End Function
+
         Public Overrides ReadOnly Property p_PropertyType() As UI_IntegralDd.EPropertyType
             Get
                 Return (UI_IntegralDd.EPropertyType.CalcGrid)

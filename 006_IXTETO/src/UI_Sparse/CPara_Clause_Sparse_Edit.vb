@@ -56,6 +56,10 @@ Namespace UI_Sparse
 #End Region
 #Region " Property "
 
+        Public Overrides Function GetVip(ByVal env As IEnv) As CViewItemProperties
+            Return New CViewItemProperties_View(m_store, env, p_etContexxt, p_ppe_Parent, p_ppe_Parent.MakeListOfUsedMarkers(p_sPropertyMarker), p_sPropertyMarker, p_sHint, "", Me, Nothing, EVisibleAs.Paragraph, Me)
+        End Function
+
         Public Overrides ReadOnly Property p_PropertyType() As EPropertyType
             Get
                 Return EPropertyType.SparseEdit
