@@ -41,7 +41,7 @@ End Class
 Friend Class WContextHlpPnl_DataDesign_Calc_NoTerm
     Inherits WContextHlpPnl_DataDesign
     Public Sub New(ByVal store As Store.CStore)
-        MyBase.New(store, k_sPropError_Calc_NoTerm & vbNewLine & vbNewLine & "Type the calculation into the expression box, or build it with the expression editor.")
+        MyBase.New(store, k_sPropError_Calc_NoTerm & vbNewLine & vbNewLine & "Build the calculation with the 'General Expression Editor' button, or the 'List Expression Wizard'; the box below them then shows it.")
     End Sub
 End Class
 ''' <summary>
@@ -77,7 +77,7 @@ End Class
 Friend Class WContextHlpPnl_DataDesign_VTable_NoTerm
     Inherits WContextHlpPnl_DataDesign
     Public Sub New(ByVal store As Store.CStore)
-        MyBase.New(store, k_sPropError_VTable_NoTerm & vbNewLine & vbNewLine & "Type the list expression into the expression box, or build it with the list wizard.")
+        MyBase.New(store, k_sPropError_VTable_NoTerm & vbNewLine & vbNewLine & "Build the list expression with the 'List Expression Wizard' button; the box below it then shows it.")
     End Sub
 End Class
 End Namespace
