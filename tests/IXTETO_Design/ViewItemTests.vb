@@ -70,18 +70,26 @@ Partial Public Class DesignModeTests
         CType(GetType(UI_IntegralDd.WPropertyDesign).GetProperty("c_TermEdit", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(pd), UI_calc.WDualExpEditor).SetTermAndFormatWithoutRecalc(term)
     End Sub
 
+    ''' <summary>
+    ''' Adds the item sName of the kind that Kind picks in the dialog, with the term sExp, through
+    ''' the view's Add View Item button.
+    ''' </summary>
+    Private Sub AddItem(ByVal tab As WTabUp_Page_View, ByVal sName As String, ByVal Kind As Func(Of UI_IntegralDd.WPropertyDesign, CRadioButton), ByVal sExp As String)
+        Using AnswerItemDialog(Sub(pd)
+                                   pd.c_tbFieldMarker.Text = sName
+                                   pd.c_tbFieldMarker.OnTextChangedConditionaly()
+                                   Kind(pd).Checked = True
+                                   SetTerm(pd, tab, sExp)
+                               End Sub)
+            Click(tab.m_btnAddParagraph)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ItemPropertiesOfACalculatedValueChangeItsExpression()
         Dim w As GenericUI.WMain = StartMain(EEditMode.StorageAndView)
         Dim tab As WTabUp_Page_View = OpenCardView(w)
-        Using AnswerItemDialog(Sub(pd)
-                                   pd.c_tbFieldMarker.Text = "Total"
-                                   pd.c_tbFieldMarker.OnTextChangedConditionaly()
-                                   pd.c_rbCalcualtedValue.Checked = True
-                                   SetTerm(pd, tab, "2 + 3")
-                               End Sub)
-            Click(tab.m_btnAddParagraph)
-        End Using
+        AddItem(tab, "Total", Function(pd) pd.c_rbCalcualtedValue, "2 + 3")
         Dim para As UI_Clause.CPara_Clause_SoftCalc = Descendants(Of UI_Clause.CPara_Clause_SoftCalc)(tab).Single()
         Assert.Equal("5", CType(para.p_controlPanel, UI_calc.CTermDisplay).p_text)
         Using AnswerItemDialog(Sub(pd)
@@ -103,14 +111,7 @@ Partial Public Class DesignModeTests
     Public Sub AutosizedItemKeepsItsHeightWhileTheViewScrolls()
         Dim w As GenericUI.WMain = StartMain(EEditMode.StorageAndView)
         Dim tab As WTabUp_Page_View = OpenCardView(w)
-        Using AnswerItemDialog(Sub(pd)
-                                   pd.c_tbFieldMarker.Text = "Spin"
-                                   pd.c_tbFieldMarker.OnTextChangedConditionaly()
-                                   pd.c_rbSpinTable.Checked = True
-                                   SetTerm(pd, tab, "Tables.Jobs")
-                               End Sub)
-            Click(tab.m_btnAddParagraph)
-        End Using
+        AddItem(tab, "Spin", Function(pd) pd.c_rbSpinTable, "Tables.Jobs")
         Dim page As UI_Clause.WPage_Paras_Element = Descendants(Of UI_Clause.WPage_Paras_Element)(tab).First()
         page.Cmd_ToggleAutosize()
         Dim para As UI_Clause.CPara_Clause_SpinTable = Descendants(Of UI_Clause.CPara_Clause_SpinTable)(tab).Single()

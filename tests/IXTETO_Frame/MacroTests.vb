@@ -170,6 +170,21 @@ Public Class MacroTests
     End Sub
 
     ''' <summary>
+    ''' Records the acts done in DoActs; returns them from the start.
+    ''' </summary>
+    Private Shared Function Record(ByVal DoActs As Action) As MemoryStream
+        Dim rec As New CFileRecorder
+        Dim ms As New MemoryStream
+        rec.m_bw = New BinaryWriter(ms)
+        g_MacroManager.SetActRecorder(rec)
+        g_MacroManager.SetMode(CMacroManager.EMode.Recording)
+        DoActs()
+        g_MacroManager.SetActRecorder(Nothing)
+        ms.Position = 0
+        Return ms
+    End Function
+
+    ''' <summary>
     ''' F8 pressed on a named combo's list records the combo's state as a check state, the same
     ''' state the combo answers with when the act is played back to it.
     ''' </summary>
@@ -180,18 +195,11 @@ Public Class MacroTests
         cbo.Items.Add("apple")
         cbo.Items.Add("pear")
         cbo.SetWinName("ComboT")
-        Dim rec As New CFileRecorder
-        Dim ms As New MemoryStream
-        rec.m_bw = New BinaryWriter(ms)
-        g_MacroManager.SetActRecorder(rec)
-        g_MacroManager.SetMode(CMacroManager.EMode.Recording)
         Dim menu As Object = GetType(IXTETO.UI_General.CComboBox).GetProperty("m_menu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(cbo)
-        Assert.True(CBool(menu.GetType().GetMethod("ProcessCmdKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu, New Object() {New System.Windows.Forms.Message, Keys.F8})))
-        g_MacroManager.SetActRecorder(Nothing)
+        Dim ms As MemoryStream = Record(Sub() Assert.True(CBool(menu.GetType().GetMethod("ProcessCmdKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu, New Object() {New System.Windows.Forms.Message, Keys.F8}))))
         cbo.ClearWinName()
 
         ' A window change held from an earlier test may come first.
-        ms.Position = 0
         Dim br As New BinaryReader(ms)
         Dim act As CActt = Nothing
         Do While ms.Position < ms.Length
@@ -230,17 +238,10 @@ Public Class MacroTests
     ''' master does; each must be acknowledged with ''.
     ''' </summary>
     Private Shared Sub RecordAndPlayBack(ByVal sTarget As String, ByVal DoActs As Action, ByVal Reset As Action)
-        Dim rec As New CFileRecorder
-        Dim ms As New MemoryStream
-        rec.m_bw = New BinaryWriter(ms)
-        g_MacroManager.SetActRecorder(rec)
-        g_MacroManager.SetMode(CMacroManager.EMode.Recording)
-        DoActs()
-        g_MacroManager.SetActRecorder(Nothing)
+        Dim ms As MemoryStream = Record(DoActs)
         Reset()
         g_MacroManager.SetMode(CMacroManager.EMode.Playback)
         modReceiver.StartRecieveing()
-        ms.Position = 0
         Dim br As New BinaryReader(ms)
         Dim id As Integer = 1
         Do While ms.Position < ms.Length
