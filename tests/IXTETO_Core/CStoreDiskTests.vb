@@ -68,7 +68,8 @@ Public Class CStoreDiskTests
 
     ''' <summary>
     ''' Answers the restore dialogs as a user would: picks the first backup listed, then confirms
-    ''' each message box. Notes the number of backups listed and every message shown.
+    ''' each message box. Notes the number of backups listed and every message shown. In Auto
+    ''' Backup Options it notes the database's box, text and tick, and switches the tick.
     ''' </summary>
     Private Function AnswerDialogs() As Timer
         Dim t As New Timer With {.Interval = 100}
@@ -81,6 +82,9 @@ Public Class CStoreDiskTests
                                                CType(c, CListBox).SelectedIndex = 0
                                            ElseIf TypeOf c Is Label AndAlso TypeOf f Is UI_General.WGenericDlg_MsgBox AndAlso c.Text <> "" Then
                                                m_zShown.Add(c.Text)
+                                           ElseIf c.Name = "c_cbNotParticipating" Then
+                                               m_zShown.Add(c.Text & " " & CType(c, UI_General.CCheckBox).Checked.ToString)
+                                               CType(c, UI_General.CCheckBox).Checked = Not CType(c, UI_General.CCheckBox).Checked
                                            End If
                                        Next
                                        CType(f, UI_General.WGenericDlg).DoOkClicked()
@@ -144,6 +148,20 @@ Public Class CStoreDiskTests
         End Using
         Assert.Contains("No backups are available.", m_zShown)
         Assert.Equal("row 1=100;", ReadRows(store))
+        store.LogOffAndDisconect_val(EVolume.Quiet)
+    End Sub
+
+    <Fact>
+    Public Sub AutoBackupOptionsTickShowsAndSetsThisMachinesParticipation()
+        Dim store As CStore = CreateStore("TestDb")
+        m_wMain.m_BackUpManager.p_bIsLocalMachineParticipatingInAuotBackup = True
+        Using AnswerDialogs()
+            m_wMain.Cmd_BackupOptions()
+            Assert.False(m_wMain.m_BackUpManager.p_bIsLocalMachineParticipatingInAuotBackup)
+            m_wMain.Cmd_BackupOptions()
+        End Using
+        Assert.Equal({"Automatic backup enabled for database - 'TestDb' True", "Automatic backup enabled for database - 'TestDb' False"}, m_zShown)
+        Assert.True(m_wMain.m_BackUpManager.p_bIsLocalMachineParticipatingInAuotBackup)
         store.LogOffAndDisconect_val(EVolume.Quiet)
     End Sub
 
