@@ -294,4 +294,26 @@ Public Class MacroTests
         btn.ClearWinName()
         Assert.Equal(1, iClicks)
     End Sub
+
+    ''' <summary>
+    ''' A retitled tab's page, such as a renamed table's, is named after its new title, so a click
+    ''' in a new page with the old title plays back into the new page.
+    ''' </summary>
+    <Fact>
+    Public Sub RetitledTabPageTakesItsNewName()
+        modTestApp.InitAppData()
+        Dim tabs As New IXTETO.UI_Tabbed.WTabs
+        tabs.SetWinName("TabsT")
+        Dim pnlRenamed As New IXTETO.UI_General.CPanel
+        tabs.AddTabWithKey(pnlRenamed, "Animals", "12").EnsureTitle("Cats")
+        Dim pnlNew As New IXTETO.UI_General.CPanel
+        tabs.AddTabWithKey(pnlNew, "Animals", "13")
+        Dim zClicked As New List(Of String)
+        AddHandler pnlRenamed.Click, Sub() zClicked.Add("Cats")
+        AddHandler pnlNew.Click, Sub() zClicked.Add("Animals")
+        RecordAndPlayBack("TabsT.Animals", Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pnlNew, {EventArgs.Empty}), Sub() zClicked.Clear())
+        Assert.True(g_MacroManager.IsWinRegistered("TabsT.Cats"))
+        tabs.ClearWinName()
+        Assert.Equal({"Animals"}, zClicked)
+    End Sub
 End Class

@@ -58,12 +58,14 @@ Namespace UI_Tabbed
         End Sub
 
         ''' <summary>
-        ''' A changed title is redrawn at the parent's next layout. An empty one (a table's tab not
-        ''' yet shown has no name) leaves the title the tab was made with.
+        ''' A changed title is redrawn at the parent's next layout, and in a WTabs the page is named
+        ''' again after it. An empty one (a table's tab not yet shown has no name) leaves the title
+        ''' the tab was made with.
         ''' </summary>
         Friend Sub EnsureTitle(ByVal sTitle As String)
             If sTitle <> "" AndAlso m_sTitle <> sTitle Then
                 m_sTitle = sTitle
+                If TypeOf m_tabsParent Is WTabs Then DirectCast(m_tabsParent, WTabs).RenameTabWin(Me)
                 If m_tabsParent IsNot Nothing Then
                     m_tabsParent.Reformat()
                     m_tabsParent.Invalidate()

@@ -56,6 +56,14 @@ Namespace UI_Tabbed
             If p_sWinName <> "" AndAlso TypeOf t.p_control Is UI_General.IWinName Then DirectCast(t.p_control, UI_General.IWinName).SetWinName(p_sWinName & "." & t.p_sTitle)
         End Sub
 
+        ''' <summary>
+        ''' A retitled tab's page gives up its old name and is named after the new title.
+        ''' </summary>
+        Friend Sub RenameTabWin(ByVal t As WTab)
+            If TypeOf t.p_control Is UI_General.IWinName Then DirectCast(t.p_control, UI_General.IWinName).ClearWinName()
+            SetTabWinName(t)
+        End Sub
+
         Public Overrides Sub SetWinName(ByVal sWinName As String)
             MyBase.SetWinName(sWinName)
             For Each t As WTab In p_zTabs
