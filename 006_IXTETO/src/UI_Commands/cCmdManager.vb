@@ -306,7 +306,9 @@ Friend Class CToolBar
         Me.Divider = False
         Me.ImageList = il
         m_sId = sId
-
+        ' A click leaves the focus where it is, as a Windows tool bar does: under Mono the bar took it,
+        ' and the control whose commands it shows lost it and hid the bar before the click landed.
+        SetStyle(ControlStyles.Selectable, False)
 
     End Sub
 
