@@ -265,6 +265,22 @@ Public Class TableGridTests
     End Sub
 
     <Fact>
+    Public Sub ColumnFiltersButtonClickedWithTheMouseDeploysTheFilters()
+        Using AnswerDialogs()
+            Dim eg As WElementGrid = Connect()
+            ' A press and release on the button, as Mono's message loop delivers them to the bar.
+            Dim tb As ToolBar = CType(eg.m_CmdManager_Reposatory.GetCmdManager("ElementGrid").GetToolBar(), ToolBar)
+            Dim r As Rectangle = tb.Buttons.Cast(Of ToolBarButton)().First(Function(b) b.ToolTipText = "Column Filters").Rectangle
+            For Each iMsg As Integer In {&H201, &H202} ' WM_LBUTTONDOWN, WM_LBUTTONUP at the button's centre
+                GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(tb, {Message.Create(tb.Handle, iMsg, New IntPtr(1), New IntPtr((r.Y + r.Height \ 2) << 16 Or (r.X + r.Width \ 2)))})
+            Next
+            Assert.True(eg.p_IsColumnFiltersDeployed)
+            Assert.True(eg.ContainsFocus)
+            CloseMain()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SelectAllCopyPasteUndoAndRedo()
         Using AnswerDialogs()
             Dim eg As WElementGrid = Connect()
