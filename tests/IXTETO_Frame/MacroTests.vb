@@ -185,17 +185,26 @@ Public Class MacroTests
     End Function
 
     ''' <summary>
-    ''' F8 pressed on a named combo's list records the combo's state as a check state, the same
-    ''' state the combo answers with when the act is played back to it.
+    ''' A combo named "ComboT" holding "apple" and "pear"; menu is its drop-down list.
     ''' </summary>
-    <Fact>
-    Public Sub F8OnDropDownListRecordsCheckState()
+    Private Shared Function NamedCombo(ByRef menu As Object) As IXTETO.UI_General.CComboBox
         modTestApp.InitAppData()
         Dim cbo As New IXTETO.UI_General.CComboBox
         cbo.Items.Add("apple")
         cbo.Items.Add("pear")
         cbo.SetWinName("ComboT")
-        Dim menu As Object = GetType(IXTETO.UI_General.CComboBox).GetProperty("m_menu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(cbo)
+        menu = GetType(IXTETO.UI_General.CComboBox).GetProperty("m_menu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(cbo)
+        Return cbo
+    End Function
+
+    ''' <summary>
+    ''' F8 pressed on a named combo's list records the combo's state as a check state, the same
+    ''' state the combo answers with when the act is played back to it.
+    ''' </summary>
+    <Fact>
+    Public Sub F8OnDropDownListRecordsCheckState()
+        Dim menu As Object = Nothing
+        Dim cbo As IXTETO.UI_General.CComboBox = NamedCombo(menu)
         Dim ms As MemoryStream = Record(Sub() Assert.True(CBool(menu.GetType().GetMethod("ProcessCmdKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu, New Object() {New System.Windows.Forms.Message, Keys.F8}))))
         cbo.ClearWinName()
 
@@ -258,12 +267,8 @@ Public Class MacroTests
     ''' </summary>
     <Fact>
     Public Sub ListPickPlaysBack()
-        modTestApp.InitAppData()
-        Dim cbo As New IXTETO.UI_General.CComboBox
-        cbo.Items.Add("apple")
-        cbo.Items.Add("pear")
-        cbo.SetWinName("ComboT")
-        Dim menu As Object = GetType(IXTETO.UI_General.CComboBox).GetProperty("m_menu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(cbo)
+        Dim menu As Object = Nothing
+        Dim cbo As IXTETO.UI_General.CComboBox = NamedCombo(menu)
         Dim list As Control = menu.GetType().GetProperty("m_listbox", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(menu)
         RecordAndPlayBack("ComboT.m_menu.list", Sub()
                                                     CType(list, IXTETO.general.CListBox).SelectedIndex = 1

@@ -56,13 +56,30 @@ Public Class WMyRtfTests
         Return pt
     End Function
 
+    ''' <summary>
+    ''' An editor filling the form f, which is shown.
+    ''' </summary>
+    Private Shared Function ShownRtf(ByVal f As Form) As WMyRtf
+        Dim rtf As New WMyRtf With {.Dock = DockStyle.Fill}
+        f.Controls.Add(rtf)
+        f.Show()
+        Return rtf
+    End Function
+
+    ''' <summary>
+    ''' A press at ptFrom, a move to ptTo with the left button held, and a release there.
+    ''' </summary>
+    Private Shared Sub SweepWithMouse(ByVal tree As CTree, ByVal ptFrom As Point, ByVal ptTo As Point)
+        Raise(tree, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, ptFrom.X, ptFrom.Y, 0))
+        Raise(tree, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, ptTo.X, ptTo.Y, 0))
+        Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, ptTo.X, ptTo.Y, 0))
+    End Sub
+
     <Fact>
     Public Sub TypedTextAndASweptWordMadeBoldAreKept()
         InitAppData()
         Dim f As New Form With {.Width = 500, .Height = 300}
-        Dim rtf As New WMyRtf With {.Dock = DockStyle.Fill}
-        f.Controls.Add(rtf)
-        f.Show()
+        Dim rtf As WMyRtf = ShownRtf(f)
         rtf.p_PlainText = ""
         Dim tree As CTree = TreeOf(rtf)
         Dim ptStart As Point = PointAtCe(tree, 0, 0)
@@ -82,9 +99,7 @@ Public Class WMyRtfTests
         ' a sweep over "two" selects it, and Bold acts on the selection
         Dim ptFrom As Point = PointAtCe(tree, 0, 4)
         Dim ptTo As Point = PointAtCe(tree, 0, 7)
-        Raise(tree, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, ptFrom.X, ptFrom.Y, 0))
-        Raise(tree, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, ptTo.X, ptTo.Y, 0))
-        Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, ptTo.X, ptTo.Y, 0))
+        SweepWithMouse(tree, ptFrom, ptTo)
         Assert.Equal(CTree.ESelType.Content, tree.GetSelectionType())
         rtf.AlterSelectionPropertiesWithRecord(New ObjectModel.Collection(Of CPropertyValue)({New CPropertyValue("Bold", True)}))
 
@@ -108,18 +123,14 @@ Public Class WMyRtfTests
     Public Sub ASweepFromTheEndOfAFormattedRunKeepsTheText()
         InitAppData()
         Dim f As New Form With {.Width = 500, .Height = 300}
-        Dim rtf As New WMyRtf With {.Dock = DockStyle.Fill}
-        f.Controls.Add(rtf)
-        f.Show()
+        Dim rtf As WMyRtf = ShownRtf(f)
         rtf.p_PlainText = "bold italic."
         Dim tree As CTree = TreeOf(rtf)
         For Each sweep As Object() In {New Object() {0, 4, "Bold", 0}, New Object() {4, 10, "Italics", -2}}
             Dim ptFrom As Point = PointAtCe(tree, 0, sweep(0))
             ptFrom.Offset(sweep(3), 0)
             Dim ptTo As Point = PointAtCe(tree, 0, sweep(1))
-            Raise(tree, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, ptFrom.X, ptFrom.Y, 0))
-            Raise(tree, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, ptTo.X, ptTo.Y, 0))
-            Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, ptTo.X, ptTo.Y, 0))
+            SweepWithMouse(tree, ptFrom, ptTo)
             rtf.AlterSelectionPropertiesWithRecord(New ObjectModel.Collection(Of CPropertyValue)({New CPropertyValue(sweep(2), True)}))
         Next
 
@@ -143,16 +154,12 @@ Public Class WMyRtfTests
     Public Sub InAPageTheEditorKeepsItsSelectionItsReturnAndItsSpaces()
         InitAppData()
         Dim f As New Form With {.Width = 500, .Height = 300}
-        Dim rtf As New WMyRtf With {.Dock = DockStyle.Fill}
-        f.Controls.Add(rtf)
-        f.Show()
+        Dim rtf As WMyRtf = ShownRtf(f)
         rtf.p_PlainText = "one two"
         Dim tree As CTree = TreeOf(rtf)
         Dim ptFrom As Point = PointAtCe(tree, 0, 4)
         Dim ptTo As Point = PointAtCe(tree, 0, 7)
-        Raise(tree, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, ptFrom.X, ptFrom.Y, 0))
-        Raise(tree, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, ptTo.X, ptTo.Y, 0))
-        Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, ptTo.X, ptTo.Y, 0))
+        SweepWithMouse(tree, ptFrom, ptTo)
         Raise(tree, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, ptFrom.X, ptFrom.Y, 0))
         Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, ptFrom.X, ptFrom.Y, 0))
         Assert.Equal(CTree.ESelType.Content, tree.GetSelectionType())
