@@ -81,9 +81,9 @@ Public Class WTutorial
         If Not sTutorialFile Is Nothing Then
             Dim iLastSlash As Integer
 
-            ' The directory is everything before the last backslash, so "C:\t\a.txt" gives "C:\t".
-            ' With no backslash, the previous directory is kept.
-            iLastSlash = sTutorialFile.LastIndexOf("\"c)
+            ' The directory is everything before the last separator ("\" or "/"), so "C:\t\a.txt"
+            ' gives "C:\t". With no separator, the previous directory is kept.
+            iLastSlash = sTutorialFile.LastIndexOfAny({"\"c, "/"c})
             If iLastSlash >= 0 Then
                 m_sTutorialDir = sTutorialFile.Substring(0, iLastSlash)
                 c_step.SetTutorialDir(m_sTutorialDir)

@@ -533,7 +533,7 @@ Namespace UI_Step
                                 Dim sPathImg As String = ""
                                 Dim iWidth As Integer = 0
                                 BreakDownImgDesc(sText, sPathImg, iWidth)
-                                If stepPara.LoadWithImg(m_desc.m_sDir & "\" & sPathImg, iWidth, EPicAlign.Middle) Then
+                                If stepPara.LoadWithImg(IO.Path.Combine(m_desc.m_sDir, sPathImg), iWidth, EPicAlign.Middle) Then
                                     AddPara(m_zStepParas, stepPara, sTitle)
                                 End If
                             End If
@@ -564,7 +564,7 @@ Namespace UI_Step
                             Dim iWidth As Integer = 0
                             BreakDownImgDesc(sText, sPathImg, iWidth)
 
-                            stepPara.LoadWithImg(m_desc.m_sDir & "\" & sPathImg, iWidth, EPicAlign.Left)
+                            stepPara.LoadWithImg(IO.Path.Combine(m_desc.m_sDir, sPathImg), iWidth, EPicAlign.Left)
                             ' Collect lines until *e or the end of the lines. Untagged lines join
                             ' the paragraph and other tags inside are dropped. A blank line
                             ' becomes " " so it still takes a row.
