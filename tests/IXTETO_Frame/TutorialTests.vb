@@ -47,6 +47,31 @@ Public Class TutorialTests
     End Sub
 
     ''' <summary>
+    ''' A page's *i picture and *p picture beside the tutorial file are shown, with the file given
+    ''' with "/" (as the main program gives it) and with "\".
+    ''' </summary>
+    <Fact>
+    Public Sub PicturesBesideTutorialShown()
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "IXTETO_Tut_" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(sDir)
+        Using bmp As New Bitmap(80, 80)
+            Graphics.FromImage(bmp).Clear(Color.Black)
+            bmp.Save(IO.Path.Combine(sDir, "wheel.png"), Imaging.ImageFormat.Png)
+        End Using
+        IO.File.WriteAllLines(IO.Path.Combine(sDir, "bike.txt"), {"Bike", "none", "", "*s Wheel", "*i wheel.png", "*s Frame", "*p wheel.png", "Beside it.", "*e"})
+        For Each sFile As String In {sDir & "/bike.txt", sDir & "\bike.txt"}
+            Using w As New WTutorial
+                w.Show()
+                w.LoadTutorial(sFile)
+                Dim stepView As WStep = CType(w.Controls.Find("c_pnlStep", True)(0).Controls(0), WStep)
+                Assert.True(DarkPixels(stepView) > 1000, sFile & " *i")
+                CType(w.Controls.Find("c_btnNext", True)(0), Button).PerformClick()
+                Assert.True(DarkPixels(stepView) > 1000, sFile & " *p")
+            End Using
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Clicking a "{text#target}" link in a page raises Event_OnLink with its target.
     ''' </summary>
     Private Class CStepClicked : Inherits WStep
