@@ -331,4 +331,21 @@ Public Class TableGridTests
             CloseMain()
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CellTypedAfterCollectingTheGarbageIsKept()
+        Using AnswerDialogs()
+            Dim eg As WElementGrid = Connect()
+            ' Tools > Collect the Garbage, then Apple's Qty is typed and the edit moves down.
+            m_w.DoCommand_Val("Tools", CInt(GenericUI.WMain.ECmdsTools.GarbageCollect), Nothing)
+            eg.StartCellEdit(1, 0)
+            Dim tb As UI_General.CText = FindDescendants(eg).OfType(Of UI_General.CText)().First()
+            tb.Text = "4"
+            eg.StartCellEdit(1, 1)
+            Assert.Equal("Apple 4;Banana 5;Cherry 7;", Rows(eg))
+            eg = Reconnect()
+            Assert.Equal("Apple 4;Banana 5;Cherry 7;", Rows(eg))
+            CloseMain()
+        End Using
+    End Sub
 End Class

@@ -109,6 +109,8 @@ End Sub
 Public Overridable Function Update_try(ByVal ua As CUpdateArgs) As general.ETryOpenResult
 Update_try = general.ETryOpenResult.OK
 End Function
+Public Overridable Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As CUpdateArgs)
+End Sub
 Friend Sub SetCmdManamgerReposotory(ByVal cmr As CCmdManager_Repository) Implements ITab.SetCmdManamgerReposotory
 m_cmr = cmr
 ' Subclasses react to the new repository in Event_CmrSet, which runs only after m_cmr is set.

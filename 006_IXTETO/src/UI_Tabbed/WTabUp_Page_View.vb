@@ -585,6 +585,10 @@ Partial Friend Class WTabUp_Page_View
 		Return toResult
 	End Function
 	
+	Public Overrides Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As CUpdateArgs)
+		If (Not m_sheet Is Nothing) Then m_sheet.MarkNonGarbage(idGarbageCollectionCycle)
+	End Sub
+	
 	''' <summary>
 	''' The sheet may be created after the page was named, so the name is applied again. A command
 	''' manager set later arrives through Event_CmrSet.

@@ -221,6 +221,10 @@ Partial Friend Class WTabUp_RootTable
         End If
     End Function
 
+    Public Overrides Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As calc.CUpdateArgs)
+        If m_tablet IsNot Nothing Then m_tablet.MarkNonGarbage(idGarbageCollectionCycle)
+    End Sub
+
     Public ReadOnly Property p_etContext() As Element.CElementType
         Get
             If m_store IsNot Nothing Then

@@ -669,6 +669,11 @@ Namespace UI_Tabbed
 
     End Function
 
+    Public Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As calc.CUpdateArgs)
+      If m_ListSheet IsNot Nothing Then m_ListSheet.MarkNonGarbage(idGarbageCollectionCycle)
+      If m_tabs IsNot Nothing Then m_tabs.MarkNonGarbage(idGarbageCollectionCycle)
+    End Sub
+
     Public Sub SetTabsToNothing()
       ClearWinName_Tabs()
       ' Names are cleared before the tabs are torn down and disposed.

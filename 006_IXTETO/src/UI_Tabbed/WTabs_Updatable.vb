@@ -208,6 +208,10 @@ Namespace UI_Tabbed
             Return Nothing
         End Function
         Public Sub MarkNonGarbage(ByVal idGarbageCollectionCycle As calc.CUpdateArgs) Implements UI_General.ISheetControl.MarkNonGarbage
+            ' Every tab is marked, shown or not, so no tab's rows are disposed of under it.
+            For Each t As WTab In p_zTabs
+                If IsSubClass(t.p_control, GetType(WTabUp)) Then DirectCast(t.p_control, WTabUp).MarkNonGarbage(idGarbageCollectionCycle)
+            Next
         End Sub
         Public ReadOnly Property p_bIsPrintable() As Boolean Implements UI_General.ISheetControl.p_bIsPrintable
             Get
