@@ -166,6 +166,19 @@ Public Class CStoreDiskTests
     End Sub
 
     <Fact>
+    Public Sub ADatabaseMadeAfterABackedUpOneGetsItsAutomaticBackupAtLogOff()
+        Dim store As CStore = CreateStore("P1")
+        m_wMain.m_BackUpManager.p_bIsLocalMachineParticipatingInAuotBackup = True
+        Using AnswerDialogs()
+            m_wMain.Cmd_BackupNow()
+        End Using
+        Assert.True(store.CreateNewDatabase_Att(store.p_DbLocator.m_GrandPath, "P2", Nothing, EUserFeedBack.Quiet, "User1", EAutoLogonType.Silent))
+        Assert.Equal(EOpenResult.OK, store.LogOff_val())
+        Assert.Equal(1, store.p_DbInfo.p_Backup_Latest_id)
+        store.DisconnectFromDb_Val(EVolume.Quiet)
+    End Sub
+
+    <Fact>
     Public Sub OpeningAMissingDatabaseFailsWithoutWaiting()
         Dim store As CStore = CreateStore("TestDb")
         Dim DbLocator As CDbLocator = store.p_DbLocator

@@ -2817,6 +2817,7 @@ Namespace GenericUI
             NoRootReview()
             CloseScratch()
             Me.SetDisconnectedSheetHelpPanel()
+            m_BackUpManager.Event_Disconnected()
 
         End Sub
 
