@@ -174,6 +174,60 @@ Public Class WMyRtfTests
         f.Close()
     End Sub
 
+    ''' <summary>
+    ''' In the main window, the document text's Insert Picture and Insert Hyperlink are clicked
+    ''' with the mouse on the tool bar, where it finds them beside the formatting bar, and each
+    ''' opens its dialog and inserts a picture and a link.
+    ''' </summary>
+    <Fact>
+    Public Sub InsertPictureAndHyperlinkClickedOnTheToolBarInsertThem()
+        Dim sPng As String = IO.Path.Combine(InitAppData(), "dot.png")
+        Using bmp As New Bitmap(4, 4)
+            bmp.Save(sPng, Imaging.ImageFormat.Png)
+        End Using
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                   If TypeOf f Is IXTETO.WActivationOptionsDlg Then
+                                       f.BeginInvoke(New Action(AddressOf CType(f, IXTETO.WActivationOptionsDlg).c_btnContinue.PerformClick))
+                                   ElseIf TypeOf f Is IXTETO.UI_General.WGenericDlg_HyperLinkPicker Then
+                                       For Each tb As TextBox In FindDescendants(f).OfType(Of TextBox)() ' its text and its link
+                                           tb.Text = "http://example.com/"
+                                       Next
+                                       CType(f, IXTETO.UI_General.WGenericDlg).DoOkClicked()
+                                   ElseIf f.Modal AndAlso f.AcceptButton IsNot Nothing Then ' the file dialog
+                                       FindDescendants(f).OfType(Of ComboBox).First(Function(cb) cb.DropDownStyle = ComboBoxStyle.DropDown).Text = sPng
+                                       f.AcceptButton.PerformClick()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Dim w As New IXTETO.GenericUI.WMain
+        w.Show()
+        Dim cmr As IXTETO.UI_Commands.CCmdManager_Repository = CType(GetType(IXTETO.GenericUI.WMain).GetProperty("m_CmdManager_Reposatory", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(w), IXTETO.UI_Commands.CCmdManager_Repository)
+        Dim editor As New IXTETO.UI_DocText.CRichTextEditor(w.g_store) With {.Dock = DockStyle.Bottom}
+        editor.SetCmdManamgerReposotory(cmr)
+        w.Controls.Add(editor)
+        Dim rtf As WMyRtf = FindDescendants(editor).OfType(Of WMyRtf).First()
+        rtf.p_PlainText = ""
+        Assert.True(editor.MyFocus())
+
+        ' a press and release go to the bar the mouse finds at the button's centre, as X delivers them
+        Dim tb2 As ToolBar = CType(cmr.GetCmdManager("RTF2").GetToolBar(), ToolBar)
+        For Each sTip As String In {"Insert Picture", "Insert Hyperlink"}
+            Dim r As Rectangle = tb2.Buttons.Cast(Of ToolBarButton)().First(Function(b) b.ToolTipText = sTip).Rectangle
+            Dim ptScreen As Point = tb2.PointToScreen(New Point(r.X + r.Width \ 2, r.Y + r.Height \ 2))
+            Dim cHit As Control = w.c_toolbar.GetChildAtPoint(w.c_toolbar.PointToClient(ptScreen), GetChildAtPointSkip.Invisible)
+            Dim pt As Point = cHit.PointToClient(ptScreen)
+            For Each iMsg As Integer In {&H201, &H202} ' WM_LBUTTONDOWN, WM_LBUTTONUP
+                GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(cHit, {Message.Create(cHit.Handle, iMsg, New IntPtr(1), New IntPtr(pt.Y << 16 Or pt.X))})
+            Next
+        Next
+        t.Dispose()
+        w.Close()
+        Assert.Equal("Picture" & "http://example.com/", rtf.p_PlainText)
+    End Sub
+
     <Fact>
     Public Sub SaveAndReadBinary()
         InitAppData()

@@ -120,8 +120,8 @@ Friend Class WToolBarWindow
                 m_zGroups.Add(g, sGroup)
 
             End If
-            ' All members of a group share one slot as wide as the widest member. The width is
-            ' taken at registration time only.
+            ' All members of a group share one slot as wide as the widest member. ReformatToolbars
+            ' takes the width again, as the members are when laid out.
             If g.m_iWidth < tb.p_Control.Width Then
                 g.m_iWidth = tb.p_Control.Width
             End If
@@ -215,6 +215,12 @@ Friend Class WToolBarWindow
                 If iX > Me.Width Then iX = 0 : iY += iYStep
 
             End If
+        Next
+
+        ' Group members are measured again here: a tool bar grows after its registration, once it
+        ' lays its buttons out.
+        For Each o As CTBloc In m_zTBlocs
+            If o.m_Group IsNot Nothing AndAlso o.m_Group.m_iWidth < o.m_tb.p_Control.Width Then o.m_Group.m_iWidth = o.m_tb.p_Control.Width
         Next
 
         For Each g As CGroup In m_zGroups
