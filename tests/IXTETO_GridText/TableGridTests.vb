@@ -53,23 +53,31 @@ Public Class TableGridTests
         m_w.Show()
         Dim store As CStore = m_w.g_store
         Assert.True(store.CreateNewDatabase_Att(New Storage.CGrandPath(m_sFolder & "/", Storage.EStorage.Disk), "Fruit", Nothing, EUserFeedBack.Quiet, Environment.UserName, EAutoLogonType.Silent))
-        Dim sError As String = ""
         Dim ddi As New CDataDictionaryImg(store.p_dd, store.m_dbs)
         Dim etiRow As CElementTypeImg = ddi.AddElementTypeDefImg(New CElementTypeImg("Fruit", k_uidRow))
         etiRow.p_bIsCommitable = True
         etiRow.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("Name", calc.EDataType.Str, 32), 1))
         etiRow.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("Qty", calc.EDataType.Int), 2))
-        ddi.p_ElementTypeDefImg(modNodes.k_uidEt_UserObjectRoot).AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("Fruits", calc.EDataType.CompRefCol, etiRow), 98001))
+        AddTable(ddi, "Fruits", 98001, {"Apple=3", "Banana=5", "Cherry=7"})
+        Return Reconnect()
+    End Function
+
+    ''' <summary>
+    ''' Adds the table sTable of Fruit rows, each given as "Name=Qty", with the design ddi.
+    ''' </summary>
+    Private Sub AddTable(ByVal ddi As CDataDictionaryImg, ByVal sTable As String, ByVal fid As Integer, ByVal zRows As String())
+        Dim store As CStore = m_w.g_store
+        Dim sError As String = ""
+        ddi.p_ElementTypeDefImg(modNodes.k_uidEt_UserObjectRoot).AddFieldDefImg(New CFieldDefImg(New CFieldDescImg(sTable, calc.EDataType.CompRefCol, ddi.p_ElementTypeDefImg(k_uidRow)), fid))
         Assert.Equal(EOpenResult.OK, store.m_dbs.ChangeDataDesign_val(ddi, CDataBase.EWithValidation.Yes, sError))
         Dim idSession As Integer = store.m_dbs.StartWriteSession(True)
-        For Each sRow As String In {"Apple=3", "Banana=5", "Cherry=7"}
-            Dim eRow As CElement = store.p_eUserObjectRoot.CreateNewChildElement_AW(store.p_dd.GetElementType(k_uidRow), "Fruits", -999)
+        For Each sRow As String In zRows
+            Dim eRow As CElement = store.p_eUserObjectRoot.CreateNewChildElement_AW(store.p_dd.GetElementType(k_uidRow), sTable, -999)
             eRow.p_fval_str("Name") = sRow.Split("="c)(0)
             eRow.p_fval_int64("Qty") = CLng(sRow.Split("="c)(1))
         Next
         Assert.True(store.m_dbs.EndWriteSession(idSession))
-        Return Reconnect()
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Disconnects and connects again from the System menu, and gives focus to the table.
@@ -260,6 +268,41 @@ Public Class TableGridTests
             SetQty(eg, 1, 1)
             Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.ReapplyFilters))
             Assert.Equal("Apple 9;", Rows(eg))
+            CloseMain()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A table not shown at connect shows its saved sort (Qty, then Name, both descending) and
+    ''' filter (Name &gt; "B") in its rows when its tab is first clicked, and prints them so.
+    ''' </summary>
+    <Fact>
+    Public Sub ATableFirstShownAfterReconnectingShowsAndPrintsItsSavedSortAndFilter()
+        Using AnswerDialogs()
+            Connect()
+            Dim store As CStore = m_w.g_store
+            AddTable(New CDataDictionaryImg(store.p_dd, store.m_dbs), "Nuts", 98002, {"Pecan=2", "Almond=5", "Walnut=2", "Cashew=5", "Brazil=2"})
+            Dim ShowNuts = Function() As WElementGrid
+                               Dim root As UI_Tabbed.WTabs_Updatable_Bound_Root = FindDescendants(m_w).OfType(Of UI_Tabbed.WTabs_Updatable_Bound_Root)().First()
+                               root.SelectTab(root.GetTabByName("Nuts"))
+                               Dim egNuts As WElementGrid = FindDescendants(root.p_SelectedTab.p_control).OfType(Of WElementGrid)().First()
+                               Assert.True(FocusOn(egNuts))
+                               Return egNuts
+                           End Function
+            Dim eg As WElementGrid = ShowNuts()
+            Dim wg As WGrid = eg.Controls.OfType(Of WGrid)().First(Function(c) c.GetType Is GetType(WGrid))
+            ' the sort buttons of Name and then Qty: the last clicked sorts first
+            For Each iCol As Integer In {0, 1}
+                wg.p_col(iCol).m_ColEventRep.OnSortChanged(New CEventArgs_ColEvents(wg.p_col(iCol)))
+            Next
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.ColumnFilters))
+            eg.p_Col(0).SetFilter(New calc.CTermCalc(store, New calc.CTermPassThru(store), calc.EMathsOp.GrThan, New calc.CTermLiteral(store, "B")), ">B")
+            Assert.True(Run(eg, "ElementGrid", EFlatListToolBarindex.ReapplyFilters))
+            Assert.Equal("Cashew 5;Walnut 2;Pecan 2;Brazil 2;", Rows(eg))
+            Reconnect()
+            Assert.Equal("Cashew 5;Walnut 2;Pecan 2;Brazil 2;", Rows(ShowNuts()))
+            Dim shtPrint As UI_Clause.WSheet_List = CType(m_w.c_DbMain.MakeDocumentForPrinting(New Drawing.Printing.PrintDocument, 800), UI_Clause.WSheet_List)
+            Assert.Equal("Cashew 5;Walnut 2;Pecan 2;Brazil 2;", Rows(shtPrint.c_egPage))
             CloseMain()
         End Using
     End Sub

@@ -603,6 +603,8 @@ Namespace UI_Tabbed
           End If
         End If
         If eRes = IXTETO.general.ETryOpenResult.OK Then
+          ' Unloaded, as on the initial pass, so the update below filters and sorts by the view.
+          m_ListSheet.UnloadRows()
           eRes = ReviewTabletSettings_try()
         End If
         If eRes = IXTETO.general.ETryOpenResult.OK Then
