@@ -101,6 +101,7 @@ Public Class CLogTarget_Thread
 
     Public Overrides Function StartLogging(ByRef sError As String) As Boolean
         ClearLog()
+        Return True
     End Function
 
 End Class
