@@ -110,6 +110,8 @@ Class CContent_Clip
             m_sText = fMe.p_sText
             m_sClip = fMe.p_sClip
         End If
+
+        fMe.Dispose()
     End Sub
 
 End Class
