@@ -45,7 +45,7 @@ Namespace Datagrid
                         Case ENavDirection.Left
                             StartCellEdit(0, RowCursor)
                         Case ENavDirection.Right
-                            StartCellEdit(p_iNumColumns(EIncludeMinimzed.Yes) - 1, RowCursor)
+                            StartCellEdit(ColCount - 1, RowCursor)
                     End Select
                 End If
 

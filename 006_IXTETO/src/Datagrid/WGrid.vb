@@ -720,7 +720,7 @@ Partial Friend Class WGrid
                 End If
             Case IXTETO.UI_General.ENavType.Nd
                 If (IXTETO.general.modGeneral.FocusOn(p_parent)) Then
-                    p_parent.StartCellEdit(Me.p_iNumColumns - 1, iRow)
+                    p_parent.StartCellEdit(p_parent.GetLastNonMinimizedColumnIndex(), iRow)
                 End If
             Case IXTETO.UI_General.ENavType.MouseWheel
                 If (IXTETO.general.modGeneral.FocusOn(p_parent)) Then
