@@ -115,7 +115,10 @@ Partial Friend Class CItem_Old
         Me.p_RenderInfo.ClearFlags() ' bug 7249
         Dim sz As Size : GetSize(sz)
         Dim p As New Point(0, 0)
-        Return Not Me.m_renderer Is Nothing AndAlso m_renderer.OnMouseDown(e, Me.m_rowParent.m_gridParent.CreateGraphics(), p, sz, Me.p_RenderInfo)
+        If Me.m_renderer Is Nothing Then Return False
+        Using g As Graphics = Me.m_rowParent.m_gridParent.CreateGraphics()
+            Return m_renderer.OnMouseDown(e, g, p, sz, Me.p_RenderInfo)
+        End Using
     End Function
     ''' <summary>
     ''' Returns the default cursor when no renderer exists.
@@ -125,7 +128,9 @@ Partial Friend Class CItem_Old
         Dim sz As Size : GetSize(sz)
         Dim p As New Point(0, 0)
         If Not Me.m_renderer Is Nothing Then
-            Return Me.m_renderer.OnMouseMove(e, Me.m_rowParent.m_gridParent.CreateGraphics(), p, sz, Me.p_RenderInfo)
+            Using g As Graphics = Me.m_rowParent.m_gridParent.CreateGraphics()
+                Return Me.m_renderer.OnMouseMove(e, g, p, sz, Me.p_RenderInfo)
+            End Using
         End If
         Return Cursors.Default
     End Function
@@ -134,7 +139,9 @@ Partial Friend Class CItem_Old
         Dim sz As Size : GetSize(sz)
         Dim p As New Point(0, 0)
         If Not Me.m_renderer Is Nothing Then
-            Return Me.m_renderer.OnMouseUp(e, Me.m_rowParent.m_gridParent.CreateGraphics(), p, sz, Me.p_RenderInfo)
+            Using g As Graphics = Me.m_rowParent.m_gridParent.CreateGraphics()
+                Return Me.m_renderer.OnMouseUp(e, g, p, sz, Me.p_RenderInfo)
+            End Using
         End If
         Return Cursors.Default
     End Function
@@ -208,7 +215,7 @@ Partial Friend Class CItem_Old
             If Not Me.m_colParent Is Nothing AndAlso Not Me.m_colParent.p_bIsMinized Then
                 If Not Me.m_renderer Is Nothing Then
                     If RecalcNow = ERecalcNow.Yes And Me.m_colParent.m_pnl Is Nothing = False And (Me.m_renderer Is Nothing) = False AndAlso (Me.m_colParent.m_pnl.m_graphics Is Nothing = False And Not Me.m_colParent.m_pnl.p_RenderInfo Is Nothing = True) Then
-                        m_renderer.CalculatePreferedHeight(Me.m_colParent.m_pnl.m_graphics, Me.m_colParent.p_iWidth(CColumn.EWidthType.Aparrant), Me.m_colParent.m_pnl.p_RenderInfo)
+                        m_renderer.CalculatePreferedHeight(Me.m_colParent.m_pnl.m_graphics, Me.m_colParent.p_iWidth(CColumn.EWidthType.Aparrant) - (Me.m_colParent.p_iCellLeftMargin + m_colParent.p_iCellRightMargin), Me.m_colParent.m_pnl.p_RenderInfo)
                     End If
                     i = m_renderer.p_iPreferredHeight + Me.m_colParent.p_iCellTopMargin + Me.m_colParent.p_iCellBottomMargin
                 End If

@@ -106,12 +106,15 @@ Partial Friend MustInherit Class CItem 'represents the contents of one cell
     Friend Overridable Function OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs) As Boolean
         Me.p_RenderInfo.ClearFlags()
         ' Mouse handlers pass a cell-local origin of (0,0) and the full cell size with margins
-        ' included. Each call creates a new Graphics from the grid.
+        ' included. Each call creates a new Graphics from the grid and disposes it.
         Dim p As New Point(0, 0)
         Dim s As New Size
         GetSize(s)
         ' Without a renderer the mouse-down is reported as not handled.
-        Return Not m_renderer Is Nothing AndAlso m_renderer.OnMouseDown(e, m_rowParent.m_gridParent.CreateGraphics(), p, s, p_RenderInfo)
+        If m_renderer Is Nothing Then Return False
+        Using g As Graphics = m_rowParent.m_gridParent.CreateGraphics()
+            Return m_renderer.OnMouseDown(e, g, p, s, p_RenderInfo)
+        End Using
     End Function
     Friend Overridable Function OnMouseMove(ByVal e As IXTETO.general.CMouseState) As Windows.Forms.Cursor
         Me.p_RenderInfo.ClearFlags()
@@ -119,7 +122,9 @@ Partial Friend MustInherit Class CItem 'represents the contents of one cell
         Dim s As New Size
         GetSize(s)
         If Not m_renderer Is Nothing Then
-            Return m_renderer.OnMouseMove(e, m_rowParent.m_gridParent.CreateGraphics(), p, s, Me.p_RenderInfo)
+            Using g As Graphics = m_rowParent.m_gridParent.CreateGraphics()
+                Return m_renderer.OnMouseMove(e, g, p, s, Me.p_RenderInfo)
+            End Using
         End If
 
         Return Cursors.Default
@@ -131,7 +136,9 @@ Partial Friend MustInherit Class CItem 'represents the contents of one cell
         GetSize(s)
 
         If Not m_renderer Is Nothing Then
-            Return m_renderer.OnMouseUp(e, m_rowParent.m_gridParent.CreateGraphics(), p, s, Me.p_RenderInfo)
+            Using g As Graphics = m_rowParent.m_gridParent.CreateGraphics()
+                Return m_renderer.OnMouseUp(e, g, p, s, Me.p_RenderInfo)
+            End Using
         End If
         Return Cursors.Default
     End Function
@@ -200,7 +207,7 @@ Partial Friend MustInherit Class CItem 'represents the contents of one cell
                 ' Recalculates only when asked and the panel, its graphics and render info all
                 ' exist. Otherwise the renderer's last height is used.
                 If RecalcNow = ERecalcNow.Yes And Not m_colParent.m_pnl Is Nothing And Not m_renderer Is Nothing AndAlso (Not m_colParent.m_pnl.m_graphics Is Nothing And Not m_colParent.m_pnl.p_RenderInfo Is Nothing) Then
-                    m_renderer.CalculatePreferedHeight(m_colParent.m_pnl.m_graphics, m_colParent.p_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant), m_colParent.m_pnl.p_RenderInfo)
+                    m_renderer.CalculatePreferedHeight(m_colParent.m_pnl.m_graphics, m_colParent.p_iWidth(IXTETO.Datagrid.CColumn.EWidthType.Aparrant) - (m_colParent.p_iCellLeftMargin + m_colParent.p_iCellRightMargin), m_colParent.m_pnl.p_RenderInfo)
                 End If
                 ' Example: renderer height 16 plus top/bottom margins 2 and 2 gives 20. A
                 ' minimized column or a missing renderer gives 0.
