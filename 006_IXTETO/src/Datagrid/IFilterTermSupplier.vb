@@ -82,12 +82,13 @@ Partial Friend Class CFilterTermSupplier_CustomComparison
     ''' </summary>
     Public Overrides Function MakeTerm() As Boolean
         Dim bOK As Boolean = False
-        Dim wgd As WGenericDlg_ComparisonFilter = New WGenericDlg_ComparisonFilter(m_store, m_env, m_dtfilter)
-        wgd.ShowDialog(m_formParent)
-        If wgd.p_Result = IXTETO.UI_General.EGenericDlgResult.OK Then ' bug 16816
-            Me.SetTermAndName(wgd.p_termComparison, wgd.p_sTermName)
-            bOK = True
-        End If
+        Using wgd As WGenericDlg_ComparisonFilter = New WGenericDlg_ComparisonFilter(m_store, m_env, m_dtfilter)
+            wgd.ShowDialog(m_formParent)
+            If wgd.p_Result = IXTETO.UI_General.EGenericDlgResult.OK Then ' bug 16816
+                Me.SetTermAndName(wgd.p_termComparison, wgd.p_sTermName)
+                bOK = True
+            End If
+        End Using
         Return bOK
     End Function
 #End Region ' Methods 
