@@ -56,7 +56,7 @@ Namespace Datagrid
                             iPos += 1
                         End If
                     Case EMoveColumnDirection.ToEnd
-                        If iPos < m_zFilters.Count - 1 Then
+                        If iPos < m_zFilters.Count Then
                             m_zFilters.Remove(spid)
                             m_zFilters.Add(cf, spid)
                             iPos = m_zFilters.Count
@@ -302,9 +302,9 @@ Namespace Datagrid
             g_Log.Log("General", ell.Verbose, "cf.p_iPreferredHeight = " & DirectCast(cf, CComboBox).p_iPreferredHeight.ToString())
             cf.Height = DirectCast(cf, CComboBox).p_iPreferredHeight
             DirectCast(cf, CMargined).p_BorderStyle = BorderStyle.None
-            ' col.m_ind is a 1-based target position. An empty row or a position past the end
-            ' appends. Otherwise the filter is inserted before that index. A duplicate
-            ' p_sidPermanent makes Add throw.
+            ' col.m_ind is the column's zero-based index. An empty row or an index past the end
+            ' appends. Otherwise the filter is added after that 1-based position, so it sits at
+            ' the column's index. A duplicate p_sidPermanent makes Add throw.
             If m_zFilters.Count = 0 Or iInd > m_zFilters.Count Then
                 m_zFilters.Add(cf, col.p_sidPermanent)
             Else
