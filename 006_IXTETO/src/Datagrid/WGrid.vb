@@ -1378,7 +1378,9 @@ Partial Friend Class WGrid
     ''' </summary>
     Friend Sub AbortEdit()
         If Not m_colEdit Is Nothing Then
-            m_colEdit.AbortEdit(Me.CreateGraphics())
+            Using grAbort As Graphics = Me.CreateGraphics()
+                m_colEdit.AbortEdit(grAbort)
+            End Using
             m_colEdit = Nothing
         End If
 
@@ -2005,13 +2007,13 @@ Partial Friend Class WGrid
         m_datagridParent.ResumeDisplayUpdates(iCallingdisplayUpdateSuspensionCounter)
     End Sub
     ''' <summary>
-    ''' Drops the column resize and drag-select objects without finishing them, so no later mouse
-    ''' move continues either one.
+    ''' Drops the column resize, row resize and drag-select objects without finishing them, so no
+    ''' later mouse move continues any of them.
     ''' </summary>
     Friend Sub ClearMouseActivityStatusIndicators()
         g_ColResize = Nothing
         g_DragSelect = Nothing
-        g_DragSelect = Nothing
+        g_RowResize = Nothing
 
     End Sub
 
@@ -2565,10 +2567,10 @@ Partial Friend Class WGrid
         Me.CausesValidation = True
         'protected grid vars
         Me.p_bReadonly = Not ((i32Flags And EGridFlags.IsReadonly) = 0)
-        m_rectSelectCellBlock.Y = 1
-        m_rectSelectCellBlock.X = 2
-        m_rectSelectCellBlock.Width = 3
-        m_rectSelectCellBlock.Height = 4
+        m_rectSelectCellBlock.Y = 0
+        m_rectSelectCellBlock.X = 0
+        m_rectSelectCellBlock.Width = 0
+        m_rectSelectCellBlock.Height = 0
     End Sub
     ''' <summary>
     ''' The arguments are row then column, while Rectangle.Contains takes X as the column. For
@@ -2615,6 +2617,7 @@ Partial Friend Class WGrid
                     idatayTopT += row.m_iHeight
                     irow += 1
                 Next
+                gr.Dispose()
                 EnsureEditContorPosition()
                 Reformat()
                 Me.ResumeDisplayUpdates(IXTETO.general.EResumeAtZeroPolicy.Allways)
@@ -3280,7 +3283,9 @@ Partial Friend Class WGrid
         If offset = IXTETO.general.EOffset.Location Then
             g.TranslateTransform(Me.Location.X, Me.Location.Y, System.Drawing.Drawing2D.MatrixOrder.Prepend)
         End If
-        g.FillRectangle(New SolidBrush(Color.Blue), New Rectangle(0, 0, Me.Width, Me.Height))
+        Using brushRect As New SolidBrush(Color.Blue)
+            g.FillRectangle(brushRect, New Rectangle(0, 0, Me.Width, Me.Height))
+        End Using
         If offset = IXTETO.general.EOffset.Location Then
             g.TranslateTransform(-Me.Location.X, -Me.Location.Y, System.Drawing.Drawing2D.MatrixOrder.Prepend)
         End If
@@ -3510,6 +3515,14 @@ Partial Friend Class WGrid
             g.DrawLine(penDevider, 0, m_iHorizontalDeviderCursor, Me.Width, m_iHorizontalDeviderCursor)
         End If
         g.Clip = r
+        Penline.Dispose()
+        PenlineThick.Dispose()
+        PenSearchCursor.Dispose()
+        rFrozenClipRegion.Dispose()
+        rMoveableClipRegion.Dispose()
+        rGrid.Dispose()
+        rGridFirst.Dispose()
+        r.Dispose()
         If offset = IXTETO.general.EOffset.Location Then
             g.TranslateTransform(-Me.Location.X, -Me.Location.Y, System.Drawing.Drawing2D.MatrixOrder.Prepend)
         End If
