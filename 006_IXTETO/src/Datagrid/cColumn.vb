@@ -133,7 +133,7 @@ Friend Class CBtn_Sort
     End Sub
 
     ''' <summary>
-    ''' Hover preview: a blank button shows the Down image, and Down or Up keep their own image.
+    ''' Hover preview: a blank button shows the Down image, Down shows the Up image, and Up shows the Down image.
     ''' </summary>
     Protected Overrides Sub OnMouseEnter(ByVal eventargs As System.EventArgs)
         MyBase.OnMouseEnter(eventargs)
@@ -143,9 +143,9 @@ Friend Class CBtn_Sort
             Case ESortState.Blank
                 p_ImageIndex = g_iSortButtonImg_Down
             Case ESortState.Down
-                p_ImageIndex = g_iSortButtonImg_Down
-            Case ESortState.Up
                 p_ImageIndex = g_iSortButtonImg_Up
+            Case ESortState.Up
+                p_ImageIndex = g_iSortButtonImg_Down
         End Select
     End Sub
 
