@@ -143,7 +143,7 @@ Friend Class CCalculationPropertyDef
 			Dim dt As IXTETO.calc.EDataType
 			
 			dt = Me.p_dt
-			Call ConvertReturnTypeToPropertyType(dt)
+			p_type = ConvertReturnTypeToPropertyType(dt)
 		End Get
 	End Property
 	
