@@ -936,6 +936,8 @@ Friend Class CDataBase
                 If Not EndWriteSession(iSessionDepth) Then
                     sError = "File Error"
                 End If
+            Else
+                sError = "Disk access error."
             End If
         End If
 
