@@ -133,10 +133,10 @@ Friend Class CEIID
 
     Public ReadOnly Property p_eiidAparant() As CEIID
         Get
-            ' A met-ref instance stands for its ObjSource target. If it is not loaded, the result
+            ' A met-ref instance stands for its ObjSource target. If it is not occupied, the result
             ' is Nothing. Every other type returns itself.
             If p_et Is m_dbs.p_etMetRef Then
-                If p_bIsLoaded Then
+                If p_bIsOccupied Then
                     Return p_e.p_field(CInt(EPredefinedPropertyIDs.ObjSource)).p_eiidRef
                 Else
                     Return Nothing
@@ -976,7 +976,9 @@ Friend Class CEIID
             Dim idCycle As Int32 = m_dbs.StartReadSession_att()
             tor = modSession.idSessionToTor(idCycle)
             If tor = ETryOpenResult.OK Then
-                If Not Me.p_bIsOccupied Then
+                tor = Me.EnsureLoaded_try()
+                If tor <> ETryOpenResult.OK Then
+                ElseIf Not Me.p_bIsOccupied Then
                     tor = ETryOpenResult.Invallid
                 Else
                     tor = TryEnsureOpenAndAllChildren()
