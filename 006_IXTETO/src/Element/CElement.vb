@@ -1140,7 +1140,7 @@ Namespace Element
             gAssert(seRight = Me.m_eiidRight.p_e.AssertListFanIntegrity(zList))
          End If
 
-         If Me.p_fContainer.p_eiidRef.p_et Is Me Then
+         If Me.p_fContainer.p_eiidRef.p_e Is Me Then
             gAssert(Me.p_eiidBack.p_bEmpty, "Head of list is not fan root.")
          End If
 
@@ -3096,7 +3096,7 @@ Namespace Element
       ''' <param name="ListPos"></param>
       ''' <remarks></remarks>
       Private Function SetAgrCompProperty_try(ByVal eNew As CElement, ByVal fidParentProperty As Integer, ByVal ListPos As Integer) As ETryOpenResult
-         ' Attaches eNew at ListPos: 0 inserts at the front, while -999 or a position at or past
+         ' Attaches eNew at ListPos: 0 or a negative other than -999 inserts at the front, while -999 or a position at or past
          ' the end appends. Other values insert after the element at ListPos - 1. Returns
          ' GeneralFailure for a missing field, a type that does not match the field's reference
          ' type, or a list that cannot be opened.
@@ -3157,7 +3157,7 @@ Namespace Element
                ' Nothing is at the front of this list, so make it the first itme
                fTargetProperty.p_eiidRef = eNew.p_Eiid
 
-            ElseIf ListPos = 0 Or ListPos = 0 Then
+            ElseIf ListPos = 0 Or (ListPos < 0 And ListPos <> -999) Then
                ' We are adding at the front of the list
                ' Insert back into the list at the front
                Dim eOldRoot As CElement = fTargetProperty.p_eiidRef.p_e
