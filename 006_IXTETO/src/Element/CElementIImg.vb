@@ -38,6 +38,7 @@ Namespace Element
 
         Friend Sub New(ByVal eiidi As CEiidImg)
             m_bEmpty = eiidi.m_bEmpty
+            m_bDeleted = eiidi.m_bDeleted
             m_uidElementType = eiidi.m_uidElementType
             m_iRec = eiidi.m_iRec
             m_iUniqueID = eiidi.m_iUniqueID
