@@ -182,4 +182,23 @@ Public Class DesignModeTests
         Assert.True(Button(tablet.m_tabs, "Add View").Visible)
         CloseMain(w)
     End Sub
+
+    ''' <summary>
+    ''' The table a reference field looks its rows up in, in a design whose job rows hold lists of
+    ''' their own rows: none for a type that no table holds, the table Jobs for a job.
+    ''' </summary>
+    <Fact>
+    Public Sub LookupTableOfAReferenceInADesignOfRowsHoldingTheirOwnRows()
+        Dim w As GenericUI.WMain = StartMain(EEditMode.StorageAndView)
+        Dim ddi As New UI_DataDesign.CDataDictionaryImg(w.g_store.p_dd, w.g_store.m_dbs)
+        Dim etiJob As UI_DataDesign.CElementTypeImg = ddi.AddElementTypeDefImg(New UI_DataDesign.CElementTypeImg("Job", 7740001))
+        etiJob.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("SubJobs", calc.EDataType.CompRefCol, etiJob), 1))
+        ddi.AddElementTypeDefImg(New UI_DataDesign.CElementTypeImg("Client", 7740002)).AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("Name", calc.EDataType.Str, 32), 1))
+        ddi.p_ElementTypeDefImg(modNodes.k_uidEt_UserObjectRoot).AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("Jobs", calc.EDataType.CompRefCol, etiJob), 98001))
+        Dim sError As String = ""
+        Assert.Equal(EOpenResult.OK, w.g_store.m_dbs.ChangeDataDesign_val(ddi, CDataBase.EWithValidation.Yes, sError))
+        Assert.Null(w.g_store.p_etUserObjectRoot.FindPathToFirstCompositeTableOf(7740002))
+        Assert.Equal("Jobs", CType(w.g_store.p_etUserObjectRoot.FindPathToFirstCompositeTableOf(7740001)(1), CFieldDef).m_sName)
+        CloseMain(w)
+    End Sub
 End Class

@@ -35,6 +35,7 @@ Namespace Element
         Friend m_sTmpFile As String = ""
 
         Private m_CalcPropertyEnv As calc.IEnv
+        Private m_bFindingPath As Boolean = False
 
         '************************************************************************************************************
         '************************************************************************************************************
@@ -70,6 +71,7 @@ Namespace Element
         End Function
 
         Public Function FindPathToFirstCompositeTableOf(ByVal uidAgrRefList As Long) As Collection
+            If m_bFindingPath Then Return Nothing
             Dim fd As CFieldDef = Get1stCompFieldOf(uidAgrRefList)
             If fd IsNot Nothing Then
                 FindPathToFirstCompositeTableOf = New Collection
@@ -78,15 +80,20 @@ Namespace Element
                 ' The search is depth-first through component-list fields. Each level inserts its
                 ' own field before index 1, so the path runs from this type down. Example: A.f1 ->
                 ' B.f2 gives [f1, f2]. The result is Nothing when no path exists.
-                For Each fd In Me.p_zFieldDefs
-                    If fd.m_edt = EDataType.CompRefCol AndAlso fd.p_etRefType IsNot Nothing Then
-                        FindPathToFirstCompositeTableOf = fd.p_etRefType.FindPathToFirstCompositeTableOf(uidAgrRefList)
-                        If FindPathToFirstCompositeTableOf IsNot Nothing Then
-                            FindPathToFirstCompositeTableOf.Add(fd, , 1)
-                            Exit Function
+                m_bFindingPath = True
+                Try
+                    For Each fd In Me.p_zFieldDefs
+                        If fd.m_edt = EDataType.CompRefCol AndAlso fd.p_etRefType IsNot Nothing Then
+                            FindPathToFirstCompositeTableOf = fd.p_etRefType.FindPathToFirstCompositeTableOf(uidAgrRefList)
+                            If FindPathToFirstCompositeTableOf IsNot Nothing Then
+                                FindPathToFirstCompositeTableOf.Add(fd, , 1)
+                                Exit Function
+                            End If
                         End If
-                    End If
-                Next
+                    Next
+                Finally
+                    m_bFindingPath = False
+                End Try
             End If
         End Function
 
@@ -786,10 +793,12 @@ Namespace Element
             If etRoot Is Nothing Then etRoot = Me
 
             Dim ffdOnRoot As CFieldDef = Nothing
+            Dim ffdLast As CFieldDef = Nothing
             If zfidPath Is Nothing Then
                 zfidPath = New Collection
             Else
-                ffdOnRoot = CType(zfidPath.Item(zfidPath.Count), CFieldDef)
+                ffdOnRoot = CType(zfidPath.Item(1), CFieldDef)
+                ffdLast = CType(zfidPath.Item(zfidPath.Count), CFieldDef)
             End If
 
             Dim zfidList As New Collection 'Of CComponentListDef
@@ -803,10 +812,10 @@ Namespace Element
                         For Each fidComp As CFieldDef In zfidPath
                             zfidList.Add(fidComp)
                         Next
-                        ' A field is recursive when it is the same object as the last field of the
-                        ' path, meaning the path has come back to it. A field that already appears
-                        ' elsewhere in the path is dropped, which stops the descent from looping.
-                        Dim bIsRecursive As Boolean = ffdOnRoot Is fd And bAddRecursive
+                        ' A field is recursive when it is the same object as the first or the last field
+                        ' of the path, meaning the path has come back to the root or to it. A field that
+                        ' already appears elsewhere in the path is dropped, which stops the descent from looping.
+                        Dim bIsRecursive As Boolean = (ffdOnRoot Is fd Or ffdLast Is fd) And bAddRecursive
                         If bIsRecursive Then
                         Else
                             For Each fidComp As CFieldDef In zfidPath
