@@ -386,7 +386,7 @@ Namespace Element
             Return DirectCast(m_zPropertyDefsByID.Item(idPropertyName.ToString()), CFieldDef).m_sName
         End Function
         Public Function idGetPropertyIDFromName(ByVal sPropertyName As String) As Integer
-            Return DirectCast(m_zPropertyDefsByID.Item(sPropertyName), CFieldDef).m_fid
+            Return p_FieldDef(sPropertyName).m_fid
         End Function
         ''' <summary>
         ''' The collection is keyed by the fid text, so adding a second field with the same fid
