@@ -235,6 +235,7 @@ Namespace Element
                     s &= " - " & Me.p_flstr
                 Case Else
             End Select
+            If Me.p_st = EStorageType.EiidCompRef AndAlso Not p_bIsOpenOrOpening Then s &= " - closed"
             Dim cs As New CCheckState(s, Nothing)
             'if has children, then add
             If Me.p_st = EStorageType.EiidCompRef Then
@@ -245,8 +246,6 @@ Namespace Element
                     For Each eiid In m_zeiidList
                         cs.AddSubState(eiid.p_e.MakeSheetCheckState, 0)
                     Next
-                Else
-                    s &= " - closed"
                 End If
             End If
             Return cs
@@ -1068,6 +1067,12 @@ Namespace Element
             If tor = ETryOpenResult.NoReadableSession Then
                 Throw New Exception_SessionClosed()
             End If
+            If tor = ETryOpenResult.Disconnected Then
+                Return EOpenResult.Disconnected
+            End If
+            If tor <> ETryOpenResult.OK Then
+                Return EOpenResult.GeneralFailure
+            End If
             Return EOpenResult.OK
         End Function
 
@@ -1120,6 +1125,9 @@ Namespace Element
                                     tor = eiid.EnsureLoaded_try(ECacheOlderSiblngs.Yes, Nothing, Nothing)
                                     If tor = ETryOpenResult.OK Then
                                         tor = eiid.EnsureLoadedDeletedStateIsVallid_try(ECacheOlderSiblngs.Yes)
+                                    End If
+                                    If tor <> ETryOpenResult.OK Then
+                                        Exit Do
                                     End If
                                     eiid = eiid.p_Next
                                 Loop
