@@ -85,6 +85,9 @@ Namespace Element
             If md.m_bSparse <> m_bSparse Then
                 Return False
             End If
+            If md.m_bManaged <> m_bManaged Then
+                Return False
+            End If
             If Not modElement.CompareMarkersAsLowerCaseNames(md.m_sRefX, m_sRefX) Then
                 Return False
             End If
