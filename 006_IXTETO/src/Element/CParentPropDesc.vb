@@ -366,9 +366,9 @@ Namespace Element
             If p_sTypedFormat <> DirectCast(cpd, CCalculationPropertyDesc).p_sTypedFormat Then Return True
             If m_FieldDefFlags <> cpd.m_FieldDefFlags Then Return True
 
-            ' When both terms are Nothing, the result is "not different" before m_fdiCache is
-            ' compared. m_idPropDef and m_bDisplayAsTable are never compared.
-            If m_term_ Is Nothing And cpd.m_term_ Is Nothing Then Return False
+            ' When both terms are Nothing, only m_fdiCache decides the result. m_idPropDef and
+            ' m_bDisplayAsTable are never compared.
+            If m_term_ Is Nothing And cpd.m_term_ Is Nothing Then Return m_fdiCache <> cpd.m_fdiCache
             If m_term_ Is Nothing Or cpd.m_term_ Is Nothing Then Return True
 
             If m_term_.p_syntax <> cpd.m_term_.p_syntax Then Return True
