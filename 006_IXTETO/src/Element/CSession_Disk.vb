@@ -198,7 +198,7 @@ Friend MustInherit Class CSession_Disk
                 Dim fs As System.IO.FileStream = OpenDataDictionarySideFileStream_io()
                 fs.Seek(0L, System.IO.SeekOrigin.Begin)
                 Dim iLength As Integer = fs.Length
-                Dim buffer(iLength) As Byte
+                Dim buffer(iLength - 1) As Byte
                 fs.Read(buffer, 0, iLength)
                 accseekNewDataDictionary = New general.CAccessor_Seekable(New System.IO.MemoryStream(buffer))
             End If
@@ -557,10 +557,17 @@ Friend MustInherit Class CSession_Disk
         End If
 
         Dim fsAssociated As System.IO.FileStream
+        Dim exFirst As Exception = Nothing
         For Each handle As KeyValuePair(Of String, System.IO.FileStream) In m_zOpenFileHandls
 
             fsAssociated = handle.Value
-            fsAssociated.Close()
+            Try
+                fsAssociated.Close()
+            Catch ex As Exception
+                If exFirst Is Nothing Then
+                    exFirst = ex
+                End If
+            End Try
             Dim s As String = fsAssociated.Name
             ' Keeps only the text after the last backslash or slash, so "dir\x.ext" gives "x.ext". A path
             ' ending in a backslash is kept whole.
@@ -572,9 +579,12 @@ Friend MustInherit Class CSession_Disk
             zBypasses.Add(s)
 
         Next
-        ' The cache is emptied only after every Close succeeds, so the next open creates new
-        ' streams.
+        ' The cache is emptied after every Close is attempted, so the next open creates new
+        ' streams. The first Close error is then raised.
         m_zOpenFileHandls = New Dictionary(Of String, System.IO.FileStream)()
+        If Not (exFirst Is Nothing) Then
+            Throw exFirst
+        End If
 
         Return zBypasses
     End Function
