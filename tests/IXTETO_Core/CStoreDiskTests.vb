@@ -151,6 +151,24 @@ Public Class CStoreDiskTests
         store.LogOffAndDisconect_val(EVolume.Quiet)
     End Sub
 
+    ''' <summary>
+    ''' A backup whose folder cannot be written (a file stands in its place) is reported and not
+    ''' counted as made.
+    ''' </summary>
+    <Fact>
+    Public Sub BackupThatCannotBeCopiedIsReported()
+        Dim store As CStore = CreateStore("TestDb")
+        AddRowType(store)
+        AddRows(store, 1, 1)
+        IO.File.WriteAllText(New Storage.CDBNames(store.p_DbLocator.m_GrandPath.m_sPath, "TestDb").m_sFolderBackup & "\BkUp_1", "")
+        Using AnswerDialogs()
+            Assert.NotEqual(EOpenResult.OK, store.Bakcup_val())
+            Assert.NotEmpty(m_zShown)
+            Assert.Equal(0, store.p_DbInfo.p_Backup_Latest_id)
+            store.LogOffAndDisconect_val(EVolume.Quiet)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub AutoBackupOptionsTickShowsAndSetsThisMachinesParticipation()
         Dim store As CStore = CreateStore("TestDb")

@@ -58,21 +58,22 @@ Friend Class CSession_Disk_Write
                         End If
                     Next
 
-                End If
                 Dim sBackFolder As String = m_StorageFile.m_sFolderBackup & "\BkUp_" & iBkUpID.ToString()
                 ' The target is removed first, so the copy never merges with leftovers from an
                 ' earlier backup of the same ID.
                 SafeDeleteFolder(sBackFolder)
                 sError = SafeCopyFolder(m_StorageFile.m_sFolderSide(p_iOffSide), sBackFolder)
+                End If
 
             End If
+            If sError <> "" Then Result = EDoOpenResult.Failed
             CSemaphoreFile.CloseSemaphoreFile(sfLock)
         End If
         If Result <> EDoOpenResult.OK And sError = "" Then
             sError = "Unable to backup."
 
         End If
-        ' A message is shown only for a Failed lock result. Other non-OK results return silently
+        ' A message is shown only for a Failed result. Other non-OK results return silently
         ' through DorToEor.
         If Result = EDoOpenResult.Failed And sError <> "" Then
             MyMsgBox(sError, MsgBoxStyle.OkOnly, "An error occured during backup.", Nothing)
@@ -216,7 +217,10 @@ Friend Class CSession_Disk_Write
         End If
 errExit:
         g_Log.Log("Coms", ell.Er, "Failed to open write session.")
+        If Result = EDoOpenResult.OK Then Result = SignPostResult
+        If Result = EDoOpenResult.OK Then Result = EDoOpenResult.Failed
         CSemaphoreFile.CloseSemaphoreFile(m_sfWrite)
+        CSemaphoreFile.CloseSemaphoreFile(sfSignPost)
         CSemaphoreFile.CloseSemaphoreFile(sfOffSideLock)
 
         Return DorToEor(Result)
@@ -371,7 +375,8 @@ errExit:
                 ' After a dictionary change the changed files are copied whole. Otherwise the same
                 ' writes are replayed against this side.
                 If bDtChanged Then
-                    SafeCopySideFiles(zFilsChangeFiles, p_iReadableSide, p_iOffSide)
+                    sError = SafeCopySideFiles(zFilsChangeFiles, p_iReadableSide, p_iOffSide)
+                    If sError <> "" Then GoTo errExit
                 Else ' write only the fiels that would need to change.
 
                     m_dbs.m_DataDictionary.Ex_WriteDeletedRecHeaders(zDeletedRecs)
