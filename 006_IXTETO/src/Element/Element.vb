@@ -362,7 +362,7 @@ Namespace Element
                     For Each eiid2 In et.m_zEiids
                         gAssert(eiid Is eiid2 _
                             Or eiid.p_e IsNot eiid2.p_e _
-                            Or eiid.p_sDescription IsNot eiid2.p_sDescription _
+                            Or eiid.p_sDescription <> eiid2.p_sDescription _
                             , "")
                     Next
                 Next
@@ -453,7 +453,9 @@ Namespace Element
             ' throw.
             p_bDirty = True
             If uid = 0 Then
-                uid = MakeUid()
+                Do
+                    uid = MakeUid()
+                Loop While IsEnumUidInUse(uid)
             End If
             InitNewEnumType = New CEnumType(Me, sName, uid)
             m_zEnumTypesById.Add(InitNewEnumType, InitNewEnumType.m_uid.ToString)
