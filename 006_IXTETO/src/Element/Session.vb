@@ -151,12 +151,15 @@ Namespace Element
             'FYJ This behaviour seems undesirable. Without disk access the Abort could not restore the state of the session before abort so the different tables and session would quickly become inconsistent especially while the effect of the scheme table change is limited. There is a chance however (unknown and unproved) that an error is normally returned by one of the sub Aborts leaving the session in an OK state.
 
             Try
-                ' Guards against DoAbort re-entering through Att_Abort. Only IOException resets
-                ' the flag and disconnects, and other exceptions propagate to the caller.
+                ' Guards against DoAbort re-entering through Att_Abort. The flag is reset however
+                ' DoAbort ends. Only IOException disconnects, and other exceptions propagate to the caller.
                 If Not m_bAborting Then
                     m_bAborting = True
-                    Me.DoAbort()
-                    m_bAborting = False
+                    Try
+                        Me.DoAbort()
+                    Finally
+                        m_bAborting = False
+                    End Try
                 End If
                 Att_Abort = True
             Catch ex As System.IO.IOException
@@ -237,6 +240,7 @@ Namespace Element
 
                     Catch ex As CException_DbDisconnected
                         Att_Open_ = EOpenResult.Disconnected
+                        m_iSessionID = -1
                     End Try
                 End If
 
@@ -723,7 +727,12 @@ Namespace Element
             If RequestDataFromServer_io = EOpenResult.OK Then
                 Dim infoRequestDataRet As New CInfo_RequestData_Ret
                 infoRequestDataRet.Load_io(m_envContext, binReader)
-                ProccesDataReturnsFromServer_io(infoRequestDataRet, zDataItemRequests)
+                If infoRequestDataRet.m_bOK And Not infoRequestDataRet.m_bIsMalfored Then
+                    ProccesDataReturnsFromServer_io(infoRequestDataRet, zDataItemRequests)
+                Else
+                    m_dbs.Disconnect(infoRequestDataRet.m_sError)
+                    RequestDataFromServer_io = EOpenResult.Disconnected
+                End If
             End If
 
         End Function
