@@ -66,7 +66,8 @@ Friend Class CSession_NetClientWrite
 
     ''' <summary>
     ''' Closes the write session. It returns True only when the commit and the server call finish
-    ''' without an IOException or a disconnection. On either of those it disconnects the database
+    ''' without an IOException or a disconnection and the server reports OK. On any of those failures
+    ''' it disconnects the database
     ''' and returns False.
     ''' </summary>
     Protected Overrides Function Att_DoClose(ByRef sError As String) As Boolean
@@ -103,6 +104,8 @@ Friend Class CSession_NetClientWrite
             GoTo EndGame
 
         End Try
+
+        If Not (eReturnCode = EOpenResult.OK) Then GoTo EndGame
 
         ' Changes to the data dictionary are allowed again only on the success path. The failure
         ' path leaves the flag as it was.
