@@ -107,9 +107,12 @@ Namespace Element
                     efc.m_RecBits = Me.m_recbits
                     efc.m_iRec = Me.m_iRec
                     efc.m_ChangedBit = IXTETO.Storage.EChangedBit.Rec
-                    Dim buffer() As Byte = New Byte(len) {}
+                    ' The part keeps its place in the record, because WriteElementFileChangesToDisk_io
+                    ' writes it from the buffer at the same offset.
+                    Dim buffer() As Byte = New Byte(offset + len) {}
                     efc.m_buffer = buffer
                     Dim ms As New MemoryStream(Me.m_bufferRec)
+                    ms.Position = offset
                     ms.Read(efc.m_buffer, offset, len)
 
 
