@@ -278,7 +278,7 @@ Namespace GenericUI
         Private Function VallidateAndConvertEditValueToResultValue(ByVal valueEdit As Object, ByRef sError As String) As Object
             VallidateAndConvertEditValueToResultValue = Nothing
             If m_formatter.IsEditValueOK(valueEdit, sError) Then
-                VallidateAndConvertEditValueToResultValue = m_formatter.GetObjectFromEditValue_fe(m_mycontrol.p_Value, general.EErrorResponse.SupplyDefault)
+                VallidateAndConvertEditValueToResultValue = m_formatter.GetObjectFromEditValue_fe(valueEdit, general.EErrorResponse.SupplyDefault)
             Else
                 If sError = "" Then sError = "Formatting Error."
             End If
