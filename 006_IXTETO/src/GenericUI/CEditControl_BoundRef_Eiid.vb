@@ -113,7 +113,7 @@ Namespace GenericUI
                 Return erOpen
             End If
 
-            Return MyBase.SetHost_try(fieldHost, ua, eiidTarget)
+            Return erOpen
         End Function
 
         ''' <summary>
