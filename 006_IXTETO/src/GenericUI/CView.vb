@@ -58,7 +58,7 @@ Namespace GenericUI
                 If pd Is Nothing Then
                     gStop()
                 Else
-                    Return Nothing
+                    Return pd
                 End If
 
             End Get
@@ -73,7 +73,7 @@ Namespace GenericUI
                 If pd Is Nothing Then
                     gStop()
                 Else
-                    Return Nothing
+                    Return pd
                 End If
 
             End Get
@@ -91,6 +91,7 @@ Namespace GenericUI
                 Dim zPropDefs As Collection = m_etContext.p_zPropDefs
 
                 gAssert(zPropDefs Is Nothing = False, "")
+                Return zPropDefs
 
             End Get
         End Property
