@@ -152,7 +152,7 @@ Module [Global]
 	''' <summary>
 	''' Each key line starts with "#", and the key is the whole line, marker included. The lines up
 	''' to the next "#" line form the value, joined with vbCr. g_zStrings is assigned before the
-	''' file opens, so after an IOException it stays non-Nothing and gStringRes does not try another
+	''' file opens and is reset to Nothing after an IOException, so gStringRes tries another
 	''' load. A duplicate key makes Add throw ArgumentException, which the IOException handler does
 	''' not catch.
 	''' </summary>
@@ -184,13 +184,16 @@ Module [Global]
 				slinb = ""
 				sVal = ""
 				Do Until EOF(fn) Or Left(slinb, 1) = "#"
-					sVal &= slinb
 					If sVal <> "" Then sVal &= vbCr
+					sVal &= slinb
 					slinb = LineInput(fn)
 				Loop
 
 				' At end of file the last line read is still in slinb and is appended here.
-				If EOF(fn) Then sVal &= slinb
+				If EOF(fn) Then
+					If sVal <> "" Then sVal &= vbCr
+					sVal &= slinb
+				End If
 
 				g_zStrings.Add(sVal, sVar)
 
@@ -202,11 +205,12 @@ Module [Global]
 			Att_GetStrings = True
 
 		Catch e As System.IO.IOException
+			g_zStrings = Nothing
 
+		Finally
+			' Reached after a full read and after any exception.
+			general.modGeneral.SafeCloseFile(fn)
 		End Try
-
-		' Reached both after a full read and after a caught IOException.
-		general.modGeneral.SafeCloseFile(fn)
 	End Function
 
 
