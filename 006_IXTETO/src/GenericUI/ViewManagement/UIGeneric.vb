@@ -155,9 +155,11 @@ Namespace GenericUI.ViewManagement
 
 			End Get
 			Set(ByVal Value As CRecursiveCompListDef)
-				Me.SelectedItem = New CItemRcld(Value, Value.p_sDisplayPath("_", "_R"))
 				If Value IsNot Nothing Then
+					Me.SelectedItem = New CItemRcld(Value, Value.p_sDisplayPath("_", "_R"))
 					Me.Text = Value.p_sDisplayPath("_", "_R")
+				Else
+					Me.SelectedItem = Nothing
 				End If
 
 			End Set
@@ -662,7 +664,7 @@ Namespace Datagrid
 				tsFilter = CType(Me.SelectedItem, CFilterTermSupplier)
 				bResult = False
 				' When no term can be made, the column's filter is left unchanged.
-				If tsFilter.MakeTerm() Then
+				If tsFilter IsNot Nothing AndAlso tsFilter.MakeTerm() Then
 
 					m_colHost.SetFilter(tsFilter.p_termFilter, tsFilter.p_sTermName)
 					bResult = True
@@ -729,6 +731,7 @@ Namespace Datagrid
 					e.Graphics.DrawLine(pen, ctl.Left - 1, 0, ctl.Left - 1, Me.Height)
 				End If
 			Next
+			pen.Dispose()
 
 		End Sub
 	End Class
