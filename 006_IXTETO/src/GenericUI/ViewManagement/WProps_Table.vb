@@ -41,6 +41,7 @@ Namespace GenericUI.ViewManagement
             Dim avlArgList As Collection = GetArgumentList()
             Dim std As New CSummaryTableDef
             With std
+                .m_TableType = m_TableType
 
                 If m_TableType = ETableType.Count Then
                     .m_termHost = avlArgList.Item(1)
