@@ -1056,7 +1056,7 @@ Namespace GenericUI
 
         Friend Function SetFocus(ByVal c As Control) As Boolean
             If Me.Validate Then
-                FocusOn(c)
+                Return FocusOn(c)
 
             Else
                 Return False
@@ -2030,6 +2030,9 @@ Namespace GenericUI
                 End Try
 
             End If
+            If reg2 IsNot Nothing Then reg2.Close()
+            If reg IsNot Nothing Then reg.Close()
+            If regPC IsNot Nothing Then regPC.Close()
             dlgAbout = New WAbout
             If sBuild <> "" Then dlgAbout.p_sBuild = "Build : " & sBuild
             dlgAbout.ShowDialog(Me)
@@ -2219,7 +2222,7 @@ Namespace GenericUI
 
                     Try
                         ' Errors from the help viewer are swallowed, so a bad topic does nothing.
-                        Help.ShowHelp(Me, g_sHelpFile, HelpNavigator.TopicId, e.m_sLink)
+                        Help.ShowHelp(Me, g_sHelpFile, HelpNavigator.TopicId, sLink)
                     Catch ex As Exception
                     End Try
                 End If
