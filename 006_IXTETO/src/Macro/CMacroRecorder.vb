@@ -189,7 +189,7 @@ Friend Class CRemoteRecorder : Implements IActRecorder
                                               "master", _
                                               "RecAct", _
                                               "", _
-                                              ms.GetBuffer(), _
+                                              ms.ToArray(), _
                                               -1)
         CmdMessaging.CmdMessaging.SendCmdMsg(msg)
     End Sub
