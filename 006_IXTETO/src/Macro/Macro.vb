@@ -238,6 +238,7 @@ Namespace Macro
 
             'if playbacl managert pending for command from master and this message seemingly from master then use this cmd as response
             m_iMsgDepth += 1
+            Try
 
             Select Case m_mode
 
@@ -257,7 +258,13 @@ Namespace Macro
                             If actt.m_bAckRequired Then
                                 m_idCmdPending = msg.m_id
                             End If
-                            Dim sResponse As String = ExecuteAct(actt, bufferAck)
+                            Dim sResponse As String
+                            Try
+                                sResponse = ExecuteAct(actt, bufferAck)
+                            Catch ex As Exception
+                                SendPendingAckToMaster(ex.Message, Nothing)
+                                Throw
+                            End Try
                             If sResponse = "" Then
                                 sResponse = LeacCsheck()
                             End If
@@ -302,6 +309,7 @@ Namespace Macro
             Select Case msg.m_sCmd
 
                 Case "SlaveInit"
+                    If m_mode = EMode.Recording Then Exit Select
                     m_idCmdPending = msg.m_id
                     If m_iMsgDepth > 1 Then
                         SendPendingAckToMaster("Wrapped", Nothing)
@@ -313,7 +321,9 @@ Namespace Macro
                     End If
 
             End Select
-            m_iMsgDepth -= 1
+            Finally
+                m_iMsgDepth -= 1
+            End Try
         End Sub
 
         Friend Sub ClearRegisteredWindows()
@@ -373,7 +383,7 @@ Namespace Macro
         Private Sub AddAct(ByVal act As CActt)
 
             ' The mode is checked when the act is written, not when it was cached.
-            If (m_ActRecorder IsNot Nothing) And p_mode = EMode.Recording Then
+            If (m_ActRecorder IsNot Nothing) And p_mode = EMode.Recording And Not p_bRecordingSuspended Then
                 m_ActRecorder.Event_ActRecorded(act)
             End If
 
