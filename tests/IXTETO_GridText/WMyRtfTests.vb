@@ -281,4 +281,18 @@ Public Class WMyRtfTests
         Assert.Equal(WMyRtf.EFiletype.NodeFile, WMyRtf.GetAndQualifyFilepathType("notes", WMyRtf.ETreatNoneAs.NodeFile))
         Assert.Equal(WMyRtf.EFiletype.Text, WMyRtf.GetAndQualifyFilepathType("notes", WMyRtf.ETreatNoneAs.Text))
     End Sub
+
+    <Fact>
+    Public Sub SweptTextIsTheSelectedText()
+        InitAppData()
+        Dim f As New Form With {.Width = 500, .Height = 300}
+        Dim rtf As WMyRtf = ShownRtf(f)
+        rtf.p_PlainText = "one two"
+        Dim tree As CTree = TreeOf(rtf)
+        SweepWithMouse(tree, PointAtCe(tree, 0, 4), PointAtCe(tree, 0, 7))
+        Dim sSelected As String = rtf.GetSelectedText()
+        f.Close()
+        Assert.Equal("two", sSelected)
+    End Sub
+
 End Class

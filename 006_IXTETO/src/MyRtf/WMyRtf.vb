@@ -234,7 +234,7 @@ Partial Friend Class WMyRtf
 
     Public Function GetSelectedText() As String
         GetSelectedText = Nothing
-        c_tree.GetSelectedText()
+        GetSelectedText = c_tree.GetSelectedText()
     End Function
 
 #End Region
@@ -306,7 +306,7 @@ Partial Friend Class WMyRtf
 
 #Region "Miscelanious public methods"
 
-    Public Function GetLineInfo(ByVal iLine As Int32, ByVal iLineTop As Int32, ByRef iLineBottom As Int32, ByRef iLineHeight As Int32) As Boolean
+    Public Function GetLineInfo(ByVal iLine As Int32, ByRef iLineTop As Int32, ByRef iLineBottom As Int32, ByRef iLineHeight As Int32) As Boolean
         Dim iOffset As Int32
         Dim zReport As CLineInfo
         Dim iDocTop As Int32
@@ -468,7 +468,7 @@ Partial Friend Class WMyRtf
         NodeFile = 1 '-- A binary file that is specificaly for recording node objects
     End Enum
 
-    Public Shared Function GetAndQualifyFilepathType(ByVal sFilePath As String, ByVal TreatNoneAs As ETreatNoneAs) As EFiletype
+    Public Shared Function GetAndQualifyFilepathType(ByRef sFilePath As String, ByVal TreatNoneAs As ETreatNoneAs) As EFiletype
         GetAndQualifyFilepathType = EFiletype.Text
         ' A dot anywhere counts, even one in a folder name, so "C:\a.b\notes" is treated as having
         ' an extension and comes back as Text.
