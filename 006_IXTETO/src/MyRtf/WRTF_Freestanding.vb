@@ -52,23 +52,23 @@ c_btnOK.Text = "OK"
 ' Anchored bottom-right, so both buttons keep their distance from that corner when the form
 ' resizes.
 c_btnOK.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
-c_btnOK.Top = Me.Bottom - (c_btnOK.Height + 2)
+c_btnOK.Top = Me.ClientSize.Height - (c_btnOK.Height + 2)
 c_btnOK.Width = 100
 ' Each button is 100 wide with a 2 pixel gap: OK spans 204 to 104 from the right edge, and Cancel
 ' spans 102 to 2.
-c_btnOK.Left = Me.Right - 204
+c_btnOK.Left = Me.ClientSize.Width - 204
 
 c_btnCancel.Text = "Cancel"
 c_btnCancel.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
-c_btnCancel.Top = Me.Bottom - (c_btnOK.Height + 2)
+c_btnCancel.Top = Me.ClientSize.Height - (c_btnOK.Height + 2)
 c_btnCancel.Width = 100
-c_btnCancel.Left = Me.Right - 102
+c_btnCancel.Left = Me.ClientSize.Width - 102
 
 
 c_rtf.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
-c_rtf.Width = Me.Width
+c_rtf.Width = Me.ClientSize.Width
 ' The editor fills the form above the buttons, leaving the button height plus 4 pixels.
-c_rtf.Height = Me.Height - (c_btnOK.Height + 4)
+c_rtf.Height = Me.ClientSize.Height - (c_btnOK.Height + 4)
 c_rtf.Location = New System.Drawing.Point(0, 0)
 
 Me.Controls.Add(c_btnOK)
