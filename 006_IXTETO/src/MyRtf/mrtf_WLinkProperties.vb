@@ -58,8 +58,11 @@ Friend Class mrtf_WLinkProperties
                 Dim lc_bFlag As Boolean = False
 
                 With lc_sURL
-                    If .Length > k_sLinkStart.Length Then
+                    If .Length >= k_sLinkStart.Length Then
                         lc_bFlag = (.Substring(0, k_sLinkStart.Length).ToLower = k_sLinkStart.ToLower)
+                    End If
+                    If .StartsWith("https://", System.StringComparison.OrdinalIgnoreCase) Then
+                        lc_bFlag = True
                     End If
                 End With
 
