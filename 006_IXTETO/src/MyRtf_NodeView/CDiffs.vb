@@ -429,7 +429,7 @@ Partial Friend Class CRecord_InsertChar
         Dim note As IXTETO.Myrtf_NoteTree.CNote = Me.m_treeEdit.m_NoteSource.FindNoteFromKey(Me.m_keyNoteAt)
         If note IsNot Nothing Then
             note.DeleteObject(Me.m_ceInsertAt)
-            If (UpdateAndSel And ERecActions.Update) Then
+            If (UpdateAndSel And (ERecActions.Update Or ERecActions.Select)) Then
                 If (UpdateAndSel And ERecActions.Update) Then
                     Me.UpdateDisplay()
                 End If
