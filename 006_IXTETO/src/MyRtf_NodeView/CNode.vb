@@ -160,7 +160,7 @@ Namespace MyRtf_NodeView
         Public Function GetBlockFromBe(ByVal be As Integer) As IBlock
 
 
-            If m_zBlocks IsNot Nothing Then
+            If m_zBlocks IsNot Nothing AndAlso m_zBlocks.Count > 0 Then
                 For Each Block As IBlock In m_zBlocks
                     If be < Block.p_exactLen Then
                         Return Block
@@ -1159,7 +1159,7 @@ Namespace MyRtf_NodeView
                 Dim iNode As Integer
 
                 iNode = Me.p_index
-                If iNode < p_rnParent.Count - 1 Then
+                If p_rnParent IsNot Nothing AndAlso iNode < p_rnParent.Count - 1 Then
                     Return p_rnParent(iNode + 1)
                 End If
 
@@ -2240,7 +2240,8 @@ Namespace MyRtf_NodeView
             ms = New System.IO.MemoryStream
             bw = New System.IO.BinaryWriter(ms)
             Me.WriteToBw(bw)
-            bytes = ms.GetBuffer
+            bw.Flush()
+            bytes = ms.ToArray
             info.AddValue("binary", bytes)
 
         End Sub
