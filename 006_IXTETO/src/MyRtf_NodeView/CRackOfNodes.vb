@@ -575,6 +575,7 @@ Friend Class CRackOfNodes
         m_Hashtable.Add(tn)
 
         m_Parent.Event_NodeAdded(tn)
+        Return True
     End Function
 
     ''' <summary>
