@@ -302,7 +302,7 @@ Partial Class CTree
 
                     If Not charFirst Is Nothing Then
 
-                        charFirst = New IXTETO.modRtf.CFontDesc(IXTETO.modRtf.CFontDesc.g_dfDefault)
+                        charFirst = New IXTETO.modRtf.CFontDesc(charFirst)
                         charFirst.ApplyProperties(zProperties)
                         m_fdAtomic = charFirst
 
