@@ -206,6 +206,7 @@ Partial Friend Class CTree
         regionNew = g.Clip()
         rectNew = New Rectangle(Me.p_LeftEdge, Me.p_TopEdge, Me.p_HGap, Me.p_VGap)
         regionNew.Intersect(rectNew)
+        g.Clip = regionNew
 
         ri = New CRenderInfo(g, st, Me.p_DisplayStyle)
         ri.m_iNetScale = p_iScale
@@ -364,7 +365,7 @@ Partial Friend Class CTree
         Dim node As CNode = Nothing
         Dim ptScd As Point = m_pointMouseLastDownAt
         Dim hitResult As CHitResult
-        ptScd.Offset(m_ptDataOffset)
+        ptScd.Offset(-m_ptDataOffset.X, -m_ptDataOffset.Y)
         hitResult = Me.GetNodeHeaderHitAtDataPt(ptScd)
         If Not hitResult Is Nothing Then
             node = hitResult.m_node
@@ -984,7 +985,7 @@ Partial Friend Class CTree
                                     sText = ""
                                 End Try
 
-                                If sText Is Nothing = False Then
+                                If sText <> "" Then
                                     Dim ct As New CContent_URL(sText, sText)
 
                                     InsertContentWithRecord(ct, HitResult.m_node.m_noteBoundTo, HitResult.m_ceHit)
@@ -1053,7 +1054,9 @@ Partial Friend Class CTree
 #Region " Reformat "
     Friend Overrides Sub Reformat()
         Call MyBase.Reformat()
-        DoReformat(Me.CreateGraphics)
+        Using g As Graphics = Me.CreateGraphics
+            DoReformat(g)
+        End Using
     End Sub
 
 
