@@ -295,4 +295,13 @@ Public Class WMyRtfTests
         Assert.Equal("two", sSelected)
     End Sub
 
+    <Fact>
+    Public Sub NotesPastedOverANodeFollowIt()
+        InitAppData()
+        Dim rtf As New WMyRtf
+        rtf.p_PlainText = "A" & vbCrLf & "B"
+        Dim tree As CTree = TreeOf(rtf)
+        tree.PasteNodeListImgAfterNote(CTree.MakeNoteListImgFromText("X"), tree.Nodes(0).m_noteBoundTo)
+        Assert.Equal("A" & vbCrLf & "X" & vbCrLf & "B", rtf.p_PlainText)
+    End Sub
 End Class

@@ -62,11 +62,16 @@ Partial Class CTree
          iNewHeight = iNewHeight - c_hscroll.Height
          ' Showing the horizontal bar makes the height shorter, so the vertical test runs again.
          ' That shorter height can make a vertical bar necessary that was not needed at first.
-         If iHeight > iNewHeight Then iNewWidth -= c_vscroll.Width : p_bVScrollVisible = True Else p_bVScrollVisible = False
+         If iHeight > iNewHeight Then
+            If iHeight <= p_VGap Then iNewWidth -= c_vscroll.Width
+            p_bVScrollVisible = True
+         Else
+            p_bVScrollVisible = False
+         End If
       Else
          c_hscroll.Visible = False
       End If
-      c_hscroll.Visible = False
+      c_hscroll.Visible = iWidth > iNewWidth
 
       ' Nothing is set when the area left after the bars is zero or negative, so LargeChange is
       ' never given a value below one.
@@ -346,7 +351,7 @@ Partial Class CTree
          End If
          Dim zdel As Collections.ObjectModel.Collection(Of CDeletion) = New Collections.ObjectModel.Collection(Of CDeletion)
 
-         Dim indexNote As Integer = ntTarget.p_index
+         Dim indexNote As Integer = ntTarget.p_index + 1
 
          For Each ni As Myrtf_NoteTree.CNoteImg In nli.m_zSubNotes
             Dim nt As CNote = New CNote(ni, m_NoteSource)
@@ -710,6 +715,7 @@ Partial Class CTree
       If url.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
          InsertContentAtSelectionWithRecord(New Myrtf_NoteTree.CContent_URL(url.p_sText, url.p_sURL))
       End If
+      url.Dispose()
    End Sub
    '-----------------------------------------------------------------------------------------
    Sub Cmd_InsertClip()
@@ -725,6 +731,7 @@ Partial Class CTree
       If dlgClip.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
          InsertContentAtSelectionWithRecord(New IXTETO.Clip.CContent_Clip(dlgClip.p_sText, dlgClip.p_sClip))
       End If
+      dlgClip.Dispose()
    End Sub
 End Class
 End Namespace
