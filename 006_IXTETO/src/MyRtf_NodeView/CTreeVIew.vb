@@ -301,10 +301,10 @@ DoCleanup:
 
             If fdialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 Dim newFont As Drawing.Font
-                ' The new font takes only the family from the dialog, keeping the starting size
-                ' and style, in pixel units.
+                ' The new font takes the family and style from the dialog, keeping the starting
+                ' size, in pixel units.
                 newFont = New Drawing.Font(fdialog.Font.FontFamily, FontBeginning.m_font.Size,
-                                           FontBeginning.m_font.Style, Drawing.GraphicsUnit.Pixel)
+                                           fdialog.Font.Style, Drawing.GraphicsUnit.Pixel)
                 Dim eol As New Collections.ObjectModel.Collection(Of Myrtf_NoteTree.CPropertyValue)
 
                 If (FontBeginning.m_font.Style And FontStyle.Bold) <> (newFont.Style And FontStyle.Bold) Then
@@ -355,6 +355,7 @@ DoCleanup:
                 ' A new search always starts at offset 0 of the first root note.
                 FindFrom(Me.m_NoteSource.Notes.Note(0), 0)
             End If
+            WinFind.Dispose()
         End Sub
 
         Public Sub Cmd_FindNext()
@@ -456,7 +457,7 @@ DoCleanup:
                                 End If
 
                             Else
-                                oiAt = oiAt + m_sFind_String.Length
+                                oiAt = iSt + 1
                                 ' The loop repeats through DoFind only while oiAt stays below
                                 ' Length - 1. Otherwise this note is left and the next one is
                                 ' tried.
