@@ -77,7 +77,7 @@ Friend Class CSelection
     End Sub
     ''' <summary>
     ''' Closes the in-progress bit at iBot and appends it, then always clears nsbInProg. If the last
-    ''' appended bit ends right before this one, that bit is also extended to iBot and stays as
+    ''' appended bit ends right before this one, that bit is extended to iBot instead and stays as
     ''' nsbPrevNew. Passing Nothing for nsbInProg sets nsbPrevNew to Nothing.
     ''' </summary>
     Sub EndNsb(ByVal iBot As Integer, ByRef nsbPrevNew As CNodeSelectiongBit, ByRef nsbInProg As CNodeSelectiongBit)
@@ -86,9 +86,10 @@ Friend Class CSelection
             If nsbPrevNew IsNot Nothing AndAlso (nsbPrevNew.m_indexBottom = nsbInProg.m_indexTop - 1) Then
                 nsbPrevNew.m_indexBottom = iBot
                 bCombined = True
+            Else
+                nsbInProg.m_indexBottom = iBot
+                m_zNodeSelectiongBits.Add(nsbInProg)
             End If
-            nsbInProg.m_indexBottom = iBot
-            m_zNodeSelectiongBits.Add(nsbInProg)
         End If
         If Not bCombined Then _
             nsbPrevNew = nsbInProg
