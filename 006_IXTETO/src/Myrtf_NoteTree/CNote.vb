@@ -532,7 +532,7 @@ Friend Class CNote
   End Property
   Public ReadOnly Property p_noteAbove() As CNote
     Get
-      Return Me.p_noteNext
+      Return Me.p_notePrevious
     End Get
   End Property
   Public ReadOnly Property p_notePrevious() As CNote
@@ -558,10 +558,11 @@ Friend Class CNote
     Dim parentList As CRackOfNotes = Me.p_rnParent
     If parentList IsNot Nothing Then
       Dim n As Integer = parentList.IndexOf(Me)
-      If n <= 0 Then
+      If n < 0 Then
         Debugger.Break() 'This note not listed in its parent list
         Return -1
       End If
+      Return n
     Else
       Debugger.Break() 'This note has no parent list
       Return -1
