@@ -108,7 +108,6 @@ Friend Class CNoteImg
             Else
                 m_EndOpenness = EEndOpenness.[end]
             End If
-            m_EndOpenness = EEndOpenness.[end]
         Else
             If bBeParent Then
                 m_EndOpenness = EEndOpenness.Start
