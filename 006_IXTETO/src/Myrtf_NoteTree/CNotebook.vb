@@ -203,7 +203,10 @@ Namespace Myrtf_NoteTree
 					m_iNextDataFileId = br.ReadInt32
 					ReadNoteListFromDisk_io(Notes, br)
 				Case 17803 'ver 3 (currently used, will be same (despite being a binary file) wirld wide ver 'some' usefull info in this notation.
-					iTrueLen = br.ReadInt32
+					' Version 3 stores the true length before the file id, so the value read as file id
+					' is the length.
+					iTrueLen = m_fileId
+					m_fileId = br.ReadInt32
 					m_iNextNoteKey = br.ReadInt32
 					m_iNextDataFileId = br.ReadInt32
 					ReadNoteListFromDisk_io(Notes, br)
