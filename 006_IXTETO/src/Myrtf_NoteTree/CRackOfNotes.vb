@@ -190,12 +190,14 @@ Friend Class CRackOfNotes
             ' both.
             m_Hashtable.Add(tn)
             m_Parent.Event_NoteAdded(tn)
+            Return True
         End If
     End Function
     Public Function Add(ByVal tn As CNote) As Int32
         m_ArrayList.Add(tn)
         m_Hashtable.Add(tn)
         m_Parent.Event_NoteAdded(tn)
+        Return m_ArrayList.Count - 1
     End Function
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
         Return m_ArrayList.GetEnumerator
@@ -231,7 +233,7 @@ Friend Class CRackOfNotes
     ''' </summary>
     Public Function Add(ByVal value As Object) As Integer Implements System.Collections.IList.Add
         If value.GetType Is GetType(CNote) Then
-            Me.Add(CType(value, CNote))
+            Return Me.Add(CType(value, CNote))
         End If
     End Function
     Public Sub Clear() Implements System.Collections.IList.Clear
