@@ -320,7 +320,9 @@ Namespace Myrtf_NoteTree
 
         Friend Overrides Function Copy(Optional ByVal ceFrom As Integer = 0, Optional ByVal ceTo As Integer = -1) As IContent
             ' A partial copy keeps the full link target.
-            Return New CContent_URL(CopyText(ceFrom, ceTo), m_sURL)
+            Dim cu As New CContent_URL(CopyText(ceFrom, ceTo), m_sURL)
+            cu.m_fd = m_fd
+            Return cu
         End Function
 
 
@@ -384,6 +386,7 @@ Namespace Myrtf_NoteTree
                 m_sText = LinkProperties.p_sText
                 m_sURL = LinkProperties.p_sURL
             End If
+            LinkProperties.Dispose()
         End Sub
     End Class
 
@@ -717,7 +720,10 @@ Namespace Myrtf_NoteTree
                 g.TextContrast = 12
                 Dim sf As StringFormat = StringFormat.GenericTypographic
 
-                g.DrawString(sText, f, New SolidBrush(colorText), ptAt.X, ptAt.Y, sf)
+                Using brText As New SolidBrush(colorText)
+                    g.DrawString(sText, f, brText, ptAt.X, ptAt.Y, sf)
+                End Using
+                sf.Dispose()
             Else
                 TextRenderer.DrawText(g, sText, f, ptAt, colorText, k_TextFormattingFlags)
             End If
@@ -746,7 +752,12 @@ Namespace Myrtf_NoteTree
                 ' The 10000 square is the layout bound; text wider than that is not measured in
                 ' full.
                 Dim r() As Region = g.MeasureCharacterRanges(sText, f, New Rectangle(0, 0, 10000, 10000), sf)
-                Return r(0).GetBounds(g).Size
+                Dim szR As SizeF = r(0).GetBounds(g).Size
+                For Each rg As Region In r
+                    rg.Dispose()
+                Next
+                sf.Dispose()
+                Return szR
             Else
                 sText = sText.Substring(iFirst, iLen)
                 ' Mono's TextRenderer leaves trailing spaces out of the width; a letter after them
