@@ -111,6 +111,11 @@ Public Class CalcTests
     End Sub
 
     <Fact>
+    Public Sub EmptyBracketsBeforeAnOperator_GiveASyntaxError()
+        Assert.Equal("Syntax error!", CalcError("() + 1"))
+    End Sub
+
+    <Fact>
     Public Sub TypeMismatch_GivesAnError()
         Assert.Equal("Operator 'Add' can not be followed by 'TRUE' in this situation.", CalcError("1 + true"))
         Assert.Equal("Operator 'Equal' can not be followed by '""a""' in this situation.", CalcError("1 = ""a"""))

@@ -50,6 +50,7 @@ Class SExpression
 
         Dim tc As calc.CTerm = term.MakeTerm(pc)
         If term.p_bIsSyntaxError Then SetSyntaxError(term) : Return Nothing
+        If tc Is Nothing Then SyntaxError(Me.m_iStart, "Syntax error!") : Return Nothing
         ' The first term has no operator in front of it, so it goes in with EMathsOp.None.
         termCalc.AddOpTerm(IXTETO.calc.EMathsOp.None, tc)
         While ieOps.MoveNext
