@@ -56,7 +56,7 @@ Friend Class SDuration
             If sNumber = "" Then
                 SyntaxError(st, "NumberExpected")
             Else
-                value = CDbl(sNumber)
+                value = Double.Parse(sNumber, System.Globalization.CultureInfo.InvariantCulture)
             End If
         End If
         Return value
@@ -101,9 +101,10 @@ Friend Class SDuration
                 Case "w"c
                     lTickCount += CLng(dbl * CDbl(7 * System.TimeSpan.TicksPerDay))
                     st.Advance()
-                ' Any character other than s, m, h, d or w ends the duration. Unit letters are
-                ' matched case-insensitively because of the ToLower above.
+                ' Any character other than s, m, h, d or w after a number is a syntax error. Unit
+                ' letters are matched case-insensitively because of the ToLower above.
                 Case Else
+                    SyntaxError(st, "Time unit expected after number")
                     bWasNan = True
             End Select
             ' Scanning continues only while a digit follows the unit, so "2h30m" reads as two
