@@ -116,6 +116,18 @@ Public Class CalcTests
     End Sub
 
     <Fact>
+    Public Sub DecimalPoint_IsReadAlikeInACommaDecimalCulture()
+        Dim ci As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal(5.0, Calc("2.5 * 2"))
+            Assert.Equal(TimeSpan.FromMinutes(90), Calc("1.5h"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = ci
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TypeMismatch_GivesAnError()
         Assert.Equal("Operator 'Add' can not be followed by 'TRUE' in this situation.", CalcError("1 + true"))
         Assert.Equal("Operator 'Equal' can not be followed by '""a""' in this situation.", CalcError("1 = ""a"""))

@@ -53,7 +53,7 @@ Friend Class SDuration
 
         If Not p_bIsSyntaxError Then
             sNumber = st.GetSubString(iStart)
-            If sNumber = "" Then
+            If sNumber = "" OrElse sNumber = "." Then
                 SyntaxError(st, "NumberExpected")
             Else
                 value = Double.Parse(sNumber, System.Globalization.CultureInfo.InvariantCulture)

@@ -61,10 +61,10 @@ Friend Class SNumber
         If Not p_bIsSyntaxError Then
             sNumber = st.GetSubString(iStartOfNumber)
             m_sText = sNumber
-            If sNumber = "" Then
+            If sNumber = "" OrElse sNumber = "." Then
                 SyntaxError(st, "NumberExpected")
             Else
-                m_number = CDbl(sNumber)
+                m_number = Double.Parse(sNumber, System.Globalization.CultureInfo.InvariantCulture)
 
                 If bIsNegative Then
                     m_number = -m_number
