@@ -124,8 +124,8 @@ Namespace Parser
 							Dim dtContextSavedLocal As calc.CDataType = pc.m_dtContext
 							pc.m_dtContext = dtContextArg
 							Dim dtArgRequiredSaved As calc.CDataType = pc.m_tdRequired
-							termArgExp = exArg.MakeTerm(pc)
 							pc.m_tdRequired = argdef.m_dtRequired
+							termArgExp = exArg.MakeTerm(pc)
 							pc.m_tdRequired = dtArgRequiredSaved
 							pc.m_dtContext = dtContextSavedLocal
 							If exArg.p_bIsSyntaxError Then
