@@ -109,13 +109,16 @@ End Sub
 
 Private Sub Reload_AR()
 ' The version is read before the views. A change during the reload still differs at the next
-' BringUpToDate_AR, which then reloads again.
+' BringUpToDate_AR, which then reloads again. A failed load records a different version, so the
+' next BringUpToDate_AR also reloads.
 m_iLocalUpdateVersion = m_eiidDisplayManager.p_e.p_iLocalUpdateVersion
+Dim bLoaded As Boolean = True
 m_zInstanceViews = New Collection(Of CViewCarrier_eiid)
-GetViews_try(EViewSource.InstanceField, m_zInstanceViews)
+If GetViews_try(EViewSource.InstanceField, m_zInstanceViews) <> ETryOpenResult.ok Then bLoaded = False
 
 m_zListViews = New Collection(Of CViewCarrier_eiid)
-GetViews_try(EViewSource.ListField, m_zListViews)
+If GetViews_try(EViewSource.ListField, m_zListViews) <> ETryOpenResult.ok Then bLoaded = False
+If Not bLoaded Then m_iLocalUpdateVersion = Not m_iLocalUpdateVersion
 End Sub
 
 ''' <summary>
