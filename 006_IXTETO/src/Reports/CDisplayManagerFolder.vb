@@ -80,6 +80,8 @@ Class CDisplayManagerFolder
                 If Not Me.m_store.m_dbs.EndWriteSession(itrans) Then
                     eor = EOpenResult.Disconnected
                 End If
+            Else
+                eor = modSession.idSessionToEor(itrans)
             End If
         End If
         Return eor
@@ -170,10 +172,11 @@ Class CDisplayManagerFolder
                         End If
                     End If
                 Else
-                    tor = ETryOpenResult.OK
+                    tor = ETryOpenResult.GeneralFailure
                     sMsg = "Display manager element unloaded unexpectedly."
                 End If
                 If Not Me.m_store.m_dbs.EndWriteSession(itrans) Then
+                    tor = ETryOpenResult.GeneralFailure
                     sMsg = "Disk access error."
                 End If
             Else
