@@ -84,7 +84,7 @@ Friend Class CViewCarrierBase
 
         Dim vc As New CViewCarrier(store, m_sName, etContext, m_ViewType, ms)
 
-        Return Nothing
+        Return vc
     End Function
     ''' <summary>
     ''' Layout: "@@@" marker, version Int32, name, buffer length Int32, buffer bytes, view type
@@ -211,7 +211,7 @@ Friend Class CViewCarrier
         Dim buffer As Byte()
         Dim c As Integer
         c = CInt(st.Length)
-        ReDim buffer(c)
+        ReDim buffer(c - 1)
         ' Seeks to the start so the stream is read from the beginning regardless of its current
         ' position.
         st.Seek(0, SeekOrigin.Begin)
