@@ -26,7 +26,7 @@ Public Class WServer
     Const k_sAutostartShortcutSourceFileName As String = "Autostart.lnk"
     Const k_sAutostartShortcutDestFileName As String = "BrabeVik.lnk"
 
-    Private m_dateLastAction As Date = TimeOfDay
+    Private m_dateLastAction As Date = Now
     Const k_sRegKey_LastLogFile As String = "LastLogFile"
 
 #Region "Handle Quit requests"
@@ -335,7 +335,7 @@ Public Class WServer
         m_zUnaddedLogComments.Add(CStr(e.m_objReturn))
 
         EnsureEndOfLogVisible()
-        m_dateLastAction = TimeOfDay
+        m_dateLastAction = Now
     End Sub
 
     Private Sub m_LogTarget_Event_ListCleared(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_LogTarget.Event_ListCleared
@@ -382,7 +382,7 @@ Public Class WServer
         ' Flush when more than 100 comments are queued or when the last one came in more than 2000
         ' ticks ago. 2000 ticks is 0.2 ms, so with the 500 ms interval the queue is shown on
         ' nearly every tick.
-        If m_zUnaddedLogComments.Count > 100 Or TimeOfDay.Subtract(m_dateLastAction).CompareTo(TimeSpan.FromTicks(2000)) > 0 Then
+        If m_zUnaddedLogComments.Count > 100 Or Now.Subtract(m_dateLastAction).CompareTo(TimeSpan.FromTicks(2000)) > 0 Then
             Dim sText As String
             For Each sText In m_zUnaddedLogComments
                 c_tbLog.AppendText(sText & vbCrLf)

@@ -27,12 +27,13 @@ Friend Class CConnection_ToClient_Socket : Inherits CConnection_ToClient
         MyBase.DoTearDown()
         Dim Deleteme As Threading.Timer = m_timerConnectonVAlidatoinCheck
         m_timerConnectonVAlidatoinCheck = Nothing
+        If Not Deleteme Is Nothing Then Deleteme.Dispose()
     End Sub
 
     Friend Overloads Sub Event_SequenceActivity_mu()
 
         m_mutextMustBeActive.WaitOne()
-        m_datetimeLastActivity = TimeOfDay
+        m_datetimeLastActivity = Now
         m_mutextMustBeActive.ReleaseMutex()
 
 
@@ -40,7 +41,7 @@ Friend Class CConnection_ToClient_Socket : Inherits CConnection_ToClient
     Friend Sub ResetActivityPolicingTimers()
 
         m_mutextMustBeActive.WaitOne()
-        m_datetimeLastActivity = TimeOfDay
+        m_datetimeLastActivity = Now
         m_datetimeLastMustBeActivStarted = TimeOfDay
         m_mutextMustBeActive.ReleaseMutex()
 
@@ -84,7 +85,7 @@ Friend Class CConnection_ToClient_Socket : Inherits CConnection_ToClient
                 datetimeLastMustBeActivStarted = m_datetimeLastMustBeActivStarted
                 ' Example: with last activity at 10:00:00 and the time now 10:00:30, the delay is
                 ' 30 seconds.
-                timespanDelay = TimeOfDay.Subtract(m_datetimeLastActivity)
+                timespanDelay = Now.Subtract(m_datetimeLastActivity)
             End If
         End If
         m_mutextMustBeActive.ReleaseMutex()
