@@ -233,7 +233,7 @@ Namespace Storage
 #End Region
 
 #Region "Member Varibles"
-      Private m_iNextPairId As Int32 = 0
+      Private m_iNextPairId As Int32 = 1
       Protected m_sPath As String = ""
       Protected m_sPassword As String = ""
       Protected m_iPort As Int32 = 0
