@@ -59,13 +59,16 @@ Namespace Storage
       End Sub
 
       ''' <summary>
-      ''' Does nothing until a sequence handler exists. Before that point the base disconnect is not
-      ''' run either.
+      ''' Until a sequence handler exists only the socket is closed. Before that point the base
+      ''' disconnect is not run.
       ''' </summary>
       Friend Overrides Sub BeginDisconnect(ByVal sReason As String)
          If Not m_connectionhanler Is Nothing Then
             MyBase.BeginDisconnect(sReason)
             m_connectionhanler.Quit()
+         ElseIf Not m_socket Is Nothing Then
+            m_socket.Close()
+            m_socket = Nothing
          End If
       End Sub
 
@@ -82,8 +85,8 @@ Namespace Storage
       End Sub
 
       ''' <summary>
-      ''' Only the first resolved address is tried, on an IPv4 TCP socket. Returns False when the
-      ''' host cannot be resolved.
+      ''' Only the first resolved IPv4 address (else the first address) is tried, on a TCP socket of
+      ''' its family. Returns False when the host cannot be resolved.
       ''' </summary>
       Private Function LoadSocket(ByRef remoteEP As System.Net.IPEndPoint) As Boolean
          Dim bRet As Boolean = False
@@ -93,8 +96,14 @@ Namespace Storage
          If Not (IPHostEntry Is Nothing) Then
             Dim ipAddress As System.Net.IPAddress
             ipAddress = IPHostEntry.AddressList(0)
+            For Each addr As System.Net.IPAddress In IPHostEntry.AddressList
+               If addr.AddressFamily = Net.Sockets.AddressFamily.InterNetwork Then
+                  ipAddress = addr
+                  Exit For
+               End If
+            Next
             remoteEP = New System.Net.IPEndPoint(ipAddress, m_iPort)
-            m_socket = New System.Net.Sockets.Socket(Net.Sockets.AddressFamily.InterNetwork, _
+            m_socket = New System.Net.Sockets.Socket(ipAddress.AddressFamily, _
                   System.Net.Sockets.SocketType.Stream, _
                   System.Net.Sockets.ProtocolType.Tcp)
             bRet = True
@@ -203,7 +212,7 @@ Namespace Storage
                   Case EThreadCmd.Sequence
                      sequence = CType(threadcmd.m_subCmdArgs, CSequence)
                      ReplyExpected_WaitOne()
-                     If sequence.m_idReply = m_idReplyExpected Then
+                     If m_idReplyExpected <> 0 AndAlso sequence.m_idReply = m_idReplyExpected Then
                         m_idReplyExpected = 0
                         m_tcqToFunctionWaiter.Post(threadcmd)
                      Else
