@@ -138,7 +138,9 @@ Friend Class CSequenceConnection
                         End If
 
 
-                        If iNumLeftToCopy = 0 AndAlso Not (Me.p_bIsQuit) Then
+                        If iNumLeftToCopy = 0 AndAlso Me.p_bIsQuit Then
+                            bConnectionError = True
+                        ElseIf iNumLeftToCopy = 0 Then
 
                             Dim br As New BinaryReader(New MemoryStream(Me.m_bufferUnfinishedSequence))
                             Dim sequence As New CSequence(br)
