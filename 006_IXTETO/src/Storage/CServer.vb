@@ -171,10 +171,11 @@ Public Class CServer
 
     Public Function SetupFromCmdLineArgs(ByVal sCmdLineArgs As ObjectModel.ReadOnlyCollection(Of String), _
                                          ByRef sError As String) As Boolean
-        ' Copied into an array so both overloads share one parser. Note that the array overload
-        ' skips element 0.
-        Dim sArray(sCmdLineArgs.Count - 1) As String
-        Dim i As Integer = 0
+        ' Copied into an array so both overloads share one parser. The array overload skips
+        ' element 0, so the arguments are copied from element 1 onward.
+        Dim sArray(sCmdLineArgs.Count) As String
+        sArray(0) = ""
+        Dim i As Integer = 1
         For Each s As String In sCmdLineArgs
             sArray(i) = s
             i += 1
@@ -366,10 +367,16 @@ Public Class CServer
                     Dim ipHostInfo As System.Net.IPHostEntry = SafeGetHostEntry(System.Net.Dns.GetHostName)
 
                     If ipHostInfo IsNot Nothing Then
-                        ' Uses the first address resolved for the host name, not all interfaces.
+                        ' Uses the first IPv4 address resolved for the host name, not all interfaces.
                         ' The socket below is InterNetwork, so this address has to be IPv4 for the
                         ' bind to work. An empty AddressList would throw here.
                         Dim ipAddress As System.Net.IPAddress = ipHostInfo.AddressList(0)
+                        For Each ipCandidate As System.Net.IPAddress In ipHostInfo.AddressList
+                            If ipCandidate.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
+                                ipAddress = ipCandidate
+                                Exit For
+                            End If
+                        Next
                         Dim ipLocalEndPoint As New System.Net.IPEndPoint(ipAddress, m_ServerSetup.p_iPort)
 
                         m_socketListner = New System.Net.Sockets.Socket(System.Net.Sockets.AddressFamily.InterNetwork, _
