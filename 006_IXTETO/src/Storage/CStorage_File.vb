@@ -156,6 +156,9 @@ Friend Class CStorage_File
             ' EIncludeRestore.No keeps the backup folder and the backup semaphore. The restore
             ' source lives in that folder, and the semaphore is held by this call.
             sError = ClearExistingDataBaseFiles(Me.m_DiskNames, EIncludeRestore.No)
+            If sError <> "" Then
+                eRet = general.EOpenResult.GeneralFailure
+            End If
 
             If sError = "" Then
                 ' MakeDataBaseFiles with EIncludeRestore.No does not create the backup folder
@@ -182,11 +185,9 @@ Friend Class CStorage_File
                 End If
             End If
 
-            If sError = "" Then
-                If CSemaphoreFile.CloseSemaphoreFile(sm) <> general.EOkDisconnectedResult.OK Then
-                    eRet = general.EOpenResult.GeneralFailure
-                    sError = "Error unlocking the data base after restore."
-                End If
+            If CSemaphoreFile.CloseSemaphoreFile(sm) <> general.EOkDisconnectedResult.OK AndAlso sError = "" Then
+                eRet = general.EOpenResult.GeneralFailure
+                sError = "Error unlocking the data base after restore."
             End If
 
         Else
@@ -222,7 +223,7 @@ Friend Class CStorage_File
 
         Dim eRet As general.EDoOpenResult = general.EDoOpenResult.OK
 
-        Dim dtStart As DateTime = DateAndTime.TimeOfDay
+        Dim dtStart As DateTime = DateTime.UtcNow
 
         While True
 
@@ -242,7 +243,7 @@ Friend Class CStorage_File
 
                     ' A failed open is retried every 500 ms for about 5 seconds, and retrying
                     ' stops early once the storage is disconnected.
-                    If DateAndTime.TimeOfDay.CompareTo(dtStart.Add(TimeSpan.FromMilliseconds(5000))) < 0 Then
+                    If DateTime.UtcNow.CompareTo(dtStart.Add(TimeSpan.FromMilliseconds(5000))) < 0 Then
 
                         System.Threading.Thread.Sleep(500)
 
@@ -288,10 +289,13 @@ Friend Class CStorage_File
                 ' The semaphore file starts with one Int32, which is 0 unless i32Data is given.
                 FilePut(iFile, i32Data)
                 general.CloseFile_io(iFile)
+                iFile = CType(-1, Int32)
             End If
 
         Catch ex As ArgumentException
             Throw New IO.IOException(general.SafeExMsg(ex, "Internal Error."))
+        Finally
+            general.SafeCloseFile(iFile)
         End Try
     End Sub
     Public Function DorToEor(ByVal dor As general.EDoOpenResult) As IXTETO.general.EOpenResult
@@ -592,6 +596,7 @@ Friend Class CStorage_File
         'Nobody can be reading or writing while browsing the file folders, qed
         sError = general.SafeKill(Me(iToSide) & "*.*")
         If sError <> "" Then
+            If dlg IsNot Nothing Then dlg.Close()
             Return IXTETO.general.EDoOpenResult.DisonnectableError
         End If
 
@@ -657,6 +662,7 @@ Friend Class CStorage_File
         Dim sError As String = ""
         ' MkDir throws IOException when the folder already exists, so existing database files must
         ' be cleared before this runs.
+        Dim fs1 As FileStream = Nothing
         Try
 
             'create the semaphore files
@@ -671,7 +677,7 @@ Friend Class CStorage_File
             MkDir(m_sFolderSide(0))
 
             'create side 1 data files
-            Dim fs1 As FileStream = New FileStream(m_sFileDataDictionarySide(0), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None)
+            fs1 = New FileStream(m_sFileDataDictionarySide(0), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None)
             Dim chng As general.CChangor_Seekable = New general.CChangor_Seekable(fs1)
             IXTETO.Element.CDataDictionary.WriteDataDesignToChangor_io(chng, 0, New IXTETO.Element.CHashtable_Ets(), New Collection())
             fs1.Close()
@@ -690,6 +696,8 @@ Friend Class CStorage_File
 
         Catch dbd2 As general.CException_DbDisconnected
             sError = "Can't Create System Folder or semaphores"
+        Finally
+            If fs1 IsNot Nothing Then fs1.Close()
         End Try
 
         Return sError
