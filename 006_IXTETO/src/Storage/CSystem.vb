@@ -35,15 +35,15 @@ Namespace Storage
       Dim sGeneralError As String = ""
       cr = CreateDataBaseShellAndInfrastructure(MsgQueRentryManagement, GrandPath, sName, EOverWriteDb.No, sGeneralError)
       If cr = ECreationResult.AlreadyExists Then
-        ' The user is asked only when no macro is running. During a macro, or for any setting
-        ' other than Ask, the existing database is overwritten without a prompt.
+        ' The user is asked only when no macro is running. During a macro, an Ask setting
+        ' overwrites the existing database without a prompt.
         If OverridePreExistance = EOverridePreExistance.Ask And g_MacroManager.p_mode = CMacroManager.EMode.None Then
           If MyMsgBox("'" & sName & "' already exists. Do you want to overwrite it?", MsgBoxStyle.YesNo, "Database exists.", Nothing) = MsgBoxResult.No Then
             cr = ECreationResult.CancelledByUser
           Else
             OverridePreExistance = EOverridePreExistance.Yes
           End If
-        Else
+        ElseIf OverridePreExistance = EOverridePreExistance.Ask Then
           OverridePreExistance = EOverridePreExistance.Yes
         End If
 
@@ -80,6 +80,7 @@ Namespace Storage
           ' Only IOException is caught; any other exception reaches the caller.
           eState = storage.AttachToDatabaseShellAndInfrastructure_io(dbAttached) 'save info in storage and make sure the infrastructure is in place
         Catch exIO As IOException
+          sError = exIO.Message
           dbAttached = Nothing
           eState = EAttachState.NotAttached
         End Try
