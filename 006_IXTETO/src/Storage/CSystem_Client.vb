@@ -84,6 +84,9 @@ Namespace Storage
       ElseIf m_Cancellable.m_result = ECancelableResult.Failed Then
         MyMsgBox("Unable to connect to '" & dbLocator.p_sAddress & "'", MsgBoxStyle.OkOnly, "", Nothing)
       End If
+      If m_Cancellable.m_result = ECancelableResult.CanelledByUser Then
+        m_connectionConnecting.BeginDisconnect("")
+      End If
       ' With both cleared, a connect event that arrives after return finds m_Cancellable Nothing
       ' and does nothing.
       m_connectionConnecting = Nothing
