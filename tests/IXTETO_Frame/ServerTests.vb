@@ -23,6 +23,21 @@ Public Class ServerTests
     End Function
 
     ''' <summary>
+    ''' Starts BrabeVikServer on the folder and port and waits until it takes a client.
+    ''' </summary>
+    Private Shared Function StartServer(ByVal sFolder As String, ByVal iPort As Integer) As Process
+        Dim server As Process = Process.Start(New ProcessStartInfo("mono", "BrabeVikServer.exe """ & sFolder & """ port=" & iPort.ToString) With {.UseShellExecute = False, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
+        Dim dtEnd As Date = Date.Now.AddSeconds(20)
+        Dim conn As New CConnection_ToServer_Socket(Nothing)
+        Do Until conn.Connect(Dns.GetHostName(), "", iPort) OrElse Date.Now > dtEnd
+            Threading.Thread.Sleep(200)
+            conn = New CConnection_ToServer_Socket(Nothing)
+        Loop
+        conn.BeginDisconnect("")
+        Return server
+    End Function
+
+    ''' <summary>
     ''' Closes the wait for a reply if it ever shows, so a lost reply fails the test instead of
     ''' blocking it.
     ''' </summary>
@@ -93,16 +108,8 @@ Public Class ServerTests
         Dim sFolder As String = modTestApp.InitAppData()
         Dim iPort As Integer = FreePort()
         Dim sError As String = ""
-        Using server As Process = Process.Start(New ProcessStartInfo("mono", "BrabeVikServer.exe """ & sFolder & """ port=" & iPort.ToString) With {.UseShellExecute = False, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
+        Using server As Process = StartServer(sFolder, iPort)
             Try
-                ' Waits until the server takes a client.
-                Dim dtEnd As Date = Date.Now.AddSeconds(20)
-                Dim conn As New CConnection_ToServer_Socket(Nothing)
-                Do Until conn.Connect(Dns.GetHostName(), "", iPort) OrElse Date.Now > dtEnd
-                    Threading.Thread.Sleep(200)
-                    conn = New CConnection_ToServer_Socket(Nothing)
-                Loop
-                conn.BeginDisconnect("")
                 Dim w As New GenericUI.WMain
                 GenericUI.[Global].g_wMain = w
                 w.SuspendViewUpdate()
@@ -134,6 +141,31 @@ Public Class ServerTests
                 Loop
                 store.m_dbs.EndReadSession_att(idSession)
                 Assert.Equal("Ann;Bob;", sNames)
+                store.LogOffAndDisconect_val(EVolume.Quiet)
+            Finally
+                server.Kill()
+            End Try
+        End Using
+    End Sub
+    ''' <summary>
+    ''' A restore asked of the server from a backup folder that is not there fails on the server,
+    ''' and the client is told so with the server's error.
+    ''' </summary>
+    <Fact>
+    Public Sub RestoreOverTcp_FromMissingBackup_ReportsFailure()
+        Dim sFolder As String = modTestApp.InitAppData()
+        Dim iPort As Integer = FreePort()
+        Using server As Process = StartServer(sFolder, iPort)
+            Try
+                Dim w As New GenericUI.WMain
+                GenericUI.[Global].g_wMain = w
+                w.SuspendViewUpdate()
+                Dim store As CStore = w.g_store
+                store.ReviewRunningRights(Now)
+                Assert.True(store.CreateNewDatabase_Att(New CGrandPath(Dns.GetHostName(), "", iPort), "TcpDb", Nothing, EUserFeedBack.Quiet, "User1", EAutoLogonType.Silent))
+                Dim sError As String = ""
+                Assert.Equal(EOpenResult.GeneralFailure, store.m_storageAttached.RestoreFrom_val("NoSuchBackup", sError))
+                Assert.NotEqual("", sError)
                 store.LogOffAndDisconect_val(EVolume.Quiet)
             Finally
                 server.Kill()

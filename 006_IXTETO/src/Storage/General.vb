@@ -138,10 +138,11 @@ End Class
 
 Friend Class CInfo_Ret
     Inherits CInfo
-    Friend m_bOK As Boolean = True
-    Friend m_sError As String = ""
+    Friend m_bOK As Boolean
+    Friend m_sError As String
     Public Sub New()
-
+        m_bOK = True
+        m_sError = ""
     End Sub
     Public Sub New(ByVal sError As String)
         Me.New()
@@ -447,7 +448,7 @@ Friend Class CInfo_RequestData_Call
                         End If
                         sRet &= dir.m_sEtName & " iRec=" & dir.m_iRec.ToString & " " & sHeaderOrBody & " " & sCache
                     Else
-                        sRet = dir.m_sEtName & " FileHeader"
+                        sRet &= dir.m_sEtName & " FileHeader"
                     End If
                 Next
             Else
@@ -642,8 +643,8 @@ End Class
 Friend Class CInfo_Validate_call
     Inherits CInfo
     Friend m_sPassword As String
-    Friend m_iRandomOne As Int64 = 0
-    Friend m_iRandomTwo As Int64 = 0
+    Friend m_iRandomOne As Int64
+    Friend m_iRandomTwo As Int64
     Public Sub New()
     End Sub
     Public Function DoRandomValuesCheckout() As Boolean
