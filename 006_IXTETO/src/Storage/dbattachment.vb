@@ -35,7 +35,9 @@ Friend Class CDBAttachment
         If m_db IsNot Nothing AndAlso m_db.p_bIsConnected Then
             m_db.Disconnect_WithoutStop("", IXTETO.Element.EVolume.Quiet, IXTETO.Element.ERaiseDisconnectedEvent.Yes)
             m_db = Nothing
-            m_AttachResult = IXTETO.Storage.EAttachState.Attatched_Full
+            If m_AttachResult = IXTETO.Storage.EAttachState.Attatched_Full Then
+                m_AttachResult = IXTETO.Storage.EAttachState.NotAttached
+            End If
         End If
         m_mutextStorage.ReleaseMutex()
     End Sub
@@ -59,6 +61,7 @@ Friend Class CDBAttachment
 
     Public Function AttachToShellAndInfrastructure_io(ByVal sPath As String, ByVal sName As String) As EAttachState
         m_mutextStorage.WaitOne()
+        Try
         m_storageAttached = New CStorage_File_Server(New IXTETO.Element.CDb_Env(Nothing), sPath, sName, m_Connection)
         m_storageAttached.m_sLabel = "Server" & m_connectionParent.p_idConnection.ToString
         m_AttachResult = m_storageAttached.AttachToDatabaseShellAndInfrastructure_io(m_db)
@@ -69,7 +72,9 @@ Friend Class CDBAttachment
             EnsureStorageClosed("Could not attach to database.")
 
         End If
-        m_mutextStorage.ReleaseMutex()
+        Finally
+            m_mutextStorage.ReleaseMutex()
+        End Try
         Return m_AttachResult
     End Function
 
@@ -369,7 +374,7 @@ Friend Class CDBAttachment
 
         Dim info As New IXTETO.Element.CInfo_RequestData_SideTreeCach_Call
         info.Load_io(m_envContext, brInfo)
-        Dim et As IXTETO.Element.CElementType = m_db.m_DataDictionary.GetElementType(info.m_uidEt)
+        Dim et As IXTETO.Element.CElementType = If(m_db Is Nothing, Nothing, m_db.m_DataDictionary.GetElementType(info.m_uidEt))
         Dim sEtNamePlusExp As String = "Not Recognized"
         If et IsNot Nothing Then
             sEtNamePlusExp = et.p_sName
@@ -388,7 +393,7 @@ Friend Class CDBAttachment
         End If
         Dim r As CInfo = New CInfo_Ret("Error")
         Dim zerr As New Collection
-        If General.g_Log.IsLevel("Coms", IXTETO.general.ell.Verbose) Then
+        If General.g_Log.IsLevel("Coms", IXTETO.general.ell.Verbose) AndAlso info.m_SideRec IsNot Nothing Then
             info.m_SideRec.Log()
         End If
 
@@ -397,7 +402,9 @@ Friend Class CDBAttachment
 
             Dahm = New CDataEtReply(info.m_uidEt)
             zerr.Add(Dahm)
-            info.m_SideRec.AddDirtyItems_io(Dahm, m_db.p_ReadbleSession, et, 1000000)
+            If info.m_SideRec IsNot Nothing Then
+                info.m_SideRec.AddDirtyItems_io(Dahm, m_db.p_ReadbleSession, et, 1000000)
+            End If
             If General.g_Log.IsLevel("Coms", IXTETO.general.ell.Verbose) Then
                 Dahm.Log()
             End If
@@ -440,8 +447,12 @@ Friend Class CDBAttachment
 
             If et Is Nothing Then
             Else
-                zCDR = New CDataEtReply(ref.m_uidEt)
-                zerr.Add(zCDR, zCDR.m_uidEt.ToString)
+                If zerr.Contains(ref.m_uidEt.ToString) Then
+                    zCDR = zerr(ref.m_uidEt.ToString)
+                Else
+                    zCDR = New CDataEtReply(ref.m_uidEt)
+                    zerr.Add(zCDR, zCDR.m_uidEt.ToString)
+                End If
                 recbits = ref.m_RecBits
                 Select Case ref.m_ItemRequest
                     Case EItemRequest.Header
