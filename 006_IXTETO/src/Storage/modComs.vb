@@ -40,6 +40,7 @@ Module modComs
                     SetKeepAlive(SafeAccept, 3000, 3000)
                 End If
             Catch eSocket As SocketException
+            Catch eDisposed As ObjectDisposedException
             Catch eArgumentEx As ArgumentException
             Catch eSecurity As System.Security.SecurityException
             End Try
