@@ -403,6 +403,7 @@ Namespace Store
 
         Public Function CreateNewElement_AW_ex(ByVal ManagementReview As CManagementReview) As CElement
             Dim eCreated As CElement = CreateNewElement_AW_ex(m_eiNew, m_eiidParent, m_fidParentField, m_iChildPos, ManagementReview, m_eiidSubject, m_iSiblingPosition)
+            If eCreated IsNot Nothing Then m_iSiblingPosition = eCreated.p_iSiblingPos
             Return eCreated
         End Function
 
