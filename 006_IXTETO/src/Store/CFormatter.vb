@@ -98,12 +98,12 @@ Class WGenericDlg_WinName
     End Sub 'New
 
     ''' <summary>
-    ''' ClearWinName runs even when a handler has set e.Cancel, so a cancelled close still clears
+    ''' ClearWinName runs only when no handler has set e.Cancel, so a cancelled close keeps
     ''' the name.
     ''' </summary>
     Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
         MyBase.OnClosing(e)
-        ClearWinName()
+        If Not e.Cancel Then ClearWinName()
     End Sub 'OnClosing
 
 
@@ -249,7 +249,7 @@ Class WGenericDlg_Wizard
 
     Public Overridable Sub ReviewWizardBtnEnabling()
         Dim bCanMoveForward As Boolean = (m_iCurrentlySetWizPage < p_iNumPages - 1)
-        SetWizardButtonEnabling(True, True, bCanMoveForward)
+        SetWizardButtonEnabling(True, True, Not bCanMoveForward)
     End Sub
 
     Public Sub New(ByVal store As CStore, ByVal sTitle As String)
