@@ -46,6 +46,7 @@ Namespace Store
                         If Not (fFeederY Is Nothing) And bOk Then
                             bOk = fFeederY.EnsureOpen_try(False) = ETryOpenResult.OK
                         End If
+                        If bOk Then
 
                         Dim sKey As String
                         Dim zNew, zExist As Collection
@@ -131,6 +132,7 @@ Namespace Store
                                     End If
                                 End If
                             Next
+                        End If
                         End If
                     End If
                 End If
