@@ -257,7 +257,7 @@ Friend Class CRecursiveCompListDef
             bw.Write(uidRootType)
 
             'ref type id
-            uidRefType = Me.m_etRefType.m_uid
+            uidRefType = Me.m_etuidRefType
             bw.Write(uidRefType)
 
 
@@ -290,7 +290,7 @@ Friend Class CRecursiveCompListDef
 
             Dim uidRT As Int64 'root type
             uidRT = br.ReadInt64
-            Me.m_etRootType = db.GetElememtType(uidRT)
+            Me.m_etuidRootType = uidRT
             Dim uidRef As Int64
             uidRef = br.ReadInt64
 
