@@ -399,7 +399,7 @@ Partial Friend Class CStore
         Dim ms As New MemoryStream
         bw = New BinaryWriter(ms)
         bw.Write(txt)
-        buffer = New Byte(CInt(ms.Length)) {}
+        buffer = New Byte(CInt(ms.Length) - 1) {}
         ms.Seek(0, SeekOrigin.Begin)
         ms.Read(buffer, 0, CInt(ms.Length))
         Return PutBufferToListOfBlobsUsingATransaction_AR_Att(buffer, fBlobList)
@@ -494,6 +494,7 @@ Partial Friend Class CStore
         Else
             e.m_sAddress = Nothing
         End If
+        GenDlgBrowse.Dispose()
     End Sub
     ''' <summary>
     ''' Returns Nothing when no database is attached.
