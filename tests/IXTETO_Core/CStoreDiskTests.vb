@@ -209,4 +209,16 @@ Public Class CStoreDiskTests
         Assert.Equal(Storage.EAttachState.Attatched_NoInfrastructure, store.p_AttachState)
         Assert.False(store.p_bIsLoggedOn)
     End Sub
+
+    <Fact>
+    Public Sub OpeningSilentlyAsAnUnknownUserSaysSo()
+        Dim store As CStore = CreateStore("TestDb")
+        Dim DbLocator As CDbLocator = store.p_DbLocator
+        store.LogOffAndDisconect_val(EVolume.Quiet)
+        Using AnswerDialogs()
+            Assert.Equal(EOpenResult.GeneralFailure, store.ConnectToDatabase_att(DbLocator.m_GrandPath, DbLocator.m_sName, "Nobody", EAutoLogonType.Silent))
+        End Using
+        Assert.Contains("'Nobody' could not be logged on", m_zShown)
+        Assert.False(store.p_bIsLoggedOn)
+    End Sub
 End Class

@@ -430,9 +430,9 @@ Namespace Store
                 ' This check follows both logon paths, so a cancelled dialog ends as Disconnected
                 ' with no message box.
                 If Not Me.p_bIsLoggedOn Then
-                    sErrorMessage = "Logon cancelled."
+                    If result = EOpenResult.OK Then sErrorMessage = "Logon cancelled."
                     If m_dbs IsNot Nothing Then m_dbs.Disconnect_WithoutStop("", EVolume.Load, ERaiseDisconnectedEvent.Yes)
-                    result = EOpenResult.Disconnected
+                    If result = EOpenResult.OK Then result = EOpenResult.Disconnected
                 End If
 
 
@@ -616,6 +616,7 @@ Namespace Store
 
                         If Not m_dbs.EndWriteSession(-1) Then
                             sErrorMessage = "Error accessing new database"
+                            result = EOpenResult.GeneralFailure
                         End If
 
                         If sErrorMessage = "" Then
@@ -631,6 +632,7 @@ Namespace Store
                     Else
 
                         sErrorMessage = "Error accessing new database"
+                        result = EOpenResult.GeneralFailure
 
                     End If
 
@@ -668,8 +670,8 @@ Namespace Store
             End If
 
 
-            ' Only result decides the return value. A message left in sErrorMessage by the write
-            ' session, the enum update, the reconnect or the blueprint does not make this False.
+            ' Only result decides the return value. A message left in sErrorMessage by the enum
+            ' update, the reconnect or the blueprint does not make this False.
             Return result = EOpenResult.OK
 
         End Function
@@ -797,6 +799,8 @@ Namespace Store
 
                 Catch ex As IO.IOException
                     result = EOpenResult.GeneralFailure
+                Finally
+                    If file IsNot Nothing Then file.Dispose()
                 End Try
 
             End If
