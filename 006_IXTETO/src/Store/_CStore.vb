@@ -395,7 +395,7 @@ Class CActionElement_Delete
 
     Public Sub ReDoAction_AW_ex(ByVal ManagementReview As CManagementReview) Implements IAction.ReDoAction_AW_ex
         'AW(m_iSiblingPosition and images)
-        TakeElementOut_AssumeWrite(Nothing)
+        TakeElementOut_AW_ex(ManagementReview)
     End Sub
     Public Sub UndoAction_AW_ex(ByVal ManagementReview As CManagementReview) Implements IAction.UndoAction_AW_ex
         PutElementBack_AW_ex(ManagementReview)
