@@ -390,7 +390,7 @@ Namespace UI_NodeTree
             iStart = sText.IndexOf("/"c)
             m_sDatabasePsudoGid = sText.Substring(0, iStart)
             sText = sText.Substring(iStart + 1)
-            While iStart > 0
+            While iStart >= 0
                 iStart = sText.IndexOf("/"c)
                 If iStart > 0 Then
                     col.Add(New CEiidDescriptor(sText.Substring(0, iStart)))
