@@ -54,7 +54,7 @@ Namespace ThreadEvent
                 ' throw an exception.
                 If Me.userStateToLifetime.Contains(taskId) Then
                     ' A duplicate taskId is rejected before any work starts. An id becomes free
-                    ' again only when CompletionMethod removes it.
+                    ' again when CompletionMethod or CancelAsync removes it.
                     Throw New ArgumentException("Task ID parameter must be unique", "taskId")
                 End If
 
@@ -85,9 +85,17 @@ Namespace ThreadEvent
                     ' is still registered.
                     Dim e As New CalculatePrimeCompletedEventArgs(0, 1, False, Nothing, True, asyncOp.UserSuppliedState)
                     asyncOp.PostOperationCompleted(onCompletedDelegate, e)
+                    Me.userStateToLifetime.Remove(taskId)
                 End If
             End SyncLock
         End Sub
+
+        ' True once the operation is no longer the registered one for its taskId.
+        Private Function TaskCanceled(ByVal asyncOp As AsyncOperation) As Boolean
+            SyncLock Me.userStateToLifetime.SyncRoot
+                Return Me.userStateToLifetime(asyncOp.UserSuppliedState) IsNot asyncOp
+            End SyncLock
+        End Function
 
         ' This is the method that does the actual work.
         Private Sub CalculateWorker(ByVal numberToTest As Integer, ByVal asyncOp As AsyncOperation, ByVal completionMethodDelegate As SendOrPostCallback)
@@ -121,7 +129,7 @@ Namespace ThreadEvent
             primes.Add(2)
             primes.Add(3)
 
-            Do While n < numberToTest
+            Do While n < numberToTest AndAlso Not TaskCanceled(asyncOp)
                 If IsPrime(primes, n, firstDivisor) Then
                     ' The percentage is n over numberToTest times 100; for example, n = 50 and
                     ' numberToTest = 200 give 25.
@@ -167,7 +175,7 @@ Namespace ThreadEvent
             Loop
             ' If the list runs out before the square root is passed, n counts as prime. That is
             ' correct only when primes holds every prime up to the square root of n.
-            Return Not foundDivisor
+            Return Not foundDivisor AndAlso n > 1
         End Function
 
         ' This method is called on the user interface thread.
@@ -206,15 +214,21 @@ Namespace ThreadEvent
             Dim asyncOp As AsyncOperation = state.asyncOp
             Dim completeArg As CalculatePrimeCompletedEventArgs = New CalculatePrimeCompletedEventArgs(state.numberToTest, state.firstDivisor, state.isPrime, state.ex, False, asyncOp.UserSuppliedState)
 
+            Dim canceled As Boolean
             SyncLock Me.userStateToLifetime.SyncRoot
                 ' The taskId is removed before the completion is posted, so the same id may be
                 ' started again once the completion arrives.
-                Me.userStateToLifetime.Remove(asyncOp.UserSuppliedState)
+                canceled = Me.userStateToLifetime(asyncOp.UserSuppliedState) IsNot asyncOp
+                If Not canceled Then
+                    Me.userStateToLifetime.Remove(asyncOp.UserSuppliedState)
+                End If
             End SyncLock
 
             ' End the task. The asyncOp object is responsible 
             ' for marshaling the call.
-            asyncOp.PostOperationCompleted(onCompletedDelegate, completeArg)
+            If Not canceled Then
+                asyncOp.PostOperationCompleted(onCompletedDelegate, completeArg)
+            End If
 
             ' Note that after the call to OperationCompleted, 
             ' asyncOp is no longer usable, and any attempt to use it
