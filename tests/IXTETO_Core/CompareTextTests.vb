@@ -37,4 +37,12 @@ Public Class CompareTextTests
         Assert.Equal(ECompareResults.LessThan, formatter.CompareObjects("apple", "Banana"))
         Assert.Equal(ECompareResults.EqualTo, formatter.CompareObjects("abc", "ABC"))
     End Sub
+
+    <Fact>
+    Public Sub ColumnSortOrdersTwoSublistsOneWayRound()
+        Dim formatter As New IXTETO.UI_Clause.CFormatter_Sublist
+        Dim f1 As New Object
+        Dim f2 As New Object
+        Assert.NotEqual(formatter.CompareObjects(f1, f2), formatter.CompareObjects(f2, f1))
+    End Sub
 End Class

@@ -34,12 +34,16 @@ Friend Class CFormatter_Sublist
 
     'NOTE: this type of Formatter is for links as the value in a single link. it is not for a list of links.
     Friend Overrides Function CompareObjects(ByVal v1 As Object, ByVal v2 As Object) As IXTETO.general.ECompareResults
-        ' Nothing sorts before any field. Distinct non-null fields are never EqualTo.
+        ' Nothing sorts before any field. Distinct non-null fields are ordered by identity hash code.
         If v1 Is Nothing And v2 Is Nothing Then Return IXTETO.general.ECompareResults.EqualTo
         If v1 Is Nothing Then Return IXTETO.general.ECompareResults.LessThan
         If v2 Is Nothing Then Return IXTETO.general.ECompareResults.GreaterThan
         If v1 Is v2 Then Return IXTETO.general.ECompareResults.EqualTo
-        Return IXTETO.general.ECompareResults.LessThan
+        Dim h1 As Integer = System.Runtime.CompilerServices.RuntimeHelpers.GetHashCode(v1)
+        Dim h2 As Integer = System.Runtime.CompilerServices.RuntimeHelpers.GetHashCode(v2)
+        If h1 > h2 Then Return IXTETO.general.ECompareResults.GreaterThan
+        If h1 < h2 Then Return IXTETO.general.ECompareResults.LessThan
+        Return IXTETO.general.ECompareResults.EqualTo
     End Function
     Friend Overrides Function DoIsSame(ByVal v1 As Object, ByVal v2 As Object) As Boolean
         ' Sameness is identity, not content.
