@@ -149,7 +149,7 @@ Friend MustInherit Class CPara_Clause_Simple
 		mc.p_BorderStyle = Windows.Forms.BorderStyle.None
 		SetLayout_Control(mc, hl, UI_Page.EParaLayoutFlags.None)
 
-		Height = c_mycontrolData.p_control.Height + (DisplayRectangle.Height - Height)
+		Height = c_mycontrolData.p_control.Height + (Height - DisplayRectangle.Height)
 		ReformatToPosition(Width)
 	End Sub
 
