@@ -308,7 +308,9 @@ Friend Class CPic
         MyBase.OnPaint(e)
         ' The background is filled first so the previous image does not remain where the new one
         ' leaves gaps.
-        e.Graphics.FillRectangle(New SolidBrush(Me.BackColor), 0, 0, Me.Width, Me.Height)
+        Using brBack As New SolidBrush(Me.BackColor)
+            e.Graphics.FillRectangle(brBack, 0, 0, Me.Width, Me.Height)
+        End Using
         If Not m_image Is Nothing Then
             ' SourceOver blends the image's transparent pixels onto the background just filled.
             e.Graphics.CompositingMode = Drawing2D.CompositingMode.SourceOver

@@ -210,7 +210,9 @@ Partial Friend Class CExtender
         MyBase.OnPaint(e)
         ' Hover state comes from OnMouseEnter and OnMouseLeave, which both repaint.
         If m_bMouseOver Then
-            e.Graphics.FillRectangle(New SolidBrush(Lighten(SystemColors.ActiveCaption, 0.3)), ClientRectangle)
+            Using brHover As New SolidBrush(Lighten(SystemColors.ActiveCaption, 0.3))
+                e.Graphics.FillRectangle(brHover, ClientRectangle)
+            End Using
         Else
             e.Graphics.FillRectangle(Brushes.White, ClientRectangle)
         End If
