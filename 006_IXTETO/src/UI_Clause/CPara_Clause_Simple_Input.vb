@@ -106,9 +106,9 @@ Friend Class CPara_Clause_Simple_Input
             ' type and is dropped.
             If bTypeChanged Then
                 Me.m_formatter = Nothing
-                Me.SetupInputControl()
-
                 Me.m_objValue = Nothing
+
+                Me.SetupInputControl()
             Else
                 '.   type not changed
                 If InputDescExisting.m_sTypedFormat <> refInputDesc.m_sTypedFormat Then
