@@ -24,8 +24,8 @@ Namespace UI_Clause
                 ccForEach.AssureAbsoluteRefs(zCreatedImgs)
             Next
 
-            Dim rowcondForEach As UI_Table.CViewItem_CondY
-            For Each rowcondForEach In Me.m_zColConditions
+            Dim rowcondForEach As UI_Spin.CViewItem_Cond
+            For Each rowcondForEach In Me.m_zRowConditions
                 rowcondForEach.AssureAbsoluteRefs(zCreatedImgs)
             Next
         End Sub
