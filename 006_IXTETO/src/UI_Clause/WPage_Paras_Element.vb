@@ -386,7 +386,7 @@ Namespace UI_Clause
             Dim zMarkers As Collection
             zMarkers = New Collection
             For Each para In Me.p_zParas
-                If (para.p_sPropertyMarker.ToLower = namePropertyIgnore.ToLower) = False And Not zMarkers.Contains(para.p_sPropertyName.ToLower) Then
+                If (para.p_sPropertyMarker.ToLower = namePropertyIgnore.ToLower) = False And Not zMarkers.Contains(para.p_sPropertyMarker.ToLower) Then
                     zMarkers.Add(para.p_sPropertyMarker, para.p_sPropertyMarker.ToLower)
                 End If
             Next para
@@ -1395,6 +1395,7 @@ Namespace UI_Clause
                                 End Select
                                 If eret <> ETryOpenResult.OK Then
                                     TearDownAndDispose_ControlTree(pc)
+                                    Exit For 'Next pdHost
                                 End If
                             End If
                         End If
@@ -2228,6 +2229,7 @@ Namespace UI_Clause
                                 Me.ReviewAndAddCmdsToContextMenu(WSheet.ECmdsForced.No)
                             End If
                         End If
+                        Wgd.Dispose()
                     End If
                 Else
                     eResult = EOpenResult.GeneralFailure
