@@ -881,7 +881,7 @@ Friend Class CTSMenuItem_Cmd
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         ' Clearing the WithEvents field unhooks the manager events.
         m_CmdManager = Nothing
-        If Not disposing Then
+        If disposing Then
             MyBase.Dispose(disposing)
         End If
 
