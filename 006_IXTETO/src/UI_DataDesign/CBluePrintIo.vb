@@ -89,8 +89,11 @@ Partial Friend Class CBluePrint
                     Case -1
                         m_BufferType = EBufferType.Extended
                         len = br.ReadInt64
-                        m_buffer = ReadBlock(br, len)
+                        ' The stored length includes its own 8-byte slot.
+                        m_buffer = ReadBlock(br, len - 8)
                         If m_buffer Is Nothing Then bOk = False
+                    Case Else
+                        bOk = False
                 End Select
             End If
         Catch ex As System.IO.IOException
