@@ -32,6 +32,7 @@ Namespace UI_DataDesign
 
 #Region "Methods - New - General"
 		Public Sub New(ByVal env As IEnv, ByVal br As BinaryReader)
+			m_env = env
 			Load_io(env, br)
 		End Sub
 
@@ -815,6 +816,7 @@ Namespace UI_DataDesign
 				End If
 			Next
 
+			bRet = bChangeDd
 			Return bRet
 		End Function
 
@@ -1714,7 +1716,7 @@ found1:
 					Next
 					For Each fi In zFie
 						If fi.m_FieldDesc.m_edt = EDataType.Enumeration Then
-							If fi.m_FieldDesc.m_entiRef.m_sName = sEnumTypeName Then
+							If fi.m_FieldDesc.m_entiRef.m_sName.ToLower = sEnumTypeName.ToLower Then
 								eti.RemoveFieldDefImg(fi.m_FieldDesc.m_sName)
 							End If
 						End If
@@ -1754,8 +1756,8 @@ found1:
 					Next
 					For Each fi In zFie
 						If fi.p_bIsReferenceMetaType Then
-							If fi.m_FieldDesc.p_sRefElementType = sElementTypeDefImg _
-							Or fi.m_FieldDesc.p_sMetaRefElementType = sElementTypeDefImg Then
+							If String.Compare(fi.m_FieldDesc.p_sRefElementType, sElementTypeDefImg, True) = 0 _
+							Or String.Compare(fi.m_FieldDesc.p_sMetaRefElementType, sElementTypeDefImg, True) = 0 Then
 								eti.RemoveFieldDefImg(fi.m_FieldDesc.m_sName)
 							End If
 						End If
