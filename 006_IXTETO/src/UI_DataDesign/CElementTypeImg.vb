@@ -79,11 +79,17 @@ Friend Class CElementTypeImg
         Return 123000000  ' default Field ID
     End Function
 
+    Private m_bSearchingRoute As Boolean = False
+
     ''' <summary>
     ''' Depth-first search for a path of reference columns from this table to the table with uid
     ''' uidTarget. Ids are only added on success, so on failure zRoute is left unchanged.
     ''' </summary>
     Public Function GetRootToSubTable(ByRef zRoute As Collection, ByVal uidTarget As Int64) As Boolean
+        ' A table already on the current search path is not entered again, so reference cycles end.
+        If m_bSearchingRoute Then Return False
+        m_bSearchingRoute = True
+        Try
         Dim eti As CElementTypeImg = Nothing
         For Each fid As CFieldDefImg In m_zFieldDefImgs
             If fid.p_dt = calc.EDataType.CompRefCol Then
@@ -105,6 +111,9 @@ Friend Class CElementTypeImg
             End If
         Next
         Return False
+        Finally
+            m_bSearchingRoute = False
+        End Try
     End Function
 
     Public Property p_fidSortedBy() As Int32
