@@ -67,6 +67,7 @@ Friend Class CFormatter_StringList_ElementTypes
     If etype Is Nothing And er = EErrorResponse.ThrowError Then
       Throw New CException_FormatingError("Type not found.")
     End If
+    If etype Is Nothing Then Return Nothing
     Return etype.m_uid
   End Function
 End Class
