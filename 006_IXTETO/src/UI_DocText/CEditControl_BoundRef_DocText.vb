@@ -376,7 +376,7 @@ Namespace UI_DocText
                                 End If
 
 
-                                If Not bIsNothingOrEmpty(eiid) Then
+                                If bGood AndAlso Not bIsNothingOrEmpty(eiid) Then
                                     If bVal Is Nothing Then
                                         ' An emptied field deletes the element itself instead of
                                         ' storing an empty buffer.
