@@ -58,4 +58,11 @@ Public Class FileCellTests
         Assert.Equal("notes.txt", UI_File.modFile.GetFileInfo(store, eFile.p_Eiid).m_sName)
         store.LogOffAndDisconect_val(EVolume.Quiet)
     End Sub
+
+    <Fact>
+    Public Sub AFileCheckedOutByAnotherUserIsAChange()
+        Dim fiFree As New UI_File.CFileInfo With {.m_sName = "notes.txt"}
+        Dim fiTaken As New UI_File.CFileInfo With {.m_sName = "notes.txt", .m_idCheckOutTo = 7}
+        Assert.False(fiTaken.IsSame(fiFree))
+    End Sub
 End Class

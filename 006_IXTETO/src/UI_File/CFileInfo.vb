@@ -43,6 +43,10 @@ Friend Class CFileInfo
       Return False
     End If
 
+    If fi.p_bIsCheckedOutToOtherUser <> Me.p_bIsCheckedOutToOtherUser Then
+      Return False
+    End If
+
     'Is this check out to the local user?
     If fi.m_bCheckOutToLocalUser = True Then
       If fi.m_idCheckOutTo <> Me.m_idCheckOutTo Then
