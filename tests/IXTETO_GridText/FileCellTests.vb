@@ -60,6 +60,13 @@ Public Class FileCellTests
     End Sub
 
     <Fact>
+    Public Sub AnEmptyFileCellIsTheSameEmptyValueNextTime()
+        Dim renderer As New UI_File.CRenderer_File
+        Assert.True(renderer.IsRenderableValueTheSame(Nothing))
+        Assert.False(renderer.IsRenderableValueTheSame(New UI_File.CFileInfo With {.m_sName = "notes.txt"}))
+    End Sub
+
+    <Fact>
     Public Sub AFileCheckedOutByAnotherUserIsAChange()
         Dim fiFree As New UI_File.CFileInfo With {.m_sName = "notes.txt"}
         Dim fiTaken As New UI_File.CFileInfo With {.m_sName = "notes.txt", .m_idCheckOutTo = 7}

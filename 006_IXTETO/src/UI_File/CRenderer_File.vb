@@ -35,10 +35,12 @@ Friend Class CRenderer_File
   End Function
 
   ''' <summary>
-  ''' Both value and the stored file info must be non-Nothing, because IsSame reads fields of both.
+  ''' Nothing or an empty name counts as no file, as in SetData; IsSame is only called when both are present.
   ''' </summary>
   Public Overrides Function IsRenderableValueTheSame(ByVal value As Object) As Boolean
     Dim fileinfo As CFileInfo = CType(value, CFileInfo)
+    If fileinfo IsNot Nothing AndAlso fileinfo.m_sName = "" Then fileinfo = Nothing
+    If fileinfo Is Nothing OrElse Me.m_FileInfo Is Nothing Then Return fileinfo Is Me.m_FileInfo
     Dim b As Boolean = fileinfo.IsSame(Me.m_FileInfo)
     Return b
   End Function
