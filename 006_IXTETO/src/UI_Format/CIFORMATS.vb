@@ -116,6 +116,7 @@ Namespace UI_Format
                             m_iLastDpMin = CInt(st.p_At.ToString)
                             st.Advance()
                         End If
+                        Continue While
                 End Select
                 st.Advance()
             End While
