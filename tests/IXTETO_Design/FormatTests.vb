@@ -33,4 +33,25 @@ Public Class FormatTests
         Assert.Throws(Of CException_FormatingError)(Function() Format_StringToDuration_fe("5", "", EErrorResponse.ThrowError))
         Assert.Throws(Of CException_FormatingError)(Function() Format_StringToBool_fe("maybe", "Yes No", EErrorResponse.ThrowError))
     End Sub
+
+    ' A date format picked in the format editor with the time set to None, under a culture whose
+    ' long date begins with the weekday name, keeps the day once, in the culture's order, and ends
+    ' with no space.
+    <Fact>
+    Public Sub DateFormatEditor_DateWithoutTime_ShowsTheDayOnceAndNoTrailingSpace()
+        Dim ciWas As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Using w As New WFormat_Date
+                For Each cb As IXTETO.UI_General.CComboBox In {w.c_cbDateFormat, w.c_cbTimeFormat}
+                    ' Picked as the list's item click picks it: the item, then its change notice.
+                    cb.SelectedIndex = If(cb Is w.c_cbDateFormat, 1, 0)
+                    GetType(IXTETO.UI_General.CComboBox).GetMethod("OnSelectedItemChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cb, {EventArgs.Empty})
+                Next
+                Assert.Equal("MMM/d/yy", w.p_FormatString)
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = ciWas
+        End Try
+    End Sub
 End Class

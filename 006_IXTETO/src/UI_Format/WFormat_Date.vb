@@ -65,15 +65,18 @@ Namespace UI_Format
       Return sFormatString
     End Function
     ''' <summary>
-    ''' Keeps the characters of sUnord in the order they first occur in sOrd, one per run. For
-    ''' example, pattern "d MMMM yyyy" gives "dMy".
+    ''' Keeps the characters of sUnord in the order they first occur in sOrd, once each. For
+    ''' example, pattern "d MMMM yyyy" gives "dMy". A run of three or more d is the weekday name,
+    ''' not the day, so "dddd, MMMM d, yyyy" gives "Mdy".
     ''' </summary>
     Public Shared Function MakeOrder(ByVal sUnord As String, ByVal sOrd As String) As String
       Dim sRes As String = ""
       Dim txt As New IXTETO.Parser.SText(sOrd)
       While Not txt.p_bIsAtEnd
-        If sUnord.IndexOf(txt.p_At) >= 0 Then sRes &= txt.p_At
-        txt.SkipRepeats()
+        Dim c As Char = txt.p_At
+        If txt.SkipRepeats() < 3 OrElse c <> "d"c Then
+          If sUnord.IndexOf(c) >= 0 AndAlso sRes.IndexOf(c) < 0 Then sRes &= c
+        End If
       End While
       Return sRes
     End Function
@@ -186,9 +189,9 @@ Namespace UI_Format
     Private Sub UpdateFormat()
       Dim sRes As String = ""
       sRes &= GetSelectedLocalFormat(c_cbDateFormat, m_LocalDateFormatOrder, "/"c)
-      ' The space is added only when a date part exists, so a time-only format has no leading
-      ' space.
-      If sRes <> "" Then sRes &= " "
+      ' The space is added only when both a date part and a time part exist, so neither end has a
+      ' stray space.
+      If sRes <> "" AndAlso GetSelectedLocalFormat(c_cbTimeFormat, m_LocalTimeFormatOrder, ":"c) <> "" Then sRes &= " "
 
       Dim sTimeFormat As String = GetSelectedLocalFormat(c_cbTimeFormat, m_LocalTimeFormatOrder, ":"c)
       ' Example: date "d/MMM/yy" with time "hh:mm" gives "d/MMM/yy HH:mm" when 24 hour is checked,
