@@ -146,7 +146,7 @@ Public Class WFormat_Duration
         Const nWeekTicks As Long = nDayTicks * 7
         Dim t As Long
 
-        t = nWeekTicks + (3 + nDayTicks) + 2 * nHourTicks + 3 * nMinuteTicks + 4 * nSecondTicks + 5678900
+        t = nWeekTicks + (3 * nDayTicks) + 2 * nHourTicks + 3 * nMinuteTicks + 4 * nSecondTicks + 5678900
         oFormat = New CDurationFormat(m_sFormat)
 
         c_lbExample.Text = oFormat.MakeFormattedString(New TimeSpan(t))
