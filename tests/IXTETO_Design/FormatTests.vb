@@ -54,4 +54,12 @@ Public Class FormatTests
             Threading.Thread.CurrentThread.CurrentCulture = ciWas
         End Try
     End Sub
+
+    ' The number format editor gives back a format with a multiplier and leading text as loaded.
+    <Fact>
+    Public Sub NumberFormatEditor_KeepsLeadingTextAfterAMultiplier()
+        Using w As New WFormat_Number("(2)""$""#,##0.00")
+            Assert.Equal("(2)""$""#,##0.00", w.MakeFormatString())
+        End Using
+    End Sub
 End Class

@@ -125,6 +125,9 @@ Public Class WFormat_Number
         Dim iDecimalAt, iDigitAt, iHashAt, iPrefixEndsAt As Integer
         Dim dPrefix, dSuffix As String
         Dim mulp As Integer
+        ' mulp receives the power-of-ten multiplier shown in the multiplier list; the
+        ' Thousands preset uses -3.
+        BreakDownNumberFormatString(sFormat, mulp, sFormat)
         With New Parser.SText(sFormat)
             iDecimalAt = -1
             iDigitAt = -1
@@ -132,9 +135,6 @@ Public Class WFormat_Number
             hasDigitGroupingComma = False
 
             iPrefixEndsAt = 0
-            ' mulp receives the power-of-ten multiplier shown in the multiplier list; the
-            ' Thousands preset uses -3.
-            BreakDownNumberFormatString(sFormat, mulp, sFormat)
 
             ' A quoted string met before any digit, hash, comma or dot is the prefix; any later
             ' one is the suffix, and the last suffix wins. Positions are indexes into the string,
