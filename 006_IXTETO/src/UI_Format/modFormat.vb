@@ -300,8 +300,9 @@ Namespace UI_Format
                     Dim uidRefObj As Long = zObjs.p_uidRefObj
 
                     If zObjs.p_uidRefObj <> 0 Then
-                        ' env is used only for a typed list, and must then be set.
-                        Dim objdef As calc.IObjDef = env.GetObjDef(uidRefObj, calc.EGhost.No)
+                        ' env is used only for a typed list; without it the rows are called temporary.
+                        Dim objdef As calc.IObjDef = Nothing
+                        If Not (env Is Nothing) Then objdef = env.GetObjDef(uidRefObj, calc.EGhost.No)
 
 
                         If Not objdef Is Nothing Then
@@ -436,7 +437,9 @@ Namespace UI_Format
                 Case EFormatType.Bool : sOut = ("B" & sFormat)
                 Case EFormatType.Reference : sOut = ("R" & sFormat)
                 Case EFormatType.ObjList : sOut = ("L" & sFormat)
-                ' Enumeration, NumList and None get no prefix, so the format is returned as given.
+                Case EFormatType.NumList : sOut = (k_cSuffix_Format_NumberList & sFormat)
+                Case EFormatType.Enumeration : sOut = (k_cSuffix_Format_Enumeration & sFormat)
+                ' None gets no prefix, so the format is returned as given.
                 Case Else
                     sOut = sFormat
             End Select
@@ -541,6 +544,7 @@ Namespace UI_Format
                                             Throw New general.CException_FormatingError("Unrecognized character '" & CStr(sx.p_At & "'"))
                                         Else
                                             iDuration = 0
+                                            Exit While
                                         End If
                                 End Select
                             Else
