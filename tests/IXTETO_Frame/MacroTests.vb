@@ -225,6 +225,17 @@ Public Class MacroTests
     End Sub
 
     ''' <summary>
+    ''' A recorded click played back to a check button checks it, as the click did.
+    ''' </summary>
+    <Fact>
+    Public Sub ReplayedClickChecksTheCheckButton()
+        Dim btn As New IXTETO.UI_General.CCheckButton
+        Dim bufferAck As Byte() = Nothing
+        Assert.Equal("", btn.DoAct("Click", New CActArg_Text("x"), bufferAck))
+        Assert.True(btn.Checked)
+    End Sub
+
+    ''' <summary>
     ''' A page in a tab strip, such as a table's, is named under the strip by its tab's title, so the
     ''' acts inside it reach it in playback; a removed tab's page gives its name up.
     ''' </summary>

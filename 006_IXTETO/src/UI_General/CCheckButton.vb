@@ -71,7 +71,7 @@ Friend Class CCheckButton : Inherits CheckBox : Implements IWinName, IActor
         Dim sRet As String = ""
         Select Case idAct
             Case "Click"
-                Me.Checked = Not Me.Checked
+                If Not Me.AutoCheck Then Me.Checked = Not Me.Checked
                 OnClick(New System.EventArgs)
             Case "Focus"
                 FocusOn(Me)
