@@ -26,6 +26,7 @@ Namespace UI_General
         Friend Event Event_DropDownClosed As EventHandler
         Private m_iSelectedIndex As Integer = -1
         Private m_oldText As String = ""
+        Private m_bInterimRejected As Boolean = False
         Private m_bBackColorEmpty As Boolean = False
         Private WithEvents c_parent As System.Windows.Forms.Control
 
@@ -488,6 +489,7 @@ Namespace UI_General
 
                     If value = -1 Then
                         m_textbox.Text = ""
+                        m_SelectedItem = Nothing
                     Else
                         m_textbox.Text = m_menu.Items.Item(value).ToString
                         m_SelectedItem = m_menu.Items.Item(value)
@@ -542,6 +544,7 @@ Namespace UI_General
         ''' sees the change and sends a Final.
         ''' </summary>
         Private Sub ReviewInterimChange()
+            m_bInterimRejected = False
             If CStr(p_Value) <> CStr(m_valueOld) Then
 
                 Dim args As CEventArgs_EditFinished = New CEventArgs_EditFinished(EFinality.Validating, p_Value)
@@ -553,6 +556,7 @@ Namespace UI_General
                 Else
                     modUI_General.MyMsgBox(args.m_sError, MsgBoxStyle.OkOnly, "Error", Nothing)
                     Text = m_valueOld
+                    m_bInterimRejected = True
                 End If
 
             End If
@@ -606,6 +610,9 @@ Namespace UI_General
             ' Validation and the interim notice run before SelectedValueChanged, so subscribers
             ' see a value that has passed; the commit hook comes last.
             ReviewInterimChange()
+            If m_bInterimRejected Then
+                Return
+            End If
             RaiseEvent SelectedValueChanged(Me, e)
             OnSelectionChangeCommitted(e)
         End Sub
@@ -689,6 +696,7 @@ Namespace UI_General
         End Sub
 
         Protected Overrides Sub OnSizeChanged(ByVal e As System.EventArgs)
+            MyBase.OnSizeChanged(e)
             Reformat()
         End Sub
 
@@ -796,9 +804,16 @@ Namespace UI_General
             m_menu.Hide()
 
             If oSelectedItem IsNot Nothing Then
+                Dim iOldIndex As Integer = m_iSelectedIndex
+                Dim oOldItem As Object = m_SelectedItem
                 m_iSelectedIndex = m_menu.SelectedIndex
                 Me.SelectedItem = oSelectedItem
+                m_bInterimRejected = False
                 OnSelectedItemChanged(New EventArgs)
+                If m_bInterimRejected Then
+                    m_iSelectedIndex = iOldIndex
+                    m_SelectedItem = oOldItem
+                End If
             End If
         End Sub
 
