@@ -11,6 +11,7 @@ Namespace UI_General
          Me.Text = sText
          m_ActionHandler = ActionHandler
          m_context = context
+         Me.ToolTipText = sToolTip
       End Sub
 
       Private m_ActionHandler As ActionHandler
