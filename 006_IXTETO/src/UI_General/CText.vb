@@ -282,7 +282,7 @@ Friend Class CText : Inherits TextBox : Implements IWinName, IActor, IRender, IT
                         End If
                     End If
                 Case ENavType.Down
-                    If Multiline And GetLineFromCharIndex(SelectionStart) < GetLineFromCharIndex(10000) Then
+                    If Multiline And GetLineFromCharIndex(SelectionStart) < GetLineFromCharIndex(Text.Length) Then
                         nav.m_NavType = ENavType.None
                     End If
                 Case ENavType.Left
@@ -311,12 +311,15 @@ Friend Class CText : Inherits TextBox : Implements IWinName, IActor, IRender, IT
                         Dim iStart As Integer = SelectionStart
                         Dim iLength As Integer = SelectionLength
                         Dim sOld As String = Text
+                        Dim sApproved As String = m_sLastApprovedText
                         Text = sOld.Substring(0, iStart)
                         Text = Text & vbCrLf
                         If iStart + iLength < sOld.Length Then
                             Text = Text & sOld.Substring(iStart + iLength)
                         End If
                         SelectionStart = iStart + 2
+                        m_sLastApprovedText = sApproved
+                        g_MacroManager.AddActorAct(m_sWinName, "NewText", New CActArg_Text(Text))
                         Return True
                     End If
                     ' Inside a form, returning False lets normal key processing go on; otherwise
@@ -403,6 +406,7 @@ Friend Class CText : Inherits TextBox : Implements IWinName, IActor, IRender, IT
         layout.SetText(Text, g, Font, Font.Height, Width)
         layout.Rennder(g, New Point(0, 0), New Size(Width, Height), m_RenderInfo)
         g.Clip = rgnOldClip
+        rgnOldClip.Dispose()
         If offset = EOffset.Location Then
             g.TranslateTransform(-Location.X, -Location.Y, MatrixOrder.Prepend)
         End If
