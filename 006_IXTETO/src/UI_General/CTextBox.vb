@@ -638,13 +638,13 @@ Friend Class CTextBox
                 Case ETextBoxMode.Float
                     'B1659
                     If IsFloat(Me.Text) <> "" Then
-                        Text = m_sLastFormatterText
+                        SetTextWithoutOldCopies(m_sLastFormatterText)
                     Else
                         m_sLastFormatterText = Text
                     End If
                 Case ETextBoxMode.Int
                     If IsInt(Me.Text) <> "" Then
-                        Text = m_sLastFormatterText
+                        SetTextWithoutOldCopies(m_sLastFormatterText)
                     Else
                         m_sLastFormatterText = Text
                     End If
