@@ -182,7 +182,9 @@ Friend Class CCheckBox
         ' bitmap's graphics measure it: CreateGraphics makes the box's window before the box has a
         ' parent, and Mono leaves such a window out of a parent made later, so a box first shown
         ' after that (Can be Frozen, under Advanced) never appears.
-        m_TextLayout.SetText(Text, Graphics.FromImage(New Bitmap(1, 1)), Font, Font.Height, 10000)
+        Using bmp As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(bmp)
+            m_TextLayout.SetText(Text, g, Font, Font.Height, 10000)
+        End Using
         m_iTextWidth = m_TextLayout.p_iPreferedWidth
     End Sub
     Public Overrides Property Text() As String

@@ -223,6 +223,7 @@ Namespace UI_General
             ' 10000 is a layout width wide enough that the text is measured on one line. The
             ' button's overhead is added on top.
             c_btnAddNewRow.Width = CInt(gr.MeasureString(m_sAddNewBtnText, c_btnAddNewRow.Font, 10000).Width) + c_btnAddNewRow.p_iWidthOverhead
+            gr.Dispose()
             EnsureButtonPositions()
           End If
         End If
@@ -261,6 +262,7 @@ Namespace UI_General
           Dim gr As Graphics = c_btnAddNewColumn.CreateGraphics
           If Not gr Is Nothing Then
             c_btnAddNewColumn.Width = CInt(gr.MeasureString(m_sNewColBtnText, c_btnAddNewColumn.Font, 10000).Width) + c_btnAddNewColumn.p_iWidthOverhead
+            gr.Dispose()
             EnsureButtonPositions()
           End If
         End If
