@@ -148,7 +148,7 @@ Public Class WFind
         ' context.
         If sContextId <> "" Then
             id = CLng(sContextId)
-            If odContext.p_id <> id Then
+            If odContext Is Nothing OrElse odContext.p_id <> id Then
                 term = Nothing
             End If
         End If
