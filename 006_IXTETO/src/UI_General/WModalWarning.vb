@@ -32,7 +32,7 @@ Partial Public Class WModalWarning
         ' Stopping the timer after closing means no further open attempt starts against the closed
         ' window.
         c_timer.Stop()
-        g_MacroManager.DialogClosed(m_sWinName)
+        g_MacroManager.DialogClosed("ModalWarning")
         ClearWinName()
     End Sub
     Public Sub ClearWinName() Implements IWinName.ClearWinName
