@@ -251,7 +251,7 @@ Namespace UI_General
         Public Sub SetButtonPackage(ByVal ButtonPackage As IXTETO.UI_Page.EButtonPackage)
             Select Case ButtonPackage
                 Case IXTETO.UI_Page.EButtonPackage.BackFinishCancel
-                    SetButtons(IXTETO.UI_Page.EButtons.OK, IXTETO.UI_Page.EButtons.Cancel, IXTETO.UI_Page.EButtons.FinishWizard)
+                    SetButtons(IXTETO.UI_Page.EButtons.FinishWizard, IXTETO.UI_Page.EButtons.Cancel, IXTETO.UI_Page.EButtons.BackWizard)
 
                 Case IXTETO.UI_Page.EButtonPackage.OKCancel
                     SetButtons(IXTETO.UI_Page.EButtons.OK, IXTETO.UI_Page.EButtons.Cancel)
