@@ -156,6 +156,7 @@ Public Class WTabControl
 			End If
             zLineNew.Add(tab)
         Next
+        g.Dispose()
 
         Dim SelectedTabLine As Integer = 0
 		If m_sSelectedTab <> "" Then
