@@ -221,6 +221,7 @@ Friend Module modUI_General
     form.ShowDialog(GetMsgBoxParentForm())
 
     Dim result As MsgBoxResult = form.p_MsgBoxResult
+    form.Dispose()
 
     If iPrevState >= 0 Then
       m_SuspendableGarbageControl.ResumeGarbageCollection(iPrevState)
@@ -304,6 +305,7 @@ Friend Module modUI_General
     form.Text = sTitle
     form.c_lblMsg.Text = sMsg
     form.ShowDialog(formParent)
+    form.Dispose()
   End Sub
 
 
