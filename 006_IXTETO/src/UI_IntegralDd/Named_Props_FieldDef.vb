@@ -163,10 +163,10 @@ Namespace UI_IntegralDd
                 Return p_envPseudo.GetNextFreeDinamicObjDefIdGroup(iGroupSize)
             End Function
             ''' <summary>
-            ''' The Ghost argument is not forwarded. The pseudo store receives only the id.
+            ''' The Ghost argument is forwarded to the pseudo store together with the id.
             ''' </summary>
             Public Function GetObjDef(ByVal id As Long, Optional ByVal Ghost As calc.EGhost = calc.EGhost.No) As calc.IObjDef Implements calc.IEnv.GetObjDef
-                Return p_envPseudo.GetObjDef(id)
+                Return p_envPseudo.GetObjDef(id, Ghost)
             End Function
             Public Function GetObjDef(ByVal sName As String) As calc.IObjDef Implements calc.IEnv.GetObjDef
                 Return p_envPseudo.GetObjDef(sName)
