@@ -208,6 +208,7 @@ Partial Friend Class WPropertyDesign
         c_lbCalcGrid.Visible = bWithSpin
 
         c_rbManagedGrid.Visible = bWithSpin
+        c_lbAutoGrid_Comment.Visible = bWithSpin
     End Sub
 
 #End Region
