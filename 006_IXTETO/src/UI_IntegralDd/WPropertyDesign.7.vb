@@ -440,9 +440,9 @@ Namespace UI_IntegralDd
                         End If
                         If p_edt = EDataType.Str Then
 
-                            ' The accepted range is 0 to 1000 inclusive. 1001 is the first value
+                            ' The accepted range is 1 to 1000 inclusive. 1001 is the first value
                             ' rejected.
-                            If p_iMaxStringLength < 0 Then
+                            If p_iMaxStringLength <= 0 Then
                                 Return "Maximum text length must be greater than 0."
                             ElseIf p_iMaxStringLength > 1000 Then
                                 Return "Maximum text length must be less than " & (1000 + 1).ToString()
@@ -776,6 +776,7 @@ Namespace UI_IntegralDd
             End If
 
             c_cbRestrictedEdit.Enabled = p_TableType <> EKindOfTable.Managed
+            If p_TableType = EKindOfTable.Managed Then c_cbRestrictedEdit.p_checked = False
 
             c_cbShowRowHeaders.Visible = (c_rbTable.Checked Or c_rbCalcualtedValue.Checked Or c_rbVirtualTable.Checked)
 
