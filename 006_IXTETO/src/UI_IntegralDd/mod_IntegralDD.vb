@@ -247,7 +247,7 @@ Friend Function ApplyFieldHintChange_val(ByVal store As CStore, _
             Dim fdImg As UI_DataDesign.CFieldDefImg = etImg(pd.p_id)
             If Not fdImg Is Nothing Then
                 ' It is a field
-                If Not fdImg.p_sHint.ToLower.ToLower = sHint.ToLower Then
+                If Not String.Equals(fdImg.p_sHint, sHint, StringComparison.Ordinal) Then
                     fdImg.m_FieldDesc.m_sHint = sHint
                     bChangeMade = True
                 End If
@@ -255,7 +255,7 @@ Friend Function ApplyFieldHintChange_val(ByVal store As CStore, _
                 Dim cpdImg As UI_DataDesign.CCalculationPropdertDef_img = etImg.p_CalcPropDefImg(pd.p_id)
                 If Not cpdImg Is Nothing Then
                     ' It is a calcultaion
-                    If Not cpdImg.m_sHint.ToLower.ToLower = sHint.ToLower Then
+                    If Not String.Equals(cpdImg.m_sHint, sHint, StringComparison.Ordinal) Then
                         cpdImg.m_sHint = sHint
                         bChangeMade = True
                     End If
