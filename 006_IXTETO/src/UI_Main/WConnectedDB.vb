@@ -105,7 +105,7 @@ Namespace UI_Main
         Public Function Update_try(ByVal ua As calc.CUpdateArgs) As general.ETryOpenResult
             Dim result As general.ETryOpenResult = general.ETryOpenResult.OK
 
-            If Not m_eiidContext.p_bIsvallid Then
+            If m_eiidContext Is Nothing OrElse Not m_eiidContext.p_bIsvallid Then
                 result = general.ETryOpenResult.Invallid
             End If
 
