@@ -149,7 +149,7 @@ Partial Friend MustInherit Class CNode
     ' Returns -1 when the node is in no list.
     If rnParent Is Nothing = False Then
       Dim index As Integer = rnParent.IndexOf(Me)
-      If index > 0 Then
+      If index >= 0 Then
         If m_nodeParent Is Nothing = False Then
           index += m_nodeParent.GetIndentSlowly + 1
         End If
@@ -180,7 +180,7 @@ Partial Friend MustInherit Class CNode
     End Get
   End Property
   ''' <summary>
-  ''' The text area starts after the indent, one indent width and one node-height column. The
+  ''' The text area starts after the indent (depth times indent width) and two node-height columns. The
   ''' rectangle is empty while the node is detached.
   ''' </summary>
   Public ReadOnly Property Bounds() As Rectangle
@@ -189,7 +189,7 @@ Partial Friend MustInherit Class CNode
       If m_treeParent Is Nothing = False Then
         Dim pt As System.Drawing.Point = m_treeParent.p_ptDTL
         Dim indent As Integer = GetIndentSlowly()
-        rect.X = indent + m_treeParent.p_iIndentWidth + pt.X + m_treeParent.p_iNodeHeight
+        rect.X = indent * m_treeParent.p_iIndentWidth + pt.X + m_treeParent.p_iNodeHeight * 2
         rect.Width = m_treeParent.p_RightEdge - rect.X
         rect.Y = m_iTop + pt.Y
         rect.Height = m_treeParent.p_iNodeHeight
@@ -694,18 +694,21 @@ Partial Friend MustInherit Class CNode
   End Sub
   Public Sub Event_NodeRemoved(ByVal Node As CNode) Implements IRNParent.Event_NodeRemoved
     ' The selection is cleared while the node is still attached to the tree.
-    m_treeParent.EnsureNodeIsnotSelected(Node)
+    If m_treeParent Is Nothing = False Then m_treeParent.EnsureNodeIsnotSelected(Node)
     Node.p_treeParent = Nothing
+    Node.p_nodeParent = Nothing
     Event_ListChangedSize()
   End Sub
   Public Sub Event_SubNodesCleared() Implements IRNParent.Event_SubNodesCleared
     'Called after all nodes removed from the list
     'The event is called by the list.
 
-    If m_treeParent.SelectedNode Is Nothing = False Then
-      ' Only a selected node that was a direct child is deselected.
-      If m_treeParent.SelectedNode.p_nodeParent Is Me Then
-        m_treeParent.SelectedNode = Nothing
+    If m_treeParent Is Nothing = False Then
+      If m_treeParent.SelectedNode Is Nothing = False Then
+        ' Only a selected node that was a direct child is deselected.
+        If m_treeParent.SelectedNode.p_nodeParent Is Me Then
+          m_treeParent.SelectedNode = Nothing
+        End If
       End If
     End If
     Event_ListChangedSize()
