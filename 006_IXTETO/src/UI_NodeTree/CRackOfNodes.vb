@@ -85,6 +85,7 @@ Namespace UI_NodeTree
       End If
       m_Hashtable.Add(tn)
       m_Parent.Event_NodeAdded(tn)
+      Return True
     End Function
 
 
