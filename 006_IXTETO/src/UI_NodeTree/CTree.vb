@@ -617,6 +617,7 @@ Namespace UI_NodeTree
         Dim rgOrig As System.Drawing.Region = g.Clip
         Dim rgNew As System.Drawing.Region = g.Clip
         rgNew.Intersect(New System.Drawing.Rectangle(p_LeftEdge, p_TopEdge, p_HGap, p_VGap))
+        g.Clip = rgNew
         Dim nrArgs As CNodeRenderArgs
 
         nrArgs = New CNodeRenderArgs()
@@ -636,6 +637,8 @@ Namespace UI_NodeTree
         Next
 
         g.Clip = rgOrig
+        rgNew.Dispose()
+        rgOrig.Dispose()
     End Sub
     Friend Function GetNodeAt(ByVal y As Integer) As CNode
         Dim nodeT As CNode
@@ -908,7 +911,7 @@ Namespace UI_NodeTree
         End If
 
         m_nodeDownOn = Nothing
-        MyBase.OnDragOver(drgevent)
+        MyBase.OnDragDrop(drgevent)
     End Sub
 
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -1151,7 +1154,7 @@ Namespace UI_NodeTree
 
     Public Overridable Sub Event_SubNodesCleared() Implements IRNParent.Event_SubNodesCleared
         If (Me.SelectedNode IsNot Nothing) Then
-            If Me.SelectedNode.p_nodeParent Is Me Then
+            If Me.SelectedNode.p_nodeParent Is Nothing Then
                 SelectedNode = Nothing
             End If
         End If
