@@ -393,7 +393,9 @@ Namespace UI_NodeTree
         End Property
 
         Friend Function FindTreeNodeInSubNodeList(ByVal eiid As IXTETO.Element.CEIID) As CTreeNode_Elememt
-            For Each tn As CTreeNode_Elememt In Nodes
+            For Each tnSub As CTreeNode In Nodes
+                Dim tn As CTreeNode_Elememt = TryCast(tnSub, CTreeNode_Elememt)
+                If tn Is Nothing Then Continue For
                 If tn.m_eiidHost Is eiid Then Return tn
             Next
             Return Nothing
@@ -563,7 +565,9 @@ Namespace UI_NodeTree
         End Function
 
         Friend Function IsElementInList(ByVal eiid As IXTETO.Element.CEIID) As Boolean
-            For Each tn As CTreeNode_Elememt In Nodes
+            For Each tnSub As CTreeNode In Nodes
+                Dim tn As CTreeNode_Elememt = TryCast(tnSub, CTreeNode_Elememt)
+                If tn Is Nothing Then Continue For
                 If tn.p_eiidHost Is eiid _
                     Then Return True
             Next
@@ -578,7 +582,9 @@ Namespace UI_NodeTree
             If p_eiidHost Is eiid Then
                 Return Me
             End If
-            For Each tn As CTreeNode_Elememt In Nodes
+            For Each tnSub As CTreeNode In Nodes
+                Dim tn As CTreeNode_Elememt = TryCast(tnSub, CTreeNode_Elememt)
+                If tn Is Nothing Then Continue For
                 If tn.p_tihSubTreeHead Is tihRoot Then
                     Dim tn_ret As CTreeNode_Elememt
                     tn_ret = tn.Search(eiid, tihRoot)
@@ -598,7 +604,9 @@ Namespace UI_NodeTree
             If IsElement(eiidSubject) Then
                 Return Me
             End If
-            For Each tn As CTreeNode_Elememt In Nodes
+            For Each tnSub As CTreeNode In Nodes
+                Dim tn As CTreeNode_Elememt = TryCast(tnSub, CTreeNode_Elememt)
+                If tn Is Nothing Then Continue For
                 Dim tn_ret As CTreeNode_Elememt = tn.SearchWholeTreeForElementNode(eiidSubject)
                 If tn_ret IsNot Nothing Then
                     Return tn_ret
