@@ -231,6 +231,7 @@ Partial Friend Class CTreeNode_Elememt_SubList
                         If Not EnsureFlatListOpenedToNodes_try = ETryOpenResult.OK Then
                             ' On the first failure the remaining entries are skipped and surplus
                             ' nodes are kept.
+                            m_iHostLocalUpdateVersion = -1
                             GoTo FallOut
                         End If
                         iListPos += 1
