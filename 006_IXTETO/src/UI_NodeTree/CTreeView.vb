@@ -177,7 +177,7 @@ Namespace UI_NodeTree
 
                 ' This is an exact type match, so a subclass of CTreeNode_Elememt_SubList gives
                 ' Nothing.
-                If node.GetType() Is GetType(CTreeNode_Elememt_SubList) Then
+                If node IsNot Nothing AndAlso node.GetType() Is GetType(CTreeNode_Elememt_SubList) Then
                     Return CType(node, CTreeNode_Elememt_SubList).p_fBound
                 Else
                     Return Nothing
@@ -270,6 +270,7 @@ Namespace UI_NodeTree
             For Each tn As CTreeNode In Nodes
                 tn.Dispose()
             Next
+            MyBase.Dispose(disposing)
         End Sub
 
         Protected m_iDisplaySuspensionUpdate As Integer = 0
@@ -626,7 +627,7 @@ Namespace UI_NodeTree
 
         Friend Function SetAsSoleRoot(ByVal eiidRoot As CEIID) As CTreeNode
             ' After this the new node is the only root, so p_tnRoot returns it.
-            Nodes.Clear()
+            ClearNodeTree()
             Return AddRoot(eiidRoot)
         End Function
 
