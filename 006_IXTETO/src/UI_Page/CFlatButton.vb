@@ -18,6 +18,7 @@ Friend Class CFlatButton : Inherits CMargined
             ' text 60 wide with font height 15 gives 75x17.
             Width = CInt(g.MeasureString(Text, Font, 10000).Width) + Font.Height
             Height = Font.Height + 2
+            g.Dispose()
         End If
     End Sub
 
@@ -46,6 +47,7 @@ Friend Class CFlatButton : Inherits CMargined
         MyBase.OnParentChanged(e)
         If Not Parent Is Nothing Then
             mkColorParent = Parent.BackColor
+            ReviewColors()
             Invalidate()
         End If
     End Sub
@@ -235,7 +237,9 @@ Friend Class CFlatButton : Inherits CMargined
         Dim iTopOffset As Integer = CInt((Height - sz.Height) / 2) + (mkiVOffsetCorrection)
         Dim iLeftOffset As Integer = CInt((Width - sz.Width) / 2) + (mkiHOffsetCorrection)
 
-        e.Graphics.DrawString(Text, Font, New SolidBrush(p_colorRender_Fore), iLeftOffset, iTopOffset)
+        Using br As New SolidBrush(p_colorRender_Fore)
+            e.Graphics.DrawString(Text, Font, br, iLeftOffset, iTopOffset)
+        End Using
 
         ' The bevel is drawn after the text, and only when the button is forward and p_b3D is set.
         If p_bForward And p_b3D Then
@@ -258,6 +262,8 @@ Friend Class CFlatButton : Inherits CMargined
                 e.Graphics.DrawLine(pn1, iRight, 0, iRight, iBottom)
                 e.Graphics.DrawLine(pn1, iRight, iBottom, 0, iBottom)
             End If
+            pn1.Dispose()
+            pn2.Dispose()
         End If
     End Sub
 
