@@ -512,7 +512,7 @@ Friend MustInherit Class CPara
         If m_layout = IXTETO.UI_Clause.EParaLayout.SideBySide Then
             GetHintCellRectangle.X = p_iSplit_HintCol + 1
             GetHintCellRectangle.Y = p_iTopMargin
-            GetHintCellRectangle.Width = Me.p_HGap - GetHintCellRectangle.X
+            GetHintCellRectangle.Width = Me.p_RightEdge - GetHintCellRectangle.X
             GetHintCellRectangle.Height = Me.p_VMarginGap - Me.p_VGap
         Else
             GetHintCellRectangle.X = Me.p_LeftEdge
@@ -830,6 +830,7 @@ Friend MustInherit Class CPara
                         Capture = True
                         bDidEditStart = True
                     End If
+                End If
 
                     '**********************************************************************
                     'requires at least two clicks to activate edit
@@ -855,7 +856,6 @@ Friend MustInherit Class CPara
                             bDidEditStart = True
                         End If
                     End If
-                End If
             End If 'mouse down left 
             'style to allow controls minimise
             If Not bDidEditStart Then
@@ -915,6 +915,7 @@ Friend MustInherit Class CPara
         m_ProtectMouseMove_Old.Y = -1
         'i use to have a mouseover notification -- might have use for in status bar 
         If Not p_parasParent Is Nothing Then p_parasParent.Event_OverSplit(EDraggableSplit.None)
+        MyBase.OnMouseLeave(e)
     End Sub
     Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
         MyBase.OnMouseUp(e)
@@ -992,7 +993,7 @@ Friend MustInherit Class CPara
         End If
     End Sub
     Protected Sub PrintBottomLine(ByVal PageContext As CPageContext)
-        PageContext.m_graphics.DrawLine(New Pen(Color.Black), 0, 0, Me.Width, 0)
+        PageContext.m_graphics.DrawLine(Pens.Black, 0, 0, Me.Width, 0)
         PageContext.MoveNextPrintY(1)
     End Sub
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
