@@ -40,6 +40,7 @@ Partial Friend Class CTriButton : Inherits CMargined
             ' The 10000 limit keeps ordinary text on one line, so the measured width is the full
             ' string.
             Width = CInt(g.MeasureString(Text, Font, 10000).Width) + p_iWidthOverhead
+            g.Dispose()
         End If
     End Sub
 
@@ -274,7 +275,10 @@ Partial Friend Class CTriButton : Inherits CMargined
             DrawTri(e.Graphics, New STri(My.Resources.Btn70_Hi_Left, My.Resources.Btn70_Hi_Mid, My.Resources.Btn70_Hi_Right), Nothing)
         End If
 
-        e.Graphics.DrawString(Text, Font, New SolidBrush(p_colorRender_Fore), iLeftOffset, iTopOffset)
+        attributes.Dispose()
+        Using brushText As New SolidBrush(p_colorRender_Fore)
+            e.Graphics.DrawString(Text, Font, brushText, iLeftOffset, iTopOffset)
+        End Using
 
     End Sub
 
