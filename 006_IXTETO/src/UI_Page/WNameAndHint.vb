@@ -16,7 +16,7 @@ Public Class WNameAndHint
     Public Overrides Sub SetWinName(ByVal sWinName As String)
         MyBase.SetWinName(sWinName)
         Label2.SetWinName(sWinName & ".Label2")
-        c_tbName.SetWinName(sWinName & "tbName")
+        c_tbName.SetWinName(sWinName & ".tbName")
         Label3.SetWinName(sWinName & ".Label3")
         GroupBox1.SetWinName(sWinName & ".GroupBox1")
         c_tbHint.SetWinName(sWinName & ".tbHint")
