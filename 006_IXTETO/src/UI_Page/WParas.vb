@@ -167,6 +167,7 @@ Class WParas
 		g.DrawLine(pen, 0, 0, 0, h)
 		g.DrawLine(pen, Me.Width, 0, Me.Width, h)
 		g.Transform = mOld
+		pen.Dispose()
 	End Sub
 	''' <summary>
 	''' Returns True once PrintPos has moved past the last para. Minimized paras are skipped and get
@@ -185,7 +186,7 @@ Class WParas
 		' continues one.
 		If PrintPos.m_iSubPara = 0 Then
 			'Under some circumstances, this level automates drawing a top line.
-			PageContext.m_graphics.DrawLine(New Pen(Color.Black), 0, 0, Me.Width, 0)
+			PageContext.m_graphics.DrawLine(Pens.Black, 0, 0, Me.Width, 0)
 			PageContext.MoveNextPrintY(1)
 		End If
 
@@ -345,7 +346,7 @@ Class WParas
 				FocusResult = IXTETO.general.modGeneral.FocusOn(W)
 				EnsureParaIsShowing(p)
 			End If
-			Return True
+			Return FocusResult
 		Else
 			Return FocusResult
 		End If
