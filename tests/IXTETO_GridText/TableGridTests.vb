@@ -186,6 +186,23 @@ Public Class TableGridTests
     End Sub
 
     <Fact>
+    Public Sub ColumnDialogShowsItsTitleAndHint()
+        Using AnswerDialogs()
+            Connect()
+        End Using
+        Dim store As CStore = m_w.g_store
+        Dim etRoot As CElementType = store.p_dd.GetElementType(modNodes.k_uidEt_UserObjectRoot)
+        Dim vip As New UI_IntegralDd.CViewItemProperties_Storage(store, etRoot, etRoot.MakeListOfUsedMarkers(""), UI_IntegralDd.EVisibleAs.Tab, Nothing)
+        Using dlg As New UI_IntegralDd.WGenericDlg_EPContainer_ViewItem(store, store, vip, "ColumnEdit", UI_IntegralDd.WGenericDlg_EPContainer_ViewItem.EPropertyDlgMode.Edit)
+            Assert.Equal("Column.", dlg.Text)
+            Assert.Equal("These properties define a column.", FindDescendants(dlg).OfType(Of UI_General.WOkCancel)().First().p_Hint)
+        End Using
+        Using AnswerDialogs()
+            CloseMain()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SummaryRowDialogShowsItsConditionAndName()
         Using AnswerDialogs()
             Connect()

@@ -538,6 +538,8 @@ Friend Class WGenericDlg_EPContainer_EditProperties
         s = ""
         epHost.DoPropertyPageWork(Me, EEPStringRequests.GetPropertyDialogHint, s)
 
+        SetNameAndHint(Me.Text, s)
+
     End Sub
 
     Protected Overrides Sub OnClosed(ByVal e As System.EventArgs)
