@@ -139,6 +139,7 @@ Friend Class CRelational_Child
 				c_relationalWindow.Parent.Controls.Remove(Me.m_relationalWindow)
 			End If
 			c_relationalWindow.ClearWinName()
+			c_relationalWindow.Dispose()
 			' Cleared so that MakeCheckState no longer includes this window's sub-state.
 			c_relationalWindow = Nothing
 		End If

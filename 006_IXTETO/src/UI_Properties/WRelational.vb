@@ -392,7 +392,7 @@ Partial Friend Class WRelational
     End Function
 
     Friend Sub ApplyRelationalTreeImg(ByVal rti As CRelationalTreeImg)
-        If Me.m_RelationalState <> rti.m_RelationalState Then Me.SetState(ERelationalState.Open)
+        If Me.m_RelationalState <> rti.m_RelationalState Then Me.SetState(rti.m_RelationalState)
 
         Dim rc As CRelational_Child
         Dim r1 As CRelationalTreeImg
@@ -495,6 +495,7 @@ Partial Friend Class WRelational
                 Me.UnApplyChildren()
                 Me.Controls.Remove(c_lbSubs)
                 c_lbSubs.ClearWinName()
+                c_lbSubs.Dispose()
                 c_lbSubs = Nothing
             End If
             Me.c_pnlButtons.Visible = False
@@ -538,6 +539,7 @@ Partial Friend Class WRelational
         ' The width is the name's text width + 50, at least the list's preferred width + 10, and
         ' never under 150. Example: 80 px of text gives 130, which is raised to 150.
         Dim i As Integer = CInt(g1.MeasureString(CType(c_lblName, System.Windows.Forms.Label).Text, c_lblName.Font).Width) + 50
+        g1.Dispose()
         If Not c_lbSubs Is Nothing Then
             Dim j As Integer = Me.c_lbSubs.p_iPreferredWidth + 10
             If i < j Then i = j
@@ -572,7 +574,9 @@ Partial Friend Class WRelational
         If Not Me.c_lblName Is Nothing Then
             ' Draws a rule under the name label across the full width.
             Dim i As Integer = Me.c_lblName.Bottom
-            e.Graphics.DrawLine(New System.Drawing.Pen(System.Drawing.Color.Black), 0, i, Me.Width, i)
+            Using p As New System.Drawing.Pen(System.Drawing.Color.Black)
+                e.Graphics.DrawLine(p, 0, i, Me.Width, i)
+            End Using
         End If
 
     End Sub
