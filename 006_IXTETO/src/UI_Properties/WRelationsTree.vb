@@ -86,8 +86,10 @@ Namespace UI_Properties
             ' The focus name is released before the control is removed from Controls.
             If m_wrFocus IsNot Nothing Then
                 m_wrFocus.ClearWinName()
+                m_wrFocus.UnApplyChildren()
             End If
             Controls.Clear()
+            If m_wrFocus IsNot Nothing Then m_wrFocus.Dispose()
             m_wrFocus = Nothing
             If Not m_wrSelected Is Nothing Then
                 m_wrSelected = Nothing
