@@ -397,6 +397,7 @@ Namespace UI_Ref
             ' A focus loss ends the edit only when no browse dialog or drop-down is open. The
             ' p_bEditInProgress setter then raises EditFinished once.
             If m_bBrowseInProgress = False Then p_bEditInProgress = False
+            MyBase.OnLostFocus(e)
         End Sub
         Public ReadOnly Property p_bIsResizable() As Boolean
             Get

@@ -522,6 +522,7 @@ Namespace UI_Ref
             If Not m_bBrowseInProgress AndAlso Not ContainsFocus Then
                 p_bEditInProgress = False
             End If
+            MyBase.OnLostFocus(e)
         End Sub
 
         Public ReadOnly Property p_bIsResizable() As Boolean
