@@ -254,6 +254,7 @@ Friend Class CRichTextEditor
         If dlg.p_Result = UI_General.EGenericDlgResult.OK Then
             c_te.InsertHyperlinkAtSelection(dlg.p_Text, dlg.p_Code)
         End If
+        dlg.Dispose()
 
     End Sub
 

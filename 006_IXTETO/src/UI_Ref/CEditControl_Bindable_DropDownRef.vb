@@ -307,6 +307,7 @@ Namespace UI_Ref
                 Me.Event_SelectedRefChanged_val(dlg.p_eiidSelected)
             End If
             m_bBrowseInProgress = False
+            dlg.Dispose()
         End Sub
 
         Public Sub DoCommand_Val(ByVal sID As String, ByVal CmdId As Integer, ByVal context As Object) Implements ICmdHandler.DoCommand_Val

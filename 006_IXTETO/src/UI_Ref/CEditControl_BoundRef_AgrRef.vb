@@ -428,6 +428,7 @@ Namespace UI_Ref
                     EnsureBoundFieldValueSetToRef_val(dlgBrowse.p_eiidSelected)
                 End If
                 m_bBrowseInProgress = False
+                dlgBrowse.Dispose()
             Else
                 UI_General.modUI_General.MyMsgBox("The database may have been changed on another machine.", MsgBoxStyle.OkOnly, "Error", Nothing)
             End If
@@ -473,7 +474,7 @@ Namespace UI_Ref
                     ' If we are setup to do a specific menu list, use it here.
                     Dim bAllowEmpty As EAllowEmpty = EAllowEmpty.Yes
                     ' Enumeration target types get no empty entry in the list.
-                    If Not p_fTarget Is Nothing AndAlso Not p_fTarget.p_FieldDef.p_etRefType Is Nothing AndAlso p_fTarget.p_FieldDef.p_etRefType.p_Flags And calc.EObjDefFlags.Enumeration Then
+                    If Not p_fTarget Is Nothing AndAlso Not p_fTarget.p_FieldDef.p_etRefType Is Nothing AndAlso (p_fTarget.p_FieldDef.p_etRefType.p_Flags And calc.EObjDefFlags.Enumeration) = calc.EObjDefFlags.Enumeration Then
                         bAllowEmpty = EAllowEmpty.No
                     End If
                     If m_MenuListSpec.MakeSourceDropDown_val(m_store, m_env, p_eiidHost, m_DropDown, bAllowEmpty) = EOpenResult.OK Then

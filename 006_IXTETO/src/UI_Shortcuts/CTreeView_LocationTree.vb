@@ -418,6 +418,7 @@ Friend Class CTreeView_LocationTree
                 ptn.NewLocation(dlg.p_eiidSelected)
 
             End If
+            dlg.Dispose()
 
         End If
 
