@@ -37,7 +37,7 @@ Namespace UI_Ref
 
         Public ReadOnly Property p_dtRequired() As calc.CDataType
             Get
-                Return New CDataType(EDataType.Obj, m_uidTarget)
+                Return New CDataType(EDataType.ObjCollection, m_uidTarget)
             End Get
         End Property
 
@@ -56,7 +56,7 @@ Namespace UI_Ref
                 End If
 
             End If
-            Return True
+            Return bOK
 
         End Function
 
