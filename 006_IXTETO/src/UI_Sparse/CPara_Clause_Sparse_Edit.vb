@@ -653,7 +653,7 @@ Namespace UI_Sparse
                             Dim oer As EOpenResult
 
                             oer = m_store.ConcludeNewElementAddtionViaTransaction_val(n, m_fTarget, -1, e.m_sError, Nothing, EOpenResult.OK)
-                            e.m_bOK = Not oer = EOpenResult.OK
+                            e.m_bOK = oer = EOpenResult.OK
                             Return
                         End If
                     End If
@@ -802,8 +802,6 @@ Namespace UI_Sparse
                             'currently, the flds list cannot yet be fully updated....
 
                             If MyMsgBox("This action may result in the indirect deletion of rows in a managed table and it may not be possible to undo. Do you wish to continue?", MsgBoxStyle.YesNo, "Warning", Nothing) = MsgBoxResult.Yes Then
-
-                                AutoPopulateRefList(fHost)
 
                                 If fHost.p_bIsVallid Then
                                     AutoPopulateRefList(fHost)
