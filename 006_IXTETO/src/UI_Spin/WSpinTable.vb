@@ -113,10 +113,12 @@ Friend Class WSpinTable
                 Dim rowNew As CRow_Condition = AddRowCondition(sName, term, indexTo)
                 If Not rowNew Is Nothing Then
                     rowNew.m_sHint = sHint
+                    Return ETryOpenResult.OK
                 End If
             End If
         End If
 
+        Return ETryOpenResult.GeneralFailure
         End Function
 
 #Region "Garbage Collection"
@@ -795,7 +797,7 @@ Friend Class WSpinTable
                                         ' Only results other than OK and GeneralFailure stop
                                         ' tabulation. That exit is passed up through the row and
                                         ' object loops, and no values reach the display.
-                                        If result = ETryOpenResult.GeneralFailure Or valCondition Is Nothing Then
+                                        If result = ETryOpenResult.GeneralFailure Or (result = ETryOpenResult.OK And valCondition Is Nothing) Then
                                             'If it fails, just ignore it (assume it is false)
                                             'Or, if result is true but no value is returned.  This is wierd, but don't show an error.  just act as false
                                             valCondition = False
