@@ -72,6 +72,25 @@ Public Class TutorialTests
     End Sub
 
     ''' <summary>
+    ''' A picture given as "<wheel.png", its alignment set by the "<", is shown.
+    ''' </summary>
+    <Fact>
+    Public Sub PictureWithAlignmentShown()
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "IXTETO_Tut_" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(sDir)
+        Using bmp As New Bitmap(80, 80)
+            Graphics.FromImage(bmp).Clear(Color.Black)
+            bmp.Save(IO.Path.Combine(sDir, "wheel.png"), Imaging.ImageFormat.Png)
+        End Using
+        IO.File.WriteAllLines(IO.Path.Combine(sDir, "bike.txt"), {"Bike", "none", "", "*s Wheel", "*i <wheel.png"})
+        Using w As New WTutorial
+            w.Show()
+            w.LoadTutorial(sDir & "/bike.txt")
+            Assert.True(DarkPixels(w.Controls.Find("c_pnlStep", True)(0).Controls(0)) > 1000)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Clicking a "{text#target}" link in a page raises Event_OnLink with its target.
     ''' </summary>
     Private Class CStepClicked : Inherits WStep

@@ -104,15 +104,17 @@ Public Class CStepPara
 
     Public Function LoadWithImg(ByVal sImgFile As String, ByVal pxWidth As Integer, ByVal PicAlignDefault As EPicAlign) As Boolean
         ' A leading ">" or "<" in the path as passed overrides the default alignment, and that
-        ' character stays in the path given to Bitmap.
+        ' character is removed from the path given to Bitmap.
         m_PicAllign = PicAlignDefault
         m_pxPicWidth = pxWidth
         If sImgFile.Length > 1 Then
             Select Case sImgFile(0)
                 Case ">"c
                     m_PicAllign = EPicAlign.Middle
+                    sImgFile = sImgFile.Substring(1)
                 Case "<"c
                     m_PicAllign = EPicAlign.Left
+                    sImgFile = sImgFile.Substring(1)
 
             End Select
 

@@ -468,6 +468,12 @@ Namespace UI_Step
             zStepParas.Add(StepPara)
         End Sub
 
+        ' A leading ">" or "<" (the picture's alignment) stays in front of the directory.
+        Private Function ImgPath(ByVal sPathImg As String) As String
+            If sPathImg.StartsWith(">") Or sPathImg.StartsWith("<") Then Return sPathImg(0) & IO.Path.Combine(m_desc.m_sDir, sPathImg.Substring(1))
+            Return IO.Path.Combine(m_desc.m_sDir, sPathImg)
+        End Function
+
         ''' <summary>
         ''' Format is "path#width": "pic.png#200" gives "pic.png" and 200. Text of 3 characters or
         ''' fewer, or with "#" missing or first, is all path with width 0. A width that is not a
@@ -533,7 +539,7 @@ Namespace UI_Step
                                 Dim sPathImg As String = ""
                                 Dim iWidth As Integer = 0
                                 BreakDownImgDesc(sText, sPathImg, iWidth)
-                                If stepPara.LoadWithImg(IO.Path.Combine(m_desc.m_sDir, sPathImg), iWidth, EPicAlign.Middle) Then
+                                If stepPara.LoadWithImg(ImgPath(sPathImg), iWidth, EPicAlign.Middle) Then
                                     AddPara(m_zStepParas, stepPara, sTitle)
                                 End If
                             End If
@@ -564,7 +570,7 @@ Namespace UI_Step
                             Dim iWidth As Integer = 0
                             BreakDownImgDesc(sText, sPathImg, iWidth)
 
-                            stepPara.LoadWithImg(IO.Path.Combine(m_desc.m_sDir, sPathImg), iWidth, EPicAlign.Left)
+                            stepPara.LoadWithImg(ImgPath(sPathImg), iWidth, EPicAlign.Left)
                             ' Collect lines until *e or the end of the lines. Untagged lines join
                             ' the paragraph and other tags inside are dropped. A blank line
                             ' becomes " " so it still takes a row.
