@@ -139,4 +139,26 @@ Public Class TutorialTests
             Assert.True(stepView.c_vsb.Visible)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A line led by a star that is no tag is skipped, and the lines after it still load.
+    ''' </summary>
+    <Fact>
+    Public Sub LinesAfterAnUnknownTagLoaded()
+        Using f As New Form
+            f.ClientSize = New Size(400, 200)
+            Dim stepView As New WStep
+            stepView.Dock = DockStyle.Fill
+            f.Controls.Add(stepView)
+            f.Show()
+            Dim zLines As New Collection
+            zLines.Add("*s Long")
+            zLines.Add("*Note: the lines below.")
+            For i As Integer = 1 To 30
+                zLines.Add("Line " & i.ToString)
+            Next
+            stepView.LoadStep(zLines)
+            Assert.True(stepView.c_vsb.Visible)
+        End Using
+    End Sub
 End Class

@@ -227,6 +227,7 @@ Namespace UI_Step
                     new_form.BackgroundImage = picture.m_img
                     ' Modal, so this handler returns only after the picture window closes.
                     new_form.ShowDialog()
+                    new_form.Dispose()
                 End If
 
             End If
@@ -301,7 +302,6 @@ Namespace UI_Step
             Dim sizeSpace As System.Drawing.SizeF
             Dim rxImageTopLeft As Integer
             Dim iImageHeight, iImageWidth As Integer
-            Dim imageAttributes As System.Drawing.Imaging.ImageAttributes
             Dim rectTextBounds As Rectangle
             Dim rcBoundsExtra As Rectangle
             Dim rgnSave As Region
@@ -324,13 +324,6 @@ Namespace UI_Step
 
                     ' The picture comes first, and text in the same paragraph goes to its right.
                     If (Not StepPara.m_Img Is Nothing) Then
-                        rxImageTopLeft = iLeftText
-                        ' p_PicAllign gives Left whenever the paragraph has text, so centring only
-                        ' applies to picture-only paragraphs.
-                        If StepPara.p_PicAllign = EPicAlign.Middle Then
-                            rxImageTopLeft = iLeftText + CInt((iWidth - StepPara.m_Img.Width) / 2)
-                        End If
-
                         ' A set width scales the height in proportion: 400x300 at width 200 gives
                         ' 200x150. Zero keeps the natural size.
                         If (StepPara.m_pxPicWidth <> 0) Then
@@ -341,15 +334,21 @@ Namespace UI_Step
                             iImageHeight = StepPara.m_Img.Height
                         End If
 
+                        rxImageTopLeft = iLeftText
+                        ' p_PicAllign gives Left whenever the paragraph has text, so centring only
+                        ' applies to picture-only paragraphs.
+                        If StepPara.p_PicAllign = EPicAlign.Middle Then
+                            rxImageTopLeft = iLeftText + CInt((iWidth - iImageWidth) / 2)
+                        End If
+
                         e.Graphics.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
                         e.Graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
                         e.Graphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
 
-                        e.Graphics.DrawImage(StepPara.m_Img, iLeftText, iYPara, iImageWidth, iImageHeight)
+                        e.Graphics.DrawImage(StepPara.m_Img, rxImageTopLeft, iYPara, iImageWidth, iImageHeight)
 
-                        imageAttributes = New Drawing.Imaging.ImageAttributes()
                         ' Record the drawn rectangle for the hand cursor and for click-to-enlarge.
-                        m_zPictures.Add(New CPicture(StepPara.m_Img, New Rectangle(iLeftText, iYPara, iImageWidth, iImageHeight)))
+                        m_zPictures.Add(New CPicture(StepPara.m_Img, New Rectangle(rxImageTopLeft, iYPara, iImageWidth, iImageHeight)))
 
                         iImgLeft = rxImageTopLeft
                         ' Text starts 10 px right of the picture, and its width is whatever
@@ -397,13 +396,14 @@ Namespace UI_Step
                                 ' afterwards.
                                 rgnSave = e.Graphics.Clip
 
-                                e.Graphics.Clip = New Region(rectTextBounds)
+                                e.Graphics.SetClip(rectTextBounds)
                                 DoText(e.Graphics, m_fontLink, line.m_sText, _
                                    Color.Blue, 0, 0, rcBoundsExtra)
 
                                 m_zLinks.Add(New CLink(line, rectTextBounds))
 
                                 e.Graphics.Clip = rgnSave
+                                rgnSave.Dispose()
 
                             End If
 
@@ -424,6 +424,7 @@ Namespace UI_Step
                     End If
                 End If
             Next
+            penLine.Dispose()
             ' Content height plus the top margin counted twice, so 500 px of content gives 540.
             ' Scrolling reads this value, so it is only current after a paint.
             m_iDataHeight = iYPara - m_iDataTop + k_iTopMargin
@@ -595,10 +596,8 @@ Namespace UI_Step
                             AddPlainTextPara(sText, m_zStepParas, sTitle)
                         Case Else
 
-                            ' An unknown tag ends loading here, so the scroll reset, repaint and
-                            ' ReFormat below are not reached.
-                            Debugger.Break()
-                            Exit Sub
+                            ' An unknown tag line is skipped.
+                            If Debugger.IsAttached Then Debugger.Break()
                     End Select
                 End If
             Loop
