@@ -124,4 +124,20 @@ Partial Public Class DesignModeTests
         Assert.Equal(iHeight, para.Height)
         CloseMain(w)
     End Sub
+    ''' <summary>
+    ''' A row shown in the view (as a double-click on it shows it) leaves garbage collection on.
+    ''' </summary>
+    <Fact>
+    Public Sub RowShownInAViewLeavesGarbageCollectionOn()
+        Dim w As GenericUI.WMain = StartMain(EEditMode.StorageAndView)
+        OpenCardView(w)
+        Dim tablet As WTablet_RootTable = Descendants(Of WTablet_RootTable)(w).First()
+        Dim idSession As Integer = w.g_store.m_dbs.StartWriteSession(True)
+        w.g_store.p_eUserObjectRoot.CreateNewChildElement_AW(tablet.p_fBoundTo.p_FieldDef.p_etAparantRefType, "Jobs", -999)
+        Assert.True(w.g_store.m_dbs.EndWriteSession(idSession))
+        w.g_store.OnUpdate_Val(ERecalculateInstruction.Refresh, Nothing)
+        tablet.SetTheRightHandContext_val(Nothing, Descendants(Of UI_Table.WElementGrid)(tablet).First().p_RowEllement(0).p_eiidRowHost)
+        Assert.False(w.g_store.p_bIsGarbageCollectionSuspended)
+        CloseMain(w)
+    End Sub
 End Class

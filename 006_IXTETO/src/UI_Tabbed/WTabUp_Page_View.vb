@@ -422,15 +422,17 @@ Partial Friend Class WTabUp_Page_View
 				' whatever that call returned.
 				iSuspend = m_store.SuspendGarbageCollection
 				
+				Dim toContext As ETryOpenResult = ETryOpenResult.OK
 				If (Not m_sheet Is Nothing) Then
-					toResult = m_sheet.SetRoot__try(m_eiidContextReady, ua)
+					toContext = m_sheet.SetRoot__try(m_eiidContextReady, ua)
 				End If
 				
-				m_store.AbortGlobalRecalculationSuspension(iSuspend)
+				m_store.ResumeGarbageCollection(iSuspend)
 				
-				If (toResult = ETryOpenResult.OK) Then
+				If (toContext = ETryOpenResult.OK) Then
 					m_eiidContextReady = Nothing
 				End If
+				If toResult = ETryOpenResult.OK Then toResult = toContext
 			End If
 			
 		End If
