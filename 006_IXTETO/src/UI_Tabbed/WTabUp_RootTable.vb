@@ -153,7 +153,7 @@ Partial Friend Class WTabUp_RootTable
 
         ' If the refresh fails, the grid is cleared rather than left showing stale rows.
         If Not m_store.OnUpdate_Val(general.ERecalculateInstruction.Refresh, Nothing) Then
-            m_tablet.clear()
+            If m_tablet IsNot Nothing Then m_tablet.clear()
         End If
 
     End Sub
