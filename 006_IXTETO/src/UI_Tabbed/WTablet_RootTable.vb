@@ -384,9 +384,19 @@ Namespace UI_Tabbed
           Dim argt As CActArg_Text = arg
           Select Case argt.p_sText0
             Case k_sCheckType_Tablet_Left
-              bufferAck = MakeCheckState_LeftGrid.MakeBuffer()
+              Dim csLeft As CCheckState = MakeCheckState_LeftGrid()
+              If csLeft IsNot Nothing Then
+                bufferAck = csLeft.MakeBuffer()
+              Else
+                sError = "StateCheck type '" & argt.p_sText0 & "' has no state."
+              End If
             Case k_sCheckType_Tablet_Right
-              bufferAck = MakeCheckState_RightSheet.MakeBuffer()
+              Dim csRight As CCheckState = MakeCheckState_RightSheet()
+              If csRight IsNot Nothing Then
+                bufferAck = csRight.MakeBuffer()
+              Else
+                sError = "StateCheck type '" & argt.p_sText0 & "' has no state."
+              End If
             Case Else
               sError = "StateCheck type '" & argt.p_sText0 & "' not recognized."
           End Select
@@ -607,9 +617,7 @@ Namespace UI_Tabbed
           m_ListSheet.UnloadRows()
           eRes = ReviewTabletSettings_try()
         End If
-        If eRes = IXTETO.general.ETryOpenResult.OK Then
-          m_store.AbortGlobalRecalculationSuspension(sr)
-        End If
+        m_store.AbortGlobalRecalculationSuspension(sr)
 
       ElseIf eRes = IXTETO.general.ETryOpenResult.OK And ((ua.m_UpdateFlags And IXTETO.calc.EUpdateFlags.Initial) <> 0) Then
         'Just to finish off the initialisation phase.
@@ -836,20 +844,21 @@ Namespace UI_Tabbed
           Return m_ListSheet.MakeDocumentForPrinting(pd, iWidth)
         End If
       Else
-        Dim lor As New WLeftOrRight
-        Dim eRes As DialogResult = lor.ShowDialog(FindForm())
-        Select Case lor.m_PrintPart
-          Case EPrintPart.Left
-            If m_ListSheet IsNot Nothing Then
-              Return m_ListSheet.MakeDocumentForPrinting(pd, iWidth)
-            End If
-          Case EPrintPart.Right
-            If m_tabs IsNot Nothing Then
-              Return m_tabs.MakeDocumentForPrinting(pd, iWidth)
-            End If
-          Case Else
-            Return Nothing
-        End Select
+        Using lor As New WLeftOrRight
+          Dim eRes As DialogResult = lor.ShowDialog(FindForm())
+          Select Case lor.m_PrintPart
+            Case EPrintPart.Left
+              If m_ListSheet IsNot Nothing Then
+                Return m_ListSheet.MakeDocumentForPrinting(pd, iWidth)
+              End If
+            Case EPrintPart.Right
+              If m_tabs IsNot Nothing Then
+                Return m_tabs.MakeDocumentForPrinting(pd, iWidth)
+              End If
+            Case Else
+              Return Nothing
+          End Select
+        End Using
       End If
       Return Nothing
     End Function
@@ -894,13 +903,16 @@ Namespace UI_Tabbed
     Public m_eiidFocussed As CEIID ' Public Set Focussed Id
 
     Public Sub ClearFocussedEiid()
-      m_ListSheet.c_egPage.SetRowSpotAt(Nothing)
+      If m_ListSheet IsNot Nothing Then m_ListSheet.c_egPage.SetRowSpotAt(Nothing)
       m_eiidFocussed = Nothing
     End Sub
 
     Public Function CloseRightSide_val() As IXTETO.general.EOpenResult
       'still works since it is determined that a page is bound to an eiid.. in whish case this is eiid element aaoreciiation of that type.. 
-      CloseRightSide_val = m_tabs.AboutToChange_val(New CChangeArgs(EChangeType.Closing))
+      CloseRightSide_val = IXTETO.general.EOpenResult.OK
+      If m_tabs IsNot Nothing Then
+        CloseRightSide_val = m_tabs.AboutToChange_val(New CChangeArgs(EChangeType.Closing))
+      End If
       If CloseRightSide_val = IXTETO.general.EOpenResult.OK Then
         Me.CloseRightSide_WithoutAboutToChangeEvent()
         Me.ClearFocussedEiid()
