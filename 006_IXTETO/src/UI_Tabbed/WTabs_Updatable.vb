@@ -78,12 +78,15 @@ Namespace UI_Tabbed
         End Function
         ''' <summary>
         ''' Tabs are told in order until one returns Disconnected, and the rest are not told. The
-        ''' value returned is OK in every case.
+        ''' value returned is Disconnected in that case, and OK otherwise.
         ''' </summary>
         Public Function AboutToChange_val(ByVal ca As CChangeArgs) As general.EOpenResult
             Dim eOk As general.EOpenResult = general.EOpenResult.OK
             For Each t As WTab In p_zTabs
-                If DirectCast(t.p_control, ITab).AboutToChange_val(ca) = general.EOpenResult.Disconnected Then Exit For
+                If DirectCast(t.p_control, ITab).AboutToChange_val(ca) = general.EOpenResult.Disconnected Then
+                    eOk = general.EOpenResult.Disconnected
+                    Exit For
+                End If
                 eOk = general.EOpenResult.OK
             Next
             Return eOk
