@@ -102,7 +102,7 @@ If m_store.AffirmWritePermissions(EUserPermissions.none, CStore.EReviewWithUser.
     Dim cv As GenericUI.CView = WPage_Paras_Element.MakeBlankView(m_store, p_etContext, Nothing, -1000)
     If cv IsNot Nothing Then
         SetFeedBackFlag(FBrabeVikFeatureFlags.CreateNewView)
-        Dim dlg As New WGenericDlg_NewView(m_store, New Collection, "")
+        Using dlg As New WGenericDlg_NewView(m_store, New Collection, "")
         ' Without global-view permission the dialog is locked to a local view.
         If Not bHasGlobalViewPermission Then
             dlg.p_Globality = EGlobality.Local
@@ -136,6 +136,7 @@ If m_store.AffirmWritePermissions(EUserPermissions.none, CStore.EReviewWithUser.
                 If sErrorMessage <> "" Then MyMsgBox(m_store, Nothing, sErrorMessage, MsgBoxStyle.OkOnly, "Error creating new view.", Nothing)
             End If
         End If
+        End Using
     End If
 End If
 End Sub
