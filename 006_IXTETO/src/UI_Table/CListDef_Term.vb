@@ -107,7 +107,7 @@ Friend Class CListDef_Term
 
     Friend Overrides Function GetListObjTypeWithCheck(ByVal env As IEnv) As IXTETO.Element.CElementType
         ' The term must be executable in the root context before its element type is worked out.
-        If m_termList.IsOkToExecute(p_dtCalcContext, "") Then
+        If Not m_termList Is Nothing AndAlso m_termList.IsOkToExecute(p_dtCalcContext, "") Then
             Return Me.p_etList(env)
         Else
             Return Nothing
