@@ -71,7 +71,7 @@ Friend Class CListSupplier_Field_Absolute
         ' leaves the root Nothing.
         Dim objChosenRoot As calc.IObj = ChooseARoot(eiidTables, objr)
         Dim eiid As CEIID = Nothing
-        If objChosenRoot.GetType Is GetType(CEIID) Then eiid = CType(objChosenRoot, CEIID)
+        If objChosenRoot IsNot Nothing AndAlso objChosenRoot.GetType Is GetType(CEIID) Then eiid = CType(objChosenRoot, CEIID)
         If Not modElement.IsEiidEmptyOrNothing(eiid) Then
             m_eiidRoot = eiid
 
