@@ -15,9 +15,11 @@ Namespace UI_Table
 
         Friend Overrides Sub MarkAsNonGarbage(ByVal idGarbageCollectionCycle As IXTETO.calc.CUpdateArgs)
             MyBase.MarkAsNonGarbage(idGarbageCollectionCycle)
-            ' The container is marked on every call, even when the base skipped because the cycle
-            ' was already seen or there is no host.
-            m_eiidContainer.MarkAsNonGarbage(idGarbageCollectionCycle)
+            ' The container, when present, is marked on every call, even when the base skipped
+            ' because the cycle was already seen or there is no host.
+            If m_eiidContainer IsNot Nothing Then
+                m_eiidContainer.MarkAsNonGarbage(idGarbageCollectionCycle)
+            End If
         End Sub
 
         Public Overrides Sub TearDown()
