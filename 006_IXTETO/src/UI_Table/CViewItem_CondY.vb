@@ -60,16 +60,18 @@ Friend Class CViewItem_CondY
     End Function
 
     ''' <summary>
-    ''' Name, hint and condition change together only when both paragraphs are found. Otherwise
-    ''' nothing changes, and OK is still returned.
+    ''' The condition changes when its paragraph is found, and name and hint when theirs is found.
+    ''' OK is returned either way.
     ''' </summary>
     Public Function ImplimmentProperties_try(ByVal container As UI_Page.WGenericDlg_EPContainer, ByVal ua As calc.CUpdateArgs) As general.ETryOpenResult Implements UI_Page.IEditableProperties.ImplimmentProperties_try
         ' m_epContainer is set only by the SetParrent request, so that request must arrive before
         ' this call.
         Dim tprop As UI_calc.WProps_Term = GetTermProp()
         Dim preNaH As UI_Page.WProps_NameAndHint = GetNameAndHintProp()
-        If tprop IsNot Nothing And preNaH IsNot Nothing Then
+        If tprop IsNot Nothing Then
             m_termCondition = tprop.m_termResult
+        End If
+        If preNaH IsNot Nothing Then
             m_sName = preNaH.p_sNameProperty
             m_sHint = preNaH.p_sHintProperty
         End If
