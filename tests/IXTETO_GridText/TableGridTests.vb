@@ -408,4 +408,29 @@ Public Class TableGridTests
             CloseMain()
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Saved table settings holding those of a sub-table whose row type is no longer in the
+    ''' design still load the settings written after them.
+    ''' </summary>
+    <Fact>
+    Public Sub SettingsSavedAfterASubTableOfARemovedTypeLoad()
+        Using AnswerDialogs()
+            Connect()
+        End Using
+        Dim store As CStore = m_w.g_store
+        Dim v As New CView_Grid_Element(store, store.p_dd.GetElementType(k_uidRow))
+        v.m_zSubTableViews.Add(New CView_Grid_Element(store, New CElementType With {.m_uid = 7740099}))
+        v.m_idPermanentRightMostFrozenCol = 2
+        v.m_bBackAdder = True
+        Dim ms As New IO.MemoryStream
+        v.WriteToBw(New IO.BinaryWriter(ms))
+        ms.Position = 0
+        Dim vLoaded As New CView_Grid_Element(store, store, Nothing, New IO.BinaryReader(ms))
+        Assert.Equal(2, vLoaded.m_idPermanentRightMostFrozenCol)
+        Assert.True(vLoaded.m_bBackAdder)
+        Using AnswerDialogs()
+            CloseMain()
+        End Using
+    End Sub
 End Class

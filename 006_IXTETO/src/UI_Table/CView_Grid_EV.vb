@@ -91,9 +91,10 @@ Friend Class CView_Grid_Element
 				While br.ReadBoolean
 					idElementType = br.ReadInt64
 					Dim et As Element.CElementType = m_store.p_dd.GetElementType(idElementType)
+					Dim vSubView As New CView_Grid_Element(m_store, envLoadContext, et, br)
 
 					If Not et Is Nothing Then
-						m_zSubTableViews.Add(New CView_Grid_Element(m_store, envLoadContext, et, br))
+						m_zSubTableViews.Add(vSubView)
 					End If
 				End While
 
@@ -132,8 +133,9 @@ Friend Class CView_Grid_Element
 				While br.ReadBoolean
 					idElementType = br.ReadInt64
 					Dim et As Element.CElementType = m_store.p_dd.GetElementType(idElementType)
+					Dim vSubView As New CView_Grid_Element(m_store, envLoadContext, et, br)
 					If Not et Is Nothing Then
-						m_zSubTableViews.Add(New CView_Grid_Element(m_store, envLoadContext, et, br))
+						m_zSubTableViews.Add(vSubView)
 					End If
 				End While
 
@@ -172,9 +174,10 @@ Friend Class CView_Grid_Element
 				While br.ReadBoolean
 					idElementType = br.ReadInt64
 					Dim et As Element.CElementType = m_store.p_dd.GetElementType(idElementType)
+					Dim vSubView As New CView_Grid_Element(m_store, envLoadContext, et, br)
 
 					If Not et Is Nothing Then
-						m_zSubTableViews.Add(New CView_Grid_Element(m_store, envLoadContext, et, br))
+						m_zSubTableViews.Add(vSubView)
 					End If
 				End While
 
@@ -219,9 +222,10 @@ Friend Class CView_Grid_Element
 				While br.ReadBoolean
 					idElementType = br.ReadInt64
 					Dim et As Element.CElementType = m_store.p_dd.GetElementType(idElementType)
+					Dim vSubView As New CView_Grid_Element(m_store, envLoadContext, et, br)
 
 					If Not et Is Nothing Then
-						m_zSubTableViews.Add(New CView_Grid_Element(m_store, envLoadContext, et, br))
+						m_zSubTableViews.Add(vSubView)
 					End If
 				End While
 				'End Block for v_175
@@ -264,9 +268,10 @@ Friend Class CView_Grid_Element
 				While br.ReadBoolean
 					idElementType = br.ReadInt64
 					Dim et As Element.CElementType = m_store.p_dd.GetElementType(idElementType)
+					Dim vSubView As New CView_Grid_Element(m_store, envLoadContext, et, br)
 
 					If Not et Is Nothing Then
-						m_zSubTableViews.Add(New CView_Grid_Element(m_store, envLoadContext, et, br))
+						m_zSubTableViews.Add(vSubView)
 					End If
 				End While
 				While br.ReadBoolean
@@ -518,7 +523,10 @@ Friend MustInherit Class CViewItem_Column
         ElseIf dtFix = calc.EDataType.CompRefSolo Then
             Dim f As general.CFormatter = Nothing
             Dim et As Element.CElementType = m_store.m_dbs.GetElememtType(dt.p_uidElementType)
-            Dim bgt As Store.CBespokeTypeManager = m_store.GetRegisteredBespokeTypeManager(et.m_uid)
+            Dim bgt As Store.CBespokeTypeManager = Nothing
+            If et IsNot Nothing Then
+                bgt = m_store.GetRegisteredBespokeTypeManager(et.m_uid)
+            End If
             If bgt IsNot Nothing Then
                 f = bgt.GetFormatter(Me.m_store)
             End If
