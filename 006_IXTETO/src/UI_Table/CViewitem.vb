@@ -664,7 +664,7 @@ Namespace UI_Table
             Get
                 ' An exact type test, so classes derived from CFieldDef are not treated as
                 ' hard-bound.
-                If m_pdBound.GetType Is GetType(Element.CFieldDef) Then Return m_pdBound
+                If m_pdBound IsNot Nothing AndAlso m_pdBound.GetType Is GetType(Element.CFieldDef) Then Return m_pdBound
                 Return Nothing
             End Get
         End Property
@@ -800,7 +800,7 @@ Namespace UI_Table
         End Sub
 
         Friend Overrides Function GetFormatter() As general.CFormatter
-            Dim dt As calc.CDataType = Me(ECalcOrFieldDataType.Field)
+            Dim dt As calc.CDataType = GetValueType(Nothing, ECalcOrFieldDataType.Field)
             GetFormatter = MyBase.GetFormatter(dt, Nothing, m_pdBound.p_sTypedFormat)
         End Function
 
