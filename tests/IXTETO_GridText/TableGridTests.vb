@@ -433,4 +433,18 @@ Public Class TableGridTests
             CloseMain()
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A row of a calculated table is kept once, however often its list gives it.
+    ''' </summary>
+    <Fact>
+    Public Sub RowIndexHoldsEachRowOnce()
+        Dim zEiids As CEIID() = {New CEIID, New CEIID, New CEIID}
+        Array.Sort(zEiids, Function(a, b) String.CompareOrdinal(a.p_sLocalInstKey, b.p_sLocalInstKey))
+        Dim index As New CEiidIndex
+        For Each i As Integer In {0, 2, 1, 1}
+            index.Add(zEiids(i))
+        Next
+        Assert.Equal(3, index.Count)
+    End Sub
 End Class

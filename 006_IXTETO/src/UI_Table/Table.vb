@@ -244,7 +244,7 @@ Namespace UI_Table
 
                                 ' A non-field replacement column goes back in at the saved index
                                 ' i.
-                                If vip.p_PropertyType <> IXTETO.UI_IntegralDd.EPropertyType.FieldDef Then
+                                If ceri = EOpenResult.OK And vip.p_PropertyType <> IXTETO.UI_IntegralDd.EPropertyType.FieldDef Then
                                     ceri = ceParent.m_egParent.AddNewColumn_val(vip, i, 0)
                                     bElementAdded = True
 
@@ -610,8 +610,10 @@ Namespace UI_Table
                     ElseIf eiid.p_sLocalInstKey = m_aCeiids(LowIndex).p_sLocalInstKey Then
                         rv = ESearchResult.Found
                         Value = LowIndex
-                    Else
+                    ElseIf eiid.p_sLocalInstKey < m_aCeiids(LowIndex).p_sLocalInstKey Then
                         Value = LowIndex
+                    Else
+                        Value = HighIndex
                     End If
                 End If
             Else
