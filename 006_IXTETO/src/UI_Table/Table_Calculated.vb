@@ -412,7 +412,7 @@ Friend Class WElementGrid_R_Calc : Inherits WElementGrid_R
     End If
     ' The list definition is rebuilt whenever the supplier's term no longer matches the term the
     ' grid was built from.
-    If Not IXTETO.calc.modCalc.CompareTerms(m_TermSupplier.p_term, p_termList) Then
+    If Not m_TermSupplier Is Nothing AndAlso Not IXTETO.calc.modCalc.CompareTerms(m_TermSupplier.p_term, p_termList) Then
       ReloadWithNewExpListDef((New CListDef_Term(m_TermSupplier.p_iobjContext, m_TermSupplier.p_term, m_TermSupplier.p_bBackAdder)), _
                               EReset.IfDifferent)
       Changed = UI_Page.EChanged.Yes
