@@ -108,4 +108,30 @@ Public Class ElementGridTests
         Next
         Assert.Equal(eg.p_Col(ColIndex(eg, "boolTest")).p_sidPermanent & ";" & eg.p_Col(ColIndex(eg, "intTest")).p_sidPermanent & ";" & eg.p_Col(ColIndex(eg, "floatTest")).p_sidPermanent & ";", sLevels)
     End Sub
+
+    ''' <summary>
+    ''' Adds a calculated column, as Add Column does, and updates the grid; False when the update
+    ''' hangs.
+    ''' </summary>
+    Private Shared Function AddCalcColumnAndUpdate(ByVal store As CStore, ByVal sheet As WSheet_List, ByVal sMarker As String) As Boolean
+        Dim eg As UI_Table.WElementGrid_R_Field = sheet.c_egPage
+        Dim etA As Element.CElementType = store.p_eUserObjectRoot.p_et.p_FieldDef("AAAs").p_etRefType
+        Dim cv As New UI_Table.CViewItem_Column_EV_term(store, 0, etA, -100 - eg.p_iNumColumns(), sMarker, "", New calc.CTermLiteral(store, 1), "")
+        cv.SetEnvAndObjContext(store, eg.m_ObjDef_RowContext)
+        eg.AddColWithoutUpdate(cv, eg.p_iNumColumns())
+        Dim update As Task(Of ETryOpenResult) = Task.Run(Function() sheet.Update_try(MakeUpdateArgs(store)))
+        Return update.Wait(20000) AndAlso update.Result = ETryOpenResult.OK
+    End Function
+
+    <Fact>
+    Public Sub CalculatedColumnsNamedIdAreRenamedEachToANewName()
+        Dim store As CStore = Nothing
+        Dim sheet As WSheet_List = MakeSheet(store)
+        ' Id is the rows' own property, so a calculated column of that name takes a number
+        Assert.True(AddCalcColumnAndUpdate(store, sheet, "Id"))
+        Assert.True(ColIndex(sheet.c_egPage, "Id0") >= 0)
+        Assert.True(AddCalcColumnAndUpdate(store, sheet, "Id"))
+        Assert.True(ColIndex(sheet.c_egPage, "Id0") >= 0)
+        Assert.True(ColIndex(sheet.c_egPage, "Id1") >= 0)
+    End Sub
 End Class

@@ -377,6 +377,7 @@ Namespace UI_Table
                     While Not IsNameOkforCalcCol(sName, cpd, col)
                         Dim iExt As Integer = CField.SplitTrailingPositiveInt(sMarkerName)
                         sMarker = sMarkerName & (iExt + 1).ToString
+                        sMarkerName = sMarker
                         sName = MarkerToName(sMarker)
                         Changed = EChanged.Yes
                     End While
