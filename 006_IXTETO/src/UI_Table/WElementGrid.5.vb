@@ -59,7 +59,7 @@ Namespace UI_Table
          End If
          ' The add-row button always uses the storage colours, whatever the weight.
          Me.AddNewRowButton(dZ, IXTETO.UI_General.modUI_General.g_colorStorageButtons_dk, Drawing.Color.White)
-         Me.AddNewColumnButton(dZ, colorButtonBackGround, Drawing.Color.White)
+         Me.AddNewColumnButton(dZ, colorButtonBackGround, colorButtonFore)
 
          'For the table view view the 
          If m_weight = EWeight.View Then
