@@ -557,7 +557,7 @@ _Exit_function:
 
 
         Private Sub Cmd_SaveAsCSV()
-            ExportAs("Row(*.ele)|*.ele", ",")
+            ExportAs("CSV(*.csv)|*.csv", ",")
         End Sub
 
 
@@ -565,7 +565,7 @@ _Exit_function:
             ExportAs("Text(*.txt)|*.txt", vbTab)
         End Sub
         Private Sub ExportAs(ByVal sFilter As String, ByVal sSeparator As String)
-            Dim sPath As String = GetStandardFileNameFromUser("CSV(*.csv)|*.csv", "LastFilePath", EFileStreamType.Write, FindForm, "")
+            Dim sPath As String = GetStandardFileNameFromUser(sFilter, "LastFilePath", EFileStreamType.Write, FindForm, "")
 
             If sPath <> "" Then
                 Dim aValue(,) As CValueString
