@@ -92,6 +92,7 @@ Partial Friend Class WElementGrid
       Me.SetSortLevels(form.p_zSortLevels)
       Me.ReaplySorts()
     End If
+    form.Dispose()
   End Sub
 
   Private Sub Cmd_ClearSorts()
@@ -248,6 +249,7 @@ Partial Friend Class WElementGrid
           Call Me.OnSavableViewChange()
           Call Me.AddNewColumn_val(vip, index, 0)
         End If
+        wd.Dispose()
 
       Else
         Call MyMsgBox("The data base may have been altered on another machine!", MsgBoxStyle.OkOnly, _
