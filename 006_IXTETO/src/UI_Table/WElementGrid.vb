@@ -673,11 +673,12 @@ Namespace UI_Table
 #Region "Closing"
 
         Public Overloads Overrides Function Event_Closing(ByVal ReasonForClosure As EReasonForClosure) As Boolean
-            MyBase.Event_Closing(ReasonForClosure)
+            Dim bResult As Boolean = MyBase.Event_Closing(ReasonForClosure)
             ' Each nested sub-table is told about the closing after this grid's own handling.
             For Each RiderInd As CRow_Element In Me.p_zCarrierRows
-                RiderInd.p_egRider.Event_Closing(ReasonForClosure)
+                bResult = RiderInd.p_egRider.Event_Closing(ReasonForClosure) And bResult
             Next
+            Return bResult
         End Function
 
 #End Region 'Closing
