@@ -68,7 +68,6 @@ Namespace UI_Table
             Dim b As Boolean = False
             If Not Me.p_fdReal Is Nothing And Not Me.p_fieldRealHost Is Nothing Then
                 If p_fdReal.p_termHelper IsNot Nothing Then
-                    AutoPopulateRefList(Me.p_fieldRealHost)
                     If Me.p_fieldRealHost.p_bIsVallid Then
                         AutoPopulateRefList(Me.p_fieldRealHost)
                     End If
