@@ -111,7 +111,7 @@ Friend Module modTableTest
 	Private Sub SetTestValues(ByVal store As CStore, ByVal aEiidBBBs() As CEIID, ByVal refsEnum() As CEIID, ByVal e As CElement, ByVal i As Integer, ByVal MakeSub As EMakeSub, Optional ByVal eiidRef As CEIID = Nothing)
 		Dim typeEnum As CEnumTypeDef = e.m_dbs.m_DataDictionary.p_EnumType(k_uidEnum)
 		
-		Dim startDate As Date = "2/Jan/2007"
+		Dim startDate As Date = New Date(2007, 1, 2)
 		' Row i is startDate plus i steps. One step is about 398.6 days (3.4436e14 ticks / 8.64e11
 		' ticks per day).
 		Dim ticksPerStep As Double = 3.4436266639488E+14
