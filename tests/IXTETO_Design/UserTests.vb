@@ -43,6 +43,15 @@ Public Class UserTests
         Assert.NotNull(m_store.p_User("Clerk", EActivationRequirements.Inactive))
     End Sub
 
+    ' Logon compares with p_sPasswrod, and the next Manage Users starts from it.
+    <Fact>
+    Public Sub ChangedPassword_IsTheOneTheAccountThenHas()
+        Assert.True(m_store.EnsureUsers_val(m_zUserImgs, EUserPermissions.Data, False))
+        CType(m_zUserImgs("clerk"), CUserImg).p_sPassword = "pw2"
+        Assert.True(m_store.EnsureUsers_val(m_zUserImgs, EUserPermissions.Data, False))
+        Assert.Equal("pw2", m_store.p_User("Clerk", EActivationRequirements.Active).p_sPasswrod)
+    End Sub
+
     ' The logged-on user's own rights follow what was stored for that account.
     <Fact>
     Public Sub LocalUserLosingDataDesign_IsRefusedIt()

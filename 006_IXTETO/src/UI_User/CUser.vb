@@ -50,8 +50,8 @@ Class CUser
     End Sub
 
     ''' <summary>
-    ''' Permissions and password go to the element together, but only the permission is cached here.
-    ''' p_sPasswrod keeps returning the value read in the constructor.
+    ''' Permissions and password go to the element together, and both are cached here.
+    ''' p_sPasswrod returns the password last set here.
     ''' </summary>
     Public Sub SetUserWritePermissionsAndPassword_AW(ByVal UserWritePermissions As EUserPermissions, ByVal sPassword As String)
         If m_eiidUser.p_bIsOccupied Then
@@ -59,12 +59,14 @@ Class CUser
             m_eiidUser.p_e.p_fval_str("Password") = sPassword
         End If
         m_UserWritePermissions = UserWritePermissions
+        m_sPassword = sPassword
     End Sub
 
     Public Sub SetPassword_AW(ByVal sPassword As String)
         If m_eiidUser.p_bIsOccupied Then
             m_eiidUser.p_e.p_fval_str("Password") = sPassword
         End If
+        m_sPassword = sPassword
     End Sub
 
     Public Overrides Function ToString() As String
