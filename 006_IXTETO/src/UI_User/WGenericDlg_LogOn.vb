@@ -44,7 +44,7 @@ Namespace UI_User
             Dim user As CUser = Nothing
             If sUser <> "" Then
                 bFound = c_Logon.AttemptToSetDefaultUser(sUser)
-                If Not bFound AndAlso modUI_General.MyMsgBox("No account found for '" & sUser & "' Do you want to create One.", MsgBoxStyle.YesNo, "Data Base Management", Nothing) = MsgBoxResult.Yes Then
+                If Not bFound AndAlso m_store.p_AllowNewUsersAtLogon AndAlso modUI_General.MyMsgBox("No account found for '" & sUser & "' Do you want to create One.", MsgBoxStyle.YesNo, "Data Base Management", Nothing) = MsgBoxResult.Yes Then
                     m_store.AddNewUser_val(sUser, "", "", user)
                     c_Logon.InitUserList()
                     c_Logon.AttemptToSetDefaultUser(sUser)
@@ -136,12 +136,13 @@ Namespace UI_User
                         SetButtonEnableState(Not (c_Logon.p_SelectedUser Is Nothing), True, True, False)
                     End If
                 End If
+                dlg.Dispose()
             End If
             Return eRet
         End Function
 
         Private Sub c_Logon_Event_UserSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_Logon.Event_UserSelected
-            SetButtonEnableState(Not (c_Logon.p_SelectedUser Is Nothing), True, True, False)
+            SetButtonEnableState(Not (c_Logon.p_SelectedUser Is Nothing), True, m_store.p_AllowNewUsersAtLogon, False)
         End Sub
 
     End Class
