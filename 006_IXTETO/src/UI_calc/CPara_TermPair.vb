@@ -165,10 +165,10 @@ Partial Friend Class CPara_TermPair : Inherits CPara_termbase
 		c_valueLeft = New WValue(m_store, env, calculationParent, odContext, SyntaxType, New CDataType(EDataType.none), Nothing, uidThis, EIsolatedExp.No)
 		Controls.Add(c_valueLeft)
 		
-		' The operator and right value exist only for Mathematical syntax.
+		' The operator and right value are added to the controls only for Mathematical syntax.
+		c_cop = New CCombo_Op(FOpClass.All)
+		c_valueRight = New WValue(m_store, env, calculationParent, odContext, ESyntaxType.Mathematical, New CDataType(EDataType.none), Nothing, uidThis, EIsolatedExp.No)
 		If SyntaxType = ESyntaxType.Mathematical Then
-			c_cop = New CCombo_Op(FOpClass.All)
-			c_valueRight = New WValue(m_store, env, calculationParent, odContext, ESyntaxType.Mathematical, New CDataType(EDataType.none), Nothing, uidThis, EIsolatedExp.No)
 			Controls.Add(c_cop)
 			Controls.Add(c_valueRight)
 		End If
@@ -280,7 +280,7 @@ Partial Friend Class CPara_TermPair : Inherits CPara_termbase
 		
 		' The error label sits below whichever value is taller.
 		iTop = btm(c_valueLeft)
-		If iTop < btm(c_valueRight) Then iTop = btm(c_valueRight)
+		If bShowPair AndAlso iTop < btm(c_valueRight) Then iTop = btm(c_valueRight)
 		c_wlblError.Location = New Point(p_LeftEdge, iTop + iGap)
 		c_wlblError.Width = iWidth
 		c_wlblError.Height = c_wlblError.p_iPreferredHeight
