@@ -146,7 +146,7 @@ Namespace UI_calc
 
         ''' <summary>
         ''' Assumes a read session is open and checks that the shown text matches a fresh resolve.
-        ''' Any non-OK result, or a missing term, must leave the text empty.
+        ''' Any non-OK result must leave the text empty; a missing term leaves it empty or "Empty".
         ''' </summary>
         Public Sub Test_Validate(ByVal ua As calc.CUpdateArgs)
             'Resolve term in Obj workspace if possible.
@@ -161,7 +161,7 @@ Namespace UI_calc
                     gAssert(m_wlbReadOnly.Text = "", "")
                 End If
             Else
-                gAssert(m_wlbReadOnly.Text = "", "")
+                gAssert(m_wlbReadOnly.Text = "" OrElse m_wlbReadOnly.Text = "Empty", "")
             End If
         End Sub
 
@@ -479,7 +479,7 @@ Namespace UI_calc
 
         Private Sub EditExpression()
             'Set up or edit expression
-            If modGeneral.FocusOn(Me) Then
+            If modGeneral.FocusOn(Me) AndAlso p_odContext IsNot Nothing Then
                 Dim termSave As calc.CTerm = m_term
                 ' While the dialog is open, any update of this control takes the empty-term path
                 ' and shows "Empty", and MarkNonGarbage skips the term. On cancel, the saved term
