@@ -42,7 +42,7 @@ Partial Friend Class CTermDisplay_WithInPlaceEdit
             If (m_term Is Nothing) = False Then
                 Dim ss As String = ""
                 Dim dt As IXTETO.calc.CDataType = m_term.GetReturnType(p_dtcContext, ss)
-                If ss = "" Then
+                If dt Is Nothing = False And ss = "" Then
                     Return dt.m_dt
                 End If
             End If
@@ -167,7 +167,7 @@ Partial Friend Class CTermDisplay_WithInPlaceEdit
 #If DEBUG Then
     ''' <summary>
     ''' The label must equal the formatted result of resolving the term again. It must be empty when
-    ''' resolving fails or there is no term.
+    ''' resolving fails, and must read "Empty" when there is no term.
     ''' </summary>
     Public Sub Test_Validate(ByVal ua As IXTETO.calc.CUpdateArgs)
         Dim odUnusedTemp As Object = Nothing
@@ -181,7 +181,7 @@ Partial Friend Class CTermDisplay_WithInPlaceEdit
                 IXTETO.general.modGeneral.gAssert(m_wlbReadOnly.Text = "", "")
             End If
         Else
-            IXTETO.general.modGeneral.gAssert(m_wlbReadOnly.Text = "", "")
+            IXTETO.general.modGeneral.gAssert(m_wlbReadOnly.Text = "Empty", "")
         End If
     End Sub
 #End If
@@ -598,6 +598,7 @@ Partial Friend Class CTermDisplay_WithInPlaceEdit
 
         ' m_term is Nothing while the dialog is open, so an update during that time shows "Empty".
         ' The original term is put back only if the dialog is cancelled.
+        If m_objContext Is Nothing Then Exit Sub
         Dim temp As IXTETO.calc.CTerm = Me.m_term
         m_term = Nothing
         Me.m_EditExpression = New WGenericDlg_EditExpression(m_store, m_env, "TermDisplay", temp, p_odContext, p_odContext.p_id, p_dtcRequired, "", EForceSymbolic.No)
