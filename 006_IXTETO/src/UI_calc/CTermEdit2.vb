@@ -521,6 +521,8 @@ Namespace UI_calc
                 If Not Me.m_dtRequired Is Nothing Then
                     Me.m_EditExpression.SetRequiredReturnType(Me.m_dtRequired)
                 End If
+            ElseIf Me.p_odContext Is Nothing Then
+                Exit Sub
             Else
                 Me.m_EditExpression = New WGenericDlg_EditExpression(Me.m_store, Me.m_env, "TermEdit", Me.m_term, Me.p_odContext, Me.p_odThis.p_id, Me.p_dtcRequired, "", EForceSymbolic.No)
             End If
