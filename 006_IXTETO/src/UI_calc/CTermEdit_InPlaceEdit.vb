@@ -110,6 +110,7 @@ Namespace UI_calc
             Else
                 m_tbEdit.ForeColor = Color.Black
                 BackColor = m_colorBack
+                m_tbEdit.BackColor = Drawing.Color.Empty
             End If
         End Sub
 
@@ -452,7 +453,7 @@ Namespace UI_calc
 
         Protected Function OnCalcInvallidated_val() As EOpenResult
             Dim e As New CEventArgs_val
-            RaiseEvent Event_CalculationInvalidated1(Me, New CEventArgs_val)
+            RaiseEvent Event_CalculationInvalidated1(Me, e)
             Return e.m_eor
         End Function
 
@@ -516,8 +517,8 @@ Namespace UI_calc
 
         Private Sub m_btnExp_Evant_Clicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_btnExp.Evant_Clicked
             ' The dialog is modal. m_EditExpression is set for its whole lifetime, which makes the
-            ' text box handler ignore edits. p_odContext must be set here because its id is read
-            ' directly.
+            ' text box handler ignore edits.
+            If p_odContext Is Nothing Then Exit Sub
             m_EditExpression = New WGenericDlg_EditExpression(m_store, m_env,
                     "TermEdit", m_term, p_odContext, p_odContext.p_id, p_dtcRequired, "", EForceSymbolic.No)
             m_EditExpression.ShowDialog(Me)
