@@ -619,7 +619,7 @@ Namespace UI_calc
         ReadOnly Property p_bShowingError() As Boolean
             Get
                 If m_wlblError.Visible Then
-                    Return False
+                    Return True
                 Else
                     Return p_bShowingSubError
                 End If
