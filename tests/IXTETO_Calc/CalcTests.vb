@@ -149,6 +149,17 @@ Public Class CalcTests
         Assert.Equal(New Date(2000, 6, 1), Calc("Min(#1/June/2000#,#2/June/2000#)"))
     End Sub
 
+    ' With no context row type there is nothing to edit against, so the button leaves the term be.
+    <Fact>
+    Public Sub ExpressionEditorButton_WithoutAContext_LeavesTheTerm()
+        Dim w As New IXTETO.GenericUI.WMain
+        Dim ed As New WDualExpEditor(w.g_store, w.g_store, Nothing, BorderStyle.None)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ed.c_btnExpressionEditor, {EventArgs.Empty})
+        Assert.Null(ed.p_term)
+        ed.Dispose()
+        w.Dispose()
+    End Sub
+
     <Fact>
     Public Sub DataType_CastRules()
         Dim dtInt As New CDataType(EDataType.Int)

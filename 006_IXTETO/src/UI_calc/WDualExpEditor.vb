@@ -260,6 +260,7 @@ Namespace UI_calc
         End Property
         Private m_EditExpression As ITermEdit
         Private Sub c_btnExpressionEditor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles c_btnExpressionEditor.Click
+            If p_odContext Is Nothing Then Exit Sub
             m_EditExpression = New WGenericDlg_EditExpression(m_store, m_env, "TermEdit", _
             m_term, p_odContext, p_odThis.p_id, _
             p_dtcRequired, "", EForceSymbolic.No)
