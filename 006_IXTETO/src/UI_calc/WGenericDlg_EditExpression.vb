@@ -131,6 +131,7 @@ Friend Class WGenericDlg_EditExpression
 
     Protected Overrides Sub OnVisibleChanged(ByVal e As System.EventArgs)
         m_Term_Expression.ClearSelection()
+        MyBase.OnVisibleChanged(e)
     End Sub
 
     ''' <summary>
