@@ -75,6 +75,7 @@ Partial Class WListWizard_Base
     Public Sub SetTerm(ByVal termExisting As calc.CTerm)
         m_termExisting = termExisting
         ApplyExistingTerm()
+        ReviewConrolEnabling()
     End Sub
 
     ''' <summary>
