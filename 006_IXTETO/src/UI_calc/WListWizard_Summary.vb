@@ -98,6 +98,7 @@ Friend Class WListWizard_Summary
         ' keeps the user's current picks.
         If Not (m_odContext Is odContext) Then
             m_odContext = odContext
+            c_cbColumn.Items.Clear()
             For Each pd As IXTETO.calc.IPropDef In odContext.p_zPropDefs
                 ' Collection, lookup and obsolete properties are never offered as columns. Only
                 ' properties with none of these flags are added.
