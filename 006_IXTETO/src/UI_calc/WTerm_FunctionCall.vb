@@ -133,7 +133,7 @@ Namespace UI_calc
 
             m_lblFunctionHint.Text = "Test hint text"
             m_lblFunctionHint.AutoSize = False
-            m_lblFunction.TextAlign = ContentAlignment.MiddleLeft
+            m_lblFunctionHint.p_TextAllign = ETextAllign.Left
             Controls.Add(m_lblFunctionHint)
 
             c_cmboFunctions = New CComboBox
@@ -309,9 +309,10 @@ Namespace UI_calc
             If sError = "" Then
                 m_term = New CTermFunction(m_env, m_function, zArgs)
 
-                ' m_odContext is read here without a check, so ReviewTerm needs a context object.
-                ' The constructor instead falls back to uid 0 when there is none.
-                dt = New CDataType(EDataType.Obj, m_odContext.p_id)
+                ' Without a context object the type check uses id 0, as in the constructor.
+                Dim uidContext As Long = 0
+                If Not (m_odContext Is Nothing) Then uidContext = m_odContext.p_id
+                dt = New CDataType(EDataType.Obj, uidContext)
                 If m_term.IsOkToExecute(dt, sError) Then
                     Dim dtRet As CDataType
                     dtRet = m_term.GetReturnType(dt, sError)
