@@ -160,6 +160,19 @@ Public Class CalcTests
         w.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' The pair editor (CPara_TermPair) wraps a lone left value in a one-operand calculation; a
+    ''' calculated table unwraps it to the term inside (Table_Calculated, MakeBackAdderFieldTermList).
+    ''' </summary>
+    <Fact>
+    Public Sub OneOperandCalculation_DropsThruToTheTermInside()
+        Dim env As New CNullEnv
+        Dim literal As New CTermLiteral(env, 5.0)
+        Dim term As New CTermCalc(env)
+        term.AddOpTerm(EMathsOp.None, literal)
+        Assert.Same(literal, modUICalc.GetDropThruTerm(term))
+    End Sub
+
     <Fact>
     Public Sub DataType_CastRules()
         Dim dtInt As New CDataType(EDataType.Int)

@@ -28,7 +28,7 @@ Module modUICalc
         If IXTETO.General.modGeneral.IsType(t, GetType(IXTETO.Calc.CTermCalc)) Then
             With CType(t, IXTETO.Calc.CTermCalc)
                 If .p_iNumOpTerms = 1 Then
-                    GetDropThruTerm = GetDropThruTerm(.p_OpTerm(0).m_termOperand)
+                    GetDropThruTerm = GetDropThruTerm(.p_OpTerm(1).m_termOperand)
                     bDone = True
                 End If
             End With
@@ -214,7 +214,7 @@ JustExit:
                 Case IXTETO.Calc.ETermType.Literal
                     With CType(t, IXTETO.Calc.CTermLiteral)
                         If Not .m_value Is Nothing Then
-                            If IXTETO.General.modGeneral.IsInterface(t, GetType(IXTETO.Calc.IObj)) Then
+                            If IXTETO.General.modGeneral.IsInterface(.m_value, GetType(IXTETO.Calc.IObj)) Then
                                 Return IXTETO.Calc.EFieldRes.GoodObj
                             End If
                         End If
@@ -306,6 +306,7 @@ JustExit:
                                 ' that gives no field makes the result False. Only operands joined
                                 ' by And, or the first operand (op None), are examined.
                                 For Each oterm As IXTETO.Calc.COpTerm In .m_zOpTerms
+                                    baf = Nothing
                                     If oterm.m_op = IXTETO.Calc.EMathsOp.LogicalAnd Or oterm.m_op = IXTETO.Calc.EMathsOp.None Then
 
                                         baf = GetBackAddFieldFromTerm(env, dtCtxChildren, oterm.m_termOperand)
