@@ -82,6 +82,7 @@ Friend Partial Class WDatabaseBrowser ' Functions
     '
     Private m_store As IXTETO.Store.CStore
     Private m_bInhibitConnection As Boolean = False
+    Private m_bListShowsMessage As Boolean = False
 
     '=========================================================================================
     '
@@ -287,6 +288,7 @@ Friend Partial Class WDatabaseBrowser ' Functions
             If Not m.m_bIsMalfored And m.m_bOK Then
                 ' Clear.
                 c_lbDatabases.items.Clear()
+                m_bListShowsMessage = False
                 ' Fill it with databases.
                 Dim sDb As String
                 For Each sDb In m.m_zDatabases
@@ -306,6 +308,7 @@ Friend Partial Class WDatabaseBrowser ' Functions
     '
     Public Sub SetMessageInListBox(ByVal sMessage As String)
         c_lbDatabases.items.Clear()
+        m_bListShowsMessage = True
         ' The blank first row leaves a gap above the message text.
         c_lbDatabases.items.Add("")
         c_lbDatabases.items.Add(sMessage)
@@ -313,6 +316,7 @@ Friend Partial Class WDatabaseBrowser ' Functions
     End Sub
     Public Sub SetMessageInListBox(ByVal sMessage As String, ByVal s2 As String)
         c_lbDatabases.items.Clear()
+        m_bListShowsMessage = True
         c_lbDatabases.items.Add("")
         c_lbDatabases.items.Add(sMessage)
         c_lbDatabases.items.Add(s2)
@@ -390,9 +394,9 @@ Friend Partial Class WDatabaseBrowser ' Functions
             ByVal sender As System.Object, _
             ByVal e As System.EventArgs _
             ) Handles c_lbDatabases.Event_SelectedIndexChanged
-        If c_lbDatabases.SelectedItem IsNot Nothing Then
-            ' Any row may be selected, including the blank and message rows written by
-            ' SetMessageInListBox.
+        If c_lbDatabases.SelectedItem IsNot Nothing And Not m_bListShowsMessage Then
+            ' The blank and message rows written by SetMessageInListBox are not taken as a
+            ' database name.
             p_sName = c_lbDatabases.SelectedItem.ToString()
         End If
     End Sub
