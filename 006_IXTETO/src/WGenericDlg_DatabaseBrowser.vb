@@ -106,8 +106,8 @@ Friend Class WGenericDlg_DatabaseBrowser
 #End Region
 #Region "Unsubscribe"
   Public Sub AddPreviousSuccesfullDbLocator(ByVal DbLocator As CDbLocator)
-    ' Records the locator the browser currently holds, read back through p_DbLocator.
-    c_DatabaseBrowser.UpdatePreviousDbLocators(Me.p_DbLocator)
+    ' Records the locator given by the caller.
+    c_DatabaseBrowser.UpdatePreviousDbLocators(DbLocator)
   End Sub
 #End Region
 
