@@ -353,9 +353,9 @@ Public Class WServer
         Dim sFileName As String = GetStandardFileNameFromUser("Text(*.txt)|*.txt", k_sRegKey_LastLogFile, EFileStreamType.Write, Me, sDirectory)
         If sFileName <> "" Then
             Dim sError As String = ""
-            ' CreateNew fails if the file already exists; the failure comes back in sError and is
+            ' Create replaces an existing file; any failure comes back in sError and is
             ' shown below.
-            Dim fsReportFile As FileStream = SafeOpenFileStream(sFileName, FileMode.CreateNew, FileAccess.Write, FileShare.None, sError)
+            Dim fsReportFile As FileStream = SafeOpenFileStream(sFileName, FileMode.Create, FileAccess.Write, FileShare.None, sError)
             If Not fsReportFile Is Nothing Then
                 Dim swLogFile As New StreamWriter(fsReportFile)
                 Dim sComment As String
