@@ -1138,7 +1138,7 @@ Friend Class COpTerm
                 Next
                 If Not obj Is Nothing Then
                     If zRet.p_uidRefObj = obj.p_ObjDef.p_odGhost.p_id Then
-                        zRet.Add(obj)
+                        zRet.Add(obj.p_objGhost)
                     Else
                         zRet = Nothing
                     End If
@@ -1922,7 +1922,7 @@ Friend Class COpTerm
             Case k_sType_Boolean
                 Return False
             Case k_sType_Date
-                Return "#0,jan,0#"
+                Return Date.MinValue
             Case k_sType_Double, k_sType_Int32, k_sType_Enum
                 Return 0
             Case k_sType_String
