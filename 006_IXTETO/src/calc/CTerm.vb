@@ -110,7 +110,7 @@ Public MustInherit Class CTerm
         Dim R As CTerm = DoClone()
         R.m_sSymbol = m_sSymbol
         R.m_bSymbolRoot = m_bSymbolRoot
-        R.m_bGettingReturnType = m_bGettingReturnType
+        R.m_bGettingReturnType = False
         If m_bintag IsNot Nothing Then R.m_bintag = CType(m_bintag.Clone, Byte())
         Return R
     End Function
