@@ -114,7 +114,7 @@ Public Class CTermEnvValue
                 Dim sError As String = Nothing
                 Dim dt As CDataType = GetReturnType(dtContext, sError)
                 If sError = "" Then
-                    Return dt(env) & "'"
+                    Return "'" & dt(env) & "'"
                 End If
                 Return "'" & sError & "'"
             Case Else
