@@ -174,6 +174,17 @@ Public Class CalcTests
     End Sub
 
     <Fact>
+    Public Sub FunctionCall_WithAnEmptyArgument_Clones()
+        Dim env As New CNullEnv
+        Dim zArgs As New System.Collections.ObjectModel.Collection(Of CTerm)
+        zArgs.Add(New CTermLiteral(env, "abc"))
+        zArgs.Add(Nothing)
+        Dim tf As CTermFunction = CType(New CTermFunction(env, New functions.CFunc_Left, zArgs).Clone, CTermFunction)
+        Assert.Equal(2, tf.m_ztermArguments.Count)
+        Assert.Null(tf.m_ztermArguments(1))
+    End Sub
+
+    <Fact>
     Public Sub DataType_CastRules()
         Dim dtInt As New CDataType(EDataType.Int)
         Assert.True(dtInt.CanBeCastToAnyOf(New CDataType(EDataType.Float)))

@@ -72,7 +72,11 @@ Friend Class CTermFunction
     Dim zArgs As New Collection(Of CTerm)
     For Each term In m_ztermArguments
       ' Arguments are deep-copied, while the function object is shared with the original.
-      zArgs.Add(term.Clone)
+      If term Is Nothing Then
+        zArgs.Add(Nothing)
+      Else
+        zArgs.Add(term.Clone)
+      End If
     Next
     Return New CTermFunction(m_env, m_function, zArgs)
   End Function
