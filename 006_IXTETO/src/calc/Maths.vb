@@ -479,11 +479,11 @@ Friend Structure SValue_Boolean
 	End Function
 	
 	Public Function ToFloat() As Double Implements IValue.ToFloat
-		ToFloat = -1.0#
+		ToFloat = If(m_b, -1.0#, 0.0#)
 	End Function
 	
 	Public Function ToInt() As Long Implements IValue.ToInt
-		ToInt = -1
+		ToInt = If(m_b, -1, 0)
 	End Function
 	
 	Public Function ToObj() As IObj Implements IValue.ToObj
@@ -495,7 +495,7 @@ Friend Structure SValue_Boolean
 	End Function
 	
 	Public Function ToText() As String Implements IValue.ToText
-		ToText = "TRUE"
+		ToText = If(m_b, "TRUE", "FALSE")
 	End Function
 	
 	Public Function ToValueList() As ZValues Implements IValue.ToValueList
@@ -645,9 +645,9 @@ Friend Structure SValue_Float
 	End Function
 	
 	Public Function ToInt() As Long Implements IValue.ToInt
-		' CInt narrows to a 32-bit Integer before widening to Long. Outside that range it throws
+		' CLng converts to a 64-bit Long. Outside that range it throws
 		' OverflowException, and halves round to even: 2.5 gives 2, 3.5 gives 4.
-		ToInt = CInt(m_n)
+		ToInt = CLng(m_n)
 	End Function
 	
 	Public Function ToObj() As IObj Implements IValue.ToObj
