@@ -60,9 +60,13 @@ Namespace calc
                     Next
                 Case EValueCollectionType.Duration
                     i0 = 0
-                    Dim ts As TimeSpan
-                    For Each ts In Me.m_aNumbers
-                        array(i0) = ts.Ticks
+                    Dim v As Object
+                    For Each v In Me.m_aNumbers
+                        If TypeOf v Is TimeSpan Then
+                            array(i0) = CType(v, TimeSpan).Ticks
+                        Else
+                            array(i0) = CDbl(v)
+                        End If
                         i0 += 1
                     Next
             End Select
