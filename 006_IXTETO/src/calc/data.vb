@@ -593,6 +593,7 @@ Class CEnumVal
             End If
         End If
 
+        z.Add(New CProperty(1, "Name", "The name of the enumeration value.", New CFormatter_str(ETextControlSize.SingleLine, "", 64), Me.m_sName, eps, 0, Nothing))
         z.Add(New CProperty(2, "Hint", "This text is shown to the user as a tool tip for the value.", New CFormatter_str(ETextControlSize.MultiLine, "", 64), Me.m_sHint, EPropertyFlags.None, 0, Nothing))
         Return z
     End Function
