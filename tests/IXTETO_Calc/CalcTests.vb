@@ -185,6 +185,12 @@ Public Class CalcTests
     End Sub
 
     <Fact>
+    Public Sub Factorial_OfZeroIsOne()
+        Assert.Equal(1, Calc("Factorial(0)"))
+        Assert.Equal(6, Calc("Factorial(3)"))
+    End Sub
+
+    <Fact>
     Public Sub DataType_CastRules()
         Dim dtInt As New CDataType(EDataType.Int)
         Assert.True(dtInt.CanBeCastToAnyOf(New CDataType(EDataType.Float)))

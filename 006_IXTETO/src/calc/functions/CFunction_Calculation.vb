@@ -49,7 +49,7 @@ Namespace calc.functions
                 lng = Math.Abs(lng)                 'For eficiency calculate the factorial of an integer.
                 'Zero!
                 If lng = 0 Then
-                    objectRet = 0
+                    objectRet = 1
                 Else
                     'Else calculate.
                     Dim lngTotal As Integer = 1
