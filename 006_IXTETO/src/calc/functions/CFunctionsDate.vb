@@ -55,7 +55,7 @@ Class CFunc_TextLen
 
 
     Friend Overrides Function GetReturnType(ByVal zArgTerms As System.Collections.ObjectModel.Collection(Of CTerm), ByVal env As IXTETO.calc.IEnv, ByVal dtContext As IXTETO.calc.CDataType, ByRef sError As String) As IXTETO.calc.CDataType
-        Return New CDataType(EDataType.Float)
+        Return New CDataType(EDataType.Int)
     End Function
 
     Friend Overrides ReadOnly Property p_FunctionCategory() As EFunctionCategory
