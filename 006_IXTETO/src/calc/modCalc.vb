@@ -165,7 +165,7 @@ Friend Module modCalc
             bw = New System.IO.BinaryWriter(ms)
             term.WriteToBw(bw)
             If ms.Length > 0 Then
-                ReDim buf(CInt(ms.Length))
+                ReDim buf(CInt(ms.Length) - 1)
                 ms.Position = 0
                 ms.Read(buf, 0, CInt(ms.Length))
                 s = gBufferToString(buf)
