@@ -221,4 +221,13 @@ Public Class CStoreDiskTests
         Assert.Contains("'Nobody' could not be logged on", m_zShown)
         Assert.False(store.p_bIsLoggedOn)
     End Sub
+
+    <Fact>
+    Public Sub ABlobCutShortOnDiskIsReportedAsCorruption()
+        ' A 10-byte blob field of which the file holds only 4 bytes.
+        Dim ab(9) As Byte
+        Dim file As New CAccessor(New IO.MemoryStream(New Byte() {1, 2, 3, 4}))
+        Dim ex As IO.IOException = Assert.Throws(Of IO.IOException)(Sub() file.Read_io(ab, 0, 10))
+        Assert.StartsWith("Corruption.", ex.Message)
+    End Sub
 End Class

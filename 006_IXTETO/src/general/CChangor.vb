@@ -372,7 +372,12 @@ Namespace general
         End Sub
         Friend Sub Read_io(ByRef ab() As Byte, ByVal iStart As Integer, ByVal iLen As Integer)
             Try
-                m_BinaryReader.Read(ab, iStart, iLen)
+                Dim iDone As Integer = 0
+                Do While iDone < iLen
+                    Dim iRead As Integer = m_BinaryReader.Read(ab, iStart + iDone, iLen - iDone)
+                    If iRead <= 0 Then Throw New EndOfStreamException()
+                    iDone += iRead
+                Loop
             Catch ex As IOException
                 RethrowExeptionAsCorruption_io(ex)
             End Try
@@ -380,10 +385,11 @@ Namespace general
         Friend Sub ReadBufferWithMeta_io(ByRef ab() As Byte)
             Try
                 Dim iLen As Integer = m_BinaryReader.ReadInt32()
-                ' A length of zero or less leaves ab as the caller passed it, which may be
-                ' Nothing. ReadBytes returns fewer than iLen bytes when the stream ends first.
-                If iLen > 0 Then
+                ' A negative length leaves ab as the caller passed it, which may be
+                ' Nothing. Fewer than iLen bytes, when the stream ends first, is reported as corruption.
+                If iLen >= 0 Then
                     ab = m_BinaryReader.ReadBytes(iLen)
+                    If ab.Length < iLen Then Throw New EndOfStreamException()
                 End If
             Catch ex As IOException
                 RethrowExeptionAsCorruption_io(ex)
