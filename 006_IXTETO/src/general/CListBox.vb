@@ -213,6 +213,7 @@ Namespace general
                         Me.c_VScroll.Value = Me.c_VScroll.Maximum - Me.c_VScroll.LargeChange
                     End If
                 Else
+                    Me.c_VScroll.Value = 0
                     Me.c_VScroll.Visible = False
                 End If
             End If
@@ -1322,7 +1323,7 @@ Namespace general
 
                     Dim titem As Integer = GetItemIndexFromText(sLine)
                     If titem < 0 Then
-                        sError = "list item '" & argText.p_sText1 & "' not found"
+                        sError = "list item '" & sLine & "' not found"
                         Exit Select
                     End If
                     DropDownAt(titem)
@@ -1358,6 +1359,7 @@ Namespace general
                     iWidth = CInt(g.MeasureString(item.ToString, Me.Font, New SizeF(1000, 1000)).Width)
                     If iMaxWidth < iWidth Then iMaxWidth = iWidth
                 Next
+                g.Dispose()
                 iMaxWidth += p_iLeftMargin
 
 
@@ -1386,7 +1388,7 @@ Namespace general
         ''' </summary>
         Friend ReadOnly Property p_DropDownPathItem() As Object
             Get
-                If Me.m_indexDropDown >= 0 Then
+                If Me.m_indexDropDown >= 0 AndAlso Me.m_indexDropDown < Me.items.Count Then
                     Return Me.items(m_indexDropDown)
                 End If
                 Return Nothing
