@@ -369,7 +369,7 @@ Namespace general
 
             g.DrawString(m_sText, RenderInfo.m_font, brush, location.X, location.Y)
 
-            If Not sLink Is Nothing Then
+            If sLink <> "" Then
 
                 Dim iHeight As Integer = RenderInfo.p_iFontHeight
                 Dim iWidth As Integer = CInt(g.MeasureString(m_sText, RenderInfo.m_font).Width)
