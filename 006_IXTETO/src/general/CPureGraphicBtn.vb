@@ -30,7 +30,7 @@ Namespace general
             Dim iImage As Integer
             Dim r As Size = c_ImageList.p_Size
 
-            iImage = CInt(m_ButtonPressOverState)
+            iImage = ButtonOverState_to_ImageIndex(m_ButtonPressOverState)
 
             e.Graphics.CompositingQuality = Drawing.Drawing2D.CompositingQuality.HighQuality
             e.Graphics.SmoothingMode = Drawing.Drawing2D.SmoothingMode.None
