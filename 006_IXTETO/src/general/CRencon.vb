@@ -142,7 +142,9 @@ Friend Class CRencon
     ''' </summary>
     Protected Overloads Overrides Sub OnFontChanged(ByVal e As EventArgs)
         SetUpRenderInfo()
-        m_renderer.CalculatePreferedHeight(CreateGraphics, DisplayRectangle.Width, m_RenderInfo)
+        Using gFont As Graphics = CreateGraphics()
+            m_renderer.CalculatePreferedHeight(gFont, DisplayRectangle.Width, m_RenderInfo)
+        End Using
         MyBase.OnFontChanged(e)
     End Sub
     Protected Overrides Sub OnBackColorChanged(ByVal e As System.EventArgs)
@@ -163,7 +165,11 @@ Friend Class CRencon
         ' Without a Graphics the value is not passed on, and the renderer keeps whatever data it
         ' had.
         If Not g Is Nothing Then
-            m_renderer.SetData(value, g, DisplayRectangle.Width, m_RenderInfo)
+            Try
+                m_renderer.SetData(value, g, DisplayRectangle.Width, m_RenderInfo)
+            Finally
+                g.Dispose()
+            End Try
         End If
     End Sub
     Friend ReadOnly Property p_iPreferredHeight() As Integer
@@ -178,7 +184,9 @@ Friend Class CRencon
     Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
         ' Width decides line wrapping, so the height is measured again before the base class
         ' raises Resize.
-        m_renderer.CalculatePreferedHeight(CreateGraphics, DisplayRectangle.Width, m_RenderInfo)
+        Using gResize As Graphics = CreateGraphics()
+            m_renderer.CalculatePreferedHeight(gResize, DisplayRectangle.Width, m_RenderInfo)
+        End Using
         MyBase.OnResize(e)
     End Sub
     Private Sub m_renderer_Event_PreferredHeightChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_renderer.Event_PreferredHeightChanged
