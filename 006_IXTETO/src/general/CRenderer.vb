@@ -438,11 +438,12 @@ Namespace general
         End Sub
 
         Friend Sub SetTextUnformatted(ByVal sText As String)
-            ' -1 marks the height as not measured. Only m_sText changes here, so m_iLenText and
-            ' m_bContainsLinks keep the values from the last SetText, and the scanning helpers
-            ' stop at that old length.
+            ' -1 marks the height as not measured. The text, its length and the link flag are
+            ' updated here, but no layout is done.
             m_iPreferedHeight = -1
             m_sText = sText
+            m_iLenText = sText.Length
+            m_bContainsLinks = sText.IndexOf("|"c) >= 0
         End Sub
 
 
