@@ -208,16 +208,17 @@ Namespace general
 
             Dim brush As New System.Drawing.SolidBrush(BackColor)
             e.Graphics.FillRectangle(brush, DisplayRectangle)
+            brush.Dispose()
 
             e.Graphics.CompositingQuality = CompositingQuality.HighQuality
             e.Graphics.SmoothingMode = SmoothingMode.AntiAlias
 
             Dim xRight, xLeft, yTop, yBottom As Integer
 
-            Dim iW As Integer = p_iBitmapRenderWidth
-            Dim iH As Integer = p_iBitmapRenderHeight
-
             If Not m_BitMapList Is Nothing Then
+                Dim iW As Integer = p_iBitmapRenderWidth
+                Dim iH As Integer = p_iBitmapRenderHeight
+
                 'determine which subpicture is active
                 Dim bmp As Bitmap = m_BitMapList.Item(m_iBmpIndex)
                 If Not bmp Is Nothing Then
@@ -250,6 +251,7 @@ Namespace general
                     ' For example, a 15 pixel wide area and a 10 pixel picture give (15 - 10) / 2
                     ' = 2.5, drawn at x = 2. The whole bitmap is scaled into iW by iH.
                     e.Graphics.DrawImage(bmp, New Rectangle(CInt((DisplayRectangle.Width - iW) / 2), CInt((DisplayRectangle.Height - iH) / 2), iW, iH), 0, 0, bmp.Width, bmp.Height, GraphicsUnit.Pixel, iaAttributes)
+                    iaAttributes.Dispose()
 
                 End If
             End If
@@ -360,9 +362,9 @@ Namespace general
             Select Case m_style
                 Case FlatStyle.Flat, FlatStyle.Popup
                     If IsLocalPointControl(e.X, e.Y) Then
-                        p_GraphicState = EButtonState.Flat
-                    Else
                         p_GraphicState = EButtonState.Proud
+                    Else
+                        p_GraphicState = EButtonState.Flat
                     End If
                 Case Else
                     gStop()
@@ -416,7 +418,7 @@ Namespace general
         Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
             UpdateMousePressState(e)
             Dim bOK As Boolean = True
-            If bOK Then
+            If bOK AndAlso e.Button = MouseButtons.Left Then
                 Capture = True
                 Select Case m_style
                     Case FlatStyle.Popup
