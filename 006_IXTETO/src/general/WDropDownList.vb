@@ -426,7 +426,7 @@ Partial Class WDropDown
 
                     If wMenu IsNot Nothing Then
                         Dim sMoreIneOui As String = wMenu(sSeparator)
-                        If sMoreIneOui IsNot Nothing Then
+                        If Not String.IsNullOrEmpty(sMoreIneOui) Then
                             sPath &= sSeparator & sMoreIneOui
                         End If
                     End If
