@@ -56,7 +56,7 @@ Namespace general
         MakeTemplate = 1024
         Print = 2048
         AddSubTable = 4096
-        AddSimpleCalculationCol = 9192
+        AddSimpleCalculationCol = 8192
         CreateNewView = 16384
         QuickFilter = 32768
         SortGrid = 65536
