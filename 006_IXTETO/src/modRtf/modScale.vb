@@ -17,9 +17,9 @@ Partial Module modScale
   Function GetExp(ByVal fd As CFontDesc, ByVal iNetScale As Integer) As CFontRect
     Dim sKey As String
 
-    ' The key holds only the scale. The CFontRect made from the first fd at a given scale is
-    ' returned for every later fd at that scale.
-    sKey = MakeExpKey(iNetScale)
+    ' The key joins the description key and the scale, so each fd gets its own CFontRect at
+    ' each scale.
+    sKey = MakeFontKey(fd, iNetScale)
     If m_zFontRects.Contains(sKey) Then
       Return CType(m_zFontRects(sKey), CFontRect)
     Else
