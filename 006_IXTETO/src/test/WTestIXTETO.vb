@@ -446,6 +446,8 @@ Friend Class WTestIXTETO : Inherits System.Windows.Forms.Form : Implements TestS
             ' Opens and closes one read session straight after a successful connect.
             Dim iSession As Integer = g_wMain.g_store.m_dbs.StartReadSessionNow()
             g_wMain.g_store.EndReadSession_att(iSession)
+        Else
+            sError = "Unable to connect to database"
         End If
         Return sError
     End Function
@@ -987,14 +989,15 @@ Friend Class WTestIXTETO : Inherits System.Windows.Forms.Form : Implements TestS
         If Not (g_LastProcessStarted Is Nothing) Then
             Dim iFile As Integer
             Dim sError As String = "Could not close process '" & g_LastProcessStarted.MainWindowTitle & "'"
+            Dim iSuspend As Integer = g_MacroManager.SuspendPlayback()
             Try
-                Dim iSuspend As Integer = g_MacroManager.SuspendPlayback()
                 g_LastProcessStarted.Kill()
                 g_LastProcessStarted.WaitForExit()
                 g_LastProcessStarted = Nothing
-                g_MacroManager.ResumePlayback(iSuspend)
             Catch ex As Exception
                 Return sError
+            Finally
+                g_MacroManager.ResumePlayback(iSuspend)
             End Try
             iFile = -1
             ' The last started file is opened with LockReadWrite and closed again at once. A
