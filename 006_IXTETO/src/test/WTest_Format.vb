@@ -59,6 +59,7 @@ Public Class WTest_Format
         Dim wEP As New WGenericDlg_EPContainer_EditProperties(m_store, m_testep, "Test")
         wEP.ShowDialog(Me)
         Dim result As EGenericDlgResult = wEP.p_Result
+        wEP.Dispose()
 
         ' Only OK copies the edited format back and reformats; any other result leaves the format
         ' box as it was.
