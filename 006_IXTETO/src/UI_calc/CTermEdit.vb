@@ -530,8 +530,10 @@ Namespace UI_calc
 				' The wizard is held in the same field, so it must derive from
 				' WGenericDlg_EditExpression.
 				m_EditExpression = New WGenericDlg_Wizard_ListExp(m_store, m_env, Me.p_odContext, WGenericDlg_Wizard_ListExp.EWithSummary.No, m_term)       
+			ElseIf p_odContext Is Nothing Then
+				Exit Sub
 			Else
-				' p_odThis falls back to p_odContext, so at least one of them must be set here.
+				' p_odThis falls back to p_odContext.
 				m_EditExpression = New WGenericDlg_EditExpression(m_store, m_env, "TermEdit", m_term, p_odContext, p_odThis.p_id, p_dtcRequired, "", EForceSymbolic.No)
 
 			End If
