@@ -63,6 +63,7 @@ Friend Class CToolTipWindow
         ' Text wraps at 600 pixels wide, and the label gets 2 extra pixels each way. For example,
         ' a 180x30 measure gives a 182x32 label.
         sizeText = g.MeasureString(sToolTip, c_lblToolTip.Font, New SizeF(600, 1000))
+        g.Dispose()
 
         'set the outbut
         c_lblToolTip.Width = CInt(sizeText.Width) + 2
