@@ -23,6 +23,17 @@ Public Class ServerTests
     End Function
 
     ''' <summary>
+    ''' The store of a new main window, with its running rights reviewed as at a start.
+    ''' </summary>
+    Private Shared Function NewStore() As CStore
+        Dim w As New GenericUI.WMain
+        GenericUI.[Global].g_wMain = w
+        w.SuspendViewUpdate()
+        w.g_store.ReviewRunningRights(Now)
+        Return w.g_store
+    End Function
+
+    ''' <summary>
     ''' Starts BrabeVikServer on the folder and port and waits until it takes a client.
     ''' </summary>
     Private Shared Function StartServer(ByVal sFolder As String, ByVal iPort As Integer) As Process
@@ -110,11 +121,7 @@ Public Class ServerTests
         Dim sError As String = ""
         Using server As Process = StartServer(sFolder, iPort)
             Try
-                Dim w As New GenericUI.WMain
-                GenericUI.[Global].g_wMain = w
-                w.SuspendViewUpdate()
-                Dim store As CStore = w.g_store
-                store.ReviewRunningRights(Now)
+                Dim store As CStore = NewStore()
                 Dim GrandPath As New CGrandPath(Dns.GetHostName(), "", iPort)
                 Assert.True(store.CreateNewDatabase_Att(GrandPath, "TcpDb", Nothing, EUserFeedBack.Quiet, "User1", EAutoLogonType.Silent))
 
@@ -157,11 +164,7 @@ Public Class ServerTests
         Dim iPort As Integer = FreePort()
         Using server As Process = StartServer(sFolder, iPort)
             Try
-                Dim w As New GenericUI.WMain
-                GenericUI.[Global].g_wMain = w
-                w.SuspendViewUpdate()
-                Dim store As CStore = w.g_store
-                store.ReviewRunningRights(Now)
+                Dim store As CStore = NewStore()
                 Assert.True(store.CreateNewDatabase_Att(New CGrandPath(Dns.GetHostName(), "", iPort), "TcpDb", Nothing, EUserFeedBack.Quiet, "User1", EAutoLogonType.Silent))
                 Dim sError As String = ""
                 Assert.Equal(EOpenResult.GeneralFailure, store.m_storageAttached.RestoreFrom_val("NoSuchBackup", sError))

@@ -117,27 +117,33 @@ Public Class TutorialTests
     End Sub
 
     ''' <summary>
-    ''' A page taller than the view gets the scroll bar; a short one does not.
+    ''' Loads the lines into a step view of 400 by 200 pixels; True when it shows its scroll bar.
     ''' </summary>
-    <Fact>
-    Public Sub ScrollBarOnlyForLongPages()
+    Private Shared Function ScrollBarShown(ByVal zLines As Collection) As Boolean
         Using f As New Form
             f.ClientSize = New Size(400, 200)
             Dim stepView As New WStep
             stepView.Dock = DockStyle.Fill
             f.Controls.Add(stepView)
             f.Show()
-            Dim zLines As New Collection
-            zLines.Add("*s Short")
-            zLines.Add("One line.")
             stepView.LoadStep(zLines)
-            Assert.False(stepView.c_vsb.Visible)
-            For i As Integer = 1 To 30
-                zLines.Add("Line " & i.ToString)
-            Next
-            stepView.LoadStep(zLines)
-            Assert.True(stepView.c_vsb.Visible)
+            Return stepView.c_vsb.Visible
         End Using
+    End Function
+
+    ''' <summary>
+    ''' A page taller than the view gets the scroll bar; a short one does not.
+    ''' </summary>
+    <Fact>
+    Public Sub ScrollBarOnlyForLongPages()
+        Dim zLines As New Collection
+        zLines.Add("*s Short")
+        zLines.Add("One line.")
+        Assert.False(ScrollBarShown(zLines))
+        For i As Integer = 1 To 30
+            zLines.Add("Line " & i.ToString)
+        Next
+        Assert.True(ScrollBarShown(zLines))
     End Sub
 
     ''' <summary>
@@ -145,20 +151,12 @@ Public Class TutorialTests
     ''' </summary>
     <Fact>
     Public Sub LinesAfterAnUnknownTagLoaded()
-        Using f As New Form
-            f.ClientSize = New Size(400, 200)
-            Dim stepView As New WStep
-            stepView.Dock = DockStyle.Fill
-            f.Controls.Add(stepView)
-            f.Show()
-            Dim zLines As New Collection
-            zLines.Add("*s Long")
-            zLines.Add("*Note: the lines below.")
-            For i As Integer = 1 To 30
-                zLines.Add("Line " & i.ToString)
-            Next
-            stepView.LoadStep(zLines)
-            Assert.True(stepView.c_vsb.Visible)
-        End Using
+        Dim zLines As New Collection
+        zLines.Add("*s Long")
+        zLines.Add("*Note: the lines below.")
+        For i As Integer = 1 To 30
+            zLines.Add("Line " & i.ToString)
+        Next
+        Assert.True(ScrollBarShown(zLines))
     End Sub
 End Class
