@@ -1,5 +1,5 @@
 Namespace Datagrid
-Friend Class CColEventRep ' bug 8616, 8836
+Friend Class CColEventRep
     Friend Event Event_SortChanged As EventType_ColEvents
 
     ''' <summary>

@@ -1,5 +1,5 @@
 Namespace Datagrid
-Partial Friend Class CEventArgs_ColEvents ' bug 8616, 8836
+Partial Friend Class CEventArgs_ColEvents
     Inherits EventArgs
     ''' <summary>
     ''' Carries the column that the column event concerns.

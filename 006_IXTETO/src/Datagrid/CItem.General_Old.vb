@@ -48,7 +48,7 @@ Partial Friend Class CItem_Old
     ''' renderer exists; otherwise it first brings render data up to date at the apparent column
     ''' width.
     ''' </summary>
-    Friend ReadOnly Property p_StringDisplayValue() As String 'bug 11096
+    Friend ReadOnly Property p_StringDisplayValue() As String
         Get
             If Not Me.m_colParent.m_pnl.m_graphics Is Nothing Then
                 EnsureRenderValueUptoDate(Me.m_colParent.m_pnl.m_graphics, Me.m_colParent.p_iWidth(CColumn.EWidthType.Aparrant))
@@ -106,13 +106,13 @@ Partial Friend Class CItem_Old
         s.Width = Me.m_colParent.p_iWidth(CColumn.EWidthType.Aparrant)
         s.Height = m_rowParent.m_iHeight
         Return s
-    End Function 'bug 4090
+    End Function
     ''' <summary>
     ''' Flags are cleared before each call. The renderer gets origin (0, 0) and the cell size, not
     ''' the cell's grid position. Returns False when no renderer exists.
     ''' </summary>
     Friend Overridable Function OnMouseDown(ByVal e As MouseEventArgs) As Boolean
-        Me.p_RenderInfo.ClearFlags() ' bug 7249
+        Me.p_RenderInfo.ClearFlags()
         Dim sz As Size : GetSize(sz)
         Dim p As New Point(0, 0)
         If Me.m_renderer Is Nothing Then Return False
@@ -124,7 +124,7 @@ Partial Friend Class CItem_Old
     ''' Returns the default cursor when no renderer exists.
     ''' </summary>
     Friend Overridable Function OnMouseMove(ByVal e As CMouseState) As Cursor
-        Me.p_RenderInfo.ClearFlags() ' bug 7249
+        Me.p_RenderInfo.ClearFlags()
         Dim sz As Size : GetSize(sz)
         Dim p As New Point(0, 0)
         If Not Me.m_renderer Is Nothing Then
@@ -135,7 +135,7 @@ Partial Friend Class CItem_Old
         Return Cursors.Default
     End Function
     Friend Overridable Function OnMouseUp(ByVal e As MouseEventArgs) As Cursor
-        Me.p_RenderInfo.ClearFlags() ' bug 7249
+        Me.p_RenderInfo.ClearFlags()
         Dim sz As Size : GetSize(sz)
         Dim p As New Point(0, 0)
         If Not Me.m_renderer Is Nothing Then
@@ -289,7 +289,7 @@ Partial Friend Class CItem_Old
         ' A selected cell in an inactive parent gets the column background and no Selected flag.
         ' Unselected cells use the overridable p_iCellBkColor.
         If bSelected Then
-            If m_colParent.m_pnl.p_parent.p_bIsActive Then ' bug 4482 4334
+            If m_colParent.m_pnl.p_parent.p_bIsActive Then
                 RenderInfo.SetFlags(ERenderFlags.Selected)
                 s_brBk.Color = SystemColors.ActiveCaption
             Else

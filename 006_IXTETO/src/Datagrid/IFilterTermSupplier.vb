@@ -84,7 +84,7 @@ Partial Friend Class CFilterTermSupplier_CustomComparison
         Dim bOK As Boolean = False
         Using wgd As WGenericDlg_ComparisonFilter = New WGenericDlg_ComparisonFilter(m_store, m_env, m_dtfilter)
             wgd.ShowDialog(m_formParent)
-            If wgd.p_Result = IXTETO.UI_General.EGenericDlgResult.OK Then ' bug 16816
+            If wgd.p_Result = IXTETO.UI_General.EGenericDlgResult.OK Then
                 Me.SetTermAndName(wgd.p_termComparison, wgd.p_sTermName)
                 bOK = True
             End If

@@ -1562,7 +1562,7 @@ Namespace Element
          ' bit is new. Any call with id 8 starts over with only its own type remembered.
          Dim bDispachEvent As Boolean = False
 
-         ' Bug # 2388: Does not yet solve problem of showing excessive numbers of data rows.
+         ' Does not yet solve the problem of showing excessive numbers of data rows.
          If Me.m_iChangeId <> iChangeId Then
             Me.m_iChangeId = iChangeId
             Me.m_ChageType = ChageType

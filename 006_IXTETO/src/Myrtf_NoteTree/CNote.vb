@@ -14,7 +14,7 @@ Namespace Myrtf_NoteTree
 Friend Class CNote
   Implements IRNotesParent, ISerializable
 
-#Region "Iteration 1"
+#Region "Content"
   Private m_bookParent As CNoteBook 'Must be updated when notebook changes
   Private m_sKey As String = "" 'Could be set if needed, to be used as a key in the notes.
     'This key is unique within a given notebook. Perhaps, although this is bad OO
@@ -471,7 +471,7 @@ Friend Class CNote
   End Function
 #End Region
 #End Region
-#Region "Iteration2"
+#Region "Parent and validity"
   Public Function IsDescendantOf(ByVal rn As CRackOfNotes) As Boolean
     Return Me.p_notesParent Is rn
   End Function

@@ -54,7 +54,6 @@ Namespace UI_IntegralDd
                 ' p_sTypedFormat is computed before the format page check, but it is copied only
                 ' when that page exists.
                 Dim tf As String = p_sTypedFormat
-                '#732
                 If Not c_PF Is Nothing Then
                     sdcInner.m_sTypedFormat = tf
 
@@ -202,7 +201,6 @@ Namespace UI_IntegralDd
                 ' back adder.
                 If (Not c_PF Is Nothing) And (Not c_PFD Is Nothing) Then
                     Dim result As String
-                    '#732
                     Select Case Me.p_PropertyType
                         Case EPropertyType.FieldDef, EPropertyType.view_Calc_table
                             Dim dt As IXTETO.calc.CDataType = c_PFD.p_dtTerm
@@ -355,16 +353,13 @@ Namespace UI_IntegralDd
             Dim etiRet As IXTETO.Element.CElementType = Nothing
             Dim sReasonInvalid As String = GetReasonForInvalidIfAny()
 
-            '#1004
             Dim bDirtyFormat As Boolean = False
 
             If sReasonInvalid = "" Then 'Validate
-                '#1004
                 Dim etiCalcView As UI_DataDesign.CElementTypeImg
                 Dim etiUserObjetRoot As UI_DataDesign.CElementTypeImg
                 Dim PFD As WNamed_Props_FieldDef = p_FieldDefProps  'Provides direct access to attributes.
                 Dim PF As GenericUI.ViewManagement.WNamed_Props_Format = p_FormatProps
-                '#1021
                 'Note the difference with WP (m_etCalcViewOwner)
                 etiCalcView = m_ddi.p_ElementTypeDefImg(m_etContext.p_sName)
                 etiUserObjetRoot = m_ddi.p_ElementTypeDefImg(Store.modNodes.k_uidEt_UserObjectRoot)
@@ -398,7 +393,7 @@ Namespace UI_IntegralDd
                                     If p_bOriginalIsCalcField <> PFD.p_bIsCalcField Then
                                         bChanged = True
                                     Else
-                                        '#1200 !!!BAD.
+                                        '!!!BAD.
                                         'Can only tell if the type of ref (not the name
                                         '   if p_etRefType is not loaded.
                                         sexistingRefTypeName = ""
@@ -442,7 +437,6 @@ Namespace UI_IntegralDd
                                                 'a repetoire change leaves the field def alone.
                                             Case calc.EDataType.Str
                                                 'Fundamental format change enough to specify a data dict change.
-                                                '#1130
                                                 If m_fdOriginal.m_iFixedDataLen <> PFD.p_iMaxStringLength Then
                                                     bChanged = True
                                                 ElseIf PFD.p_bIsCaption <> (m_fdOriginal.p_id = 948347333) Then
@@ -453,11 +447,9 @@ Namespace UI_IntegralDd
                                 End If
                             End If
                         Case EPropertyEditType.View_Calc
-                            '#866
 
                             bChanged = False
                         Case EPropertyEditType.View_VirtualTable
-                            '#866
                             bChanged = False
                         Case Else
                             general.modGeneral.gStop()
@@ -496,15 +488,14 @@ Namespace UI_IntegralDd
                                     CFI = etiCalcView.p_CalcPropDefImg(m_CalculationPropertyDef.p_id)
                                 End If
                                 If Not (CFI Is Nothing) Then
-                                    '#1130
 
                                     CFI.m_sMarker = PFD.p_sFieldMarker
                                     CFI.m_sHint = PFD.p_sFieldHint
-                                    '#1130 kludge.
+                                    'kludge.
                                     CFI.p_sTypedFormat = Me.p_sTypedFormat
                                     CFI.SetTerm(PFD.p_term)
                                     CFI.m_FieldDefFlags = PFD.p_FieldDefFlags
-                                    bDirtyFormat = True 'this is a classic (#1021) but with an old address for its new calc format to be set.
+                                    bDirtyFormat = True 'this is a classic case but with an old address for its new calc format to be set.
                                 Else
                                     IXTETO.general.modGeneral.gStop()
                                 End If
@@ -562,7 +553,6 @@ Namespace UI_IntegralDd
                                             If Not etiRef Is Nothing Then
                                                 'Did it  change between table, enum, or sub.
                                                 If PFD.p_TableType = IXTETO.Element.EKindOfTable.Normal Or PFD.p_TableType = IXTETO.Element.EKindOfTable.Managed Or PFD.p_TableType = IXTETO.Element.EKindOfTable.Enumeration Then
-                                                    '#992
 
                                                     '' sname is an optimization.  If it is different, then quite possibly the table was renamed.
                                                     If etiRef.m_sName <> Me.p_FieldDefProps.p_sNewRefTypeName Then
@@ -675,7 +665,6 @@ Namespace UI_IntegralDd
                             etiRef.RemoveFieldDefImg(etiRef(998989899).p_sName)
                         End If
 
-                        '#82
                         If etiRef(948347333) Is Nothing Then
                             Dim FDesc As IXTETO.UI_DataDesign.CFieldDescImg = New IXTETO.UI_DataDesign.CFieldDescImg("Name", calc.EDataType.Str, 64)
                             etiRef.AddFieldDefImg(New IXTETO.UI_DataDesign.CFieldDefImg(FDesc, 948347333))
@@ -699,11 +688,9 @@ Namespace UI_IntegralDd
                 Dim PF As GenericUI.ViewManagement.WNamed_Props_Format = p_FormatProps
                 Dim pfd As WNamed_Props_FieldDef = p_FieldDefProps
                 If pfd.p_PropertyType = EPropertyType.FieldDef Then
-                    '#1035
                     Dim sortID As Integer = 0
                     Dim etiCalcView As IXTETO.UI_DataDesign.CElementTypeImg = m_ddi.p_ElementTypeDefImg(m_etContext.p_sName)
                     If pfd.p_bIsCalcField Then
-                        '#752
                         general.modGeneral.SetFeedBackFlag(general.FBrabeVikFeatureFlags.AddSimpleCalculationCol)
                         Dim ci As UI_DataDesign.CCalculationPropdertDef_img = etiCalcView.AddCalcDefImg(pfd.p_sFieldMarker, pfd.p_sFieldHint, pfd.p_term, p_sTypedFormat, pfd.p_FieldDefFlags, 0)
                     Else
@@ -731,7 +718,6 @@ Namespace UI_IntegralDd
                                 Dim rt As IXTETO.UI_DataDesign.CElementTypeImg = m_ddi.p_ElementTypeDefImg(pfd.p_sRefType)
                                 If Not (rt Is Nothing) Then
                                     FDI = New IXTETO.UI_DataDesign.CFieldDescImg(pfd.p_sFieldMarker, pfd.p_dt, rt)
-                                    '#690
                                 Else
                                     sReasonInvalid = "Row Type " & pfd.p_sRefType & " not found."
                                 End If
@@ -746,7 +732,6 @@ Namespace UI_IntegralDd
                                     sReasonInvalid = "Row Type " & pfd.p_sRefType & " not found."
                                 End If
                             Case calc.EDataType.CompRefCol
-                                '#1002
                                 general.modGeneral.gAssert(Not m_ddi Is Nothing, "")
 
                                 Dim tHelper As calc.CTerm = Nothing
@@ -922,7 +907,6 @@ Namespace UI_IntegralDd
             End If
         End Function
 
-        '#166 #170
         Public Sub New(ByVal store As IXTETO.Store.CStore, _
          ByVal env As IXTETO.calc.IEnv, _
          ByVal etContext As IXTETO.Element.CElementType, _
@@ -930,7 +914,6 @@ Namespace UI_IntegralDd
          ByVal zMarkers As Microsoft.VisualBasic.Collection, _
             ByVal VisibleAs As EVisibleAs, _
             Optional ByVal SubstiutionHandler As mod_IntegralDD.PrepareForFieldSubstitution = Nothing)
-            '#622
             Me.m_store = store
 
             Me.m_etContext = etContext
@@ -1035,7 +1018,6 @@ Namespace UI_IntegralDd
             End If
             Return sRet
         End Function
-        '#1200
         Friend Sub RedoFormatPage()
             If c_PFD Is Nothing Then
                 Exit Sub
@@ -1080,11 +1062,9 @@ Namespace UI_IntegralDd
             ft = UI_Format.modFormat.DataTypeToFormatType(c_PFD.p_dt)
 
             If (ft <> c_PF.p_FormatType) Or (uidAgrRefList <> c_PF.p_uidAgrRefList) Then
-                '#1200
                 Dim bResetsFromFlatList As Boolean = False
                 If (ft = UI_Format.EFormatType.Reference) Or (ft = UI_Format.EFormatType.ObjList) Then
                     Dim bUseFancy As Boolean = True
-                    '#1201
                     'Compare old to new.
                     If Not m_fdOriginal Is Nothing Then
                         If IXTETO.UI_Format.modFormat.DataTypeToFormatType(m_fdOriginal.p_dt) = ft Then
@@ -1114,7 +1094,6 @@ Namespace UI_IntegralDd
                     c_PF.SetFormatType(ft, m_sOriginalTypedFormat, m_etContext, uidAgrRefList, iEnvUse)
                 End If
             End If
-            '#702
             If c_PF.p_FormatType = UI_Format.EFormatType.ObjList And p_bIsCalculation Then
                 'Additional processing on the format field.....
                 If c_PFD.p_bListAsTable Then

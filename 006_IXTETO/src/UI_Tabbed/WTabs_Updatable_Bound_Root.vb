@@ -195,7 +195,7 @@ Namespace UI_Tabbed
             Dim eiidRoot As New CEiidDef(m_store.p_eiidUserObjectRoot)
             Dim eiid As Element.CEIID = m_store.p_eiidUserObjectRoot
             p_bSuspendRevealedEvent = True
-            'Phase 111111111111111111111111
+            'Phase 1: add tabs for new tables
             'Look for any new tables 
             For Each fd As Element.CFieldDef In p_etContext.p_zFieldDefs
                 ' Only CompRefCol fields with an apparent ref type become tabs. The fid key stops
@@ -217,7 +217,7 @@ Namespace UI_Tabbed
                     'Not a table
                 End If
             Next
-            'Phase 2222222222222222222222222222222222222222222222
+            'Phase 2: remove root tabs that should not show
             'Here is one case where the view gets moddified directly 
             Dim UnNeeded As New Collection
             For Each t As WTab In p_zTabs
