@@ -1,5 +1,3 @@
-Imports SSS = System.Single
-
 Namespace MyRtf
 
 Public Class CPropertiesReport

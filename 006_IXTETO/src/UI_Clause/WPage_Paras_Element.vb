@@ -1,5 +1,3 @@
-Imports Strings = System.String
-
 Imports IXTETO.GenericUI
 Imports IXTETO.General
 Imports IXTETO.UI_Page
@@ -381,7 +379,7 @@ Namespace UI_Clause
         ''' Keys are lowercased markers. The marker equal to namePropertyIgnore, compared without
         ''' regard to case, is left out.
         ''' </summary>
-        Friend Function MakeListOfUsedMarkers(ByVal namePropertyIgnore As Strings) As Collection
+        Friend Function MakeListOfUsedMarkers(ByVal namePropertyIgnore As String) As Collection
             Dim para As CPara_Clause
             Dim zMarkers As Collection
             zMarkers = New Collection
@@ -1147,7 +1145,7 @@ Namespace UI_Clause
         ''' Matching ignores case. paraIgnore lets a caller test for a clash while leaving out the
         ''' paragraph being renamed.
         ''' </summary>
-        Friend Function GetParaFromPropertyName(ByVal sPropertyName As Strings, Optional ByVal paraIgnore As CPara = Nothing) As CPara_Clause
+        Friend Function GetParaFromPropertyName(ByVal sPropertyName As String, Optional ByVal paraIgnore As CPara = Nothing) As CPara_Clause
             Dim para As CPara_Clause
             For Each para In Me.p_zParas
                 If para.p_sPropertyName.ToLower = sPropertyName.ToLower And para IsNot paraIgnore Then
@@ -1158,7 +1156,7 @@ Namespace UI_Clause
 
         End Function
 
-        Friend Function GetParaFromPropertyMarker(ByVal sPropertyMarker As Strings, Optional ByVal paraIgnore As CPara = Nothing) As CPara
+        Friend Function GetParaFromPropertyMarker(ByVal sPropertyMarker As String, Optional ByVal paraIgnore As CPara = Nothing) As CPara
             Return Me.GetParaFromLabel(sPropertyMarker, paraIgnore)
         End Function
 
@@ -1292,7 +1290,7 @@ Namespace UI_Clause
             m_zExpectedParagraphs.Add(New CExpectedParagraph(EExpectaionType.View, "", pidExpected, pc, Clearance))
         End Sub
 
-        Friend Sub RegisterExpectedViewParagraph(ByVal sExpected As strings, ByVal pc As CParaCondition, Optional ByVal Clearance As EClearance = EClearance.Automatic)
+        Friend Sub RegisterExpectedViewParagraph(ByVal sExpected As String, ByVal pc As CParaCondition, Optional ByVal Clearance As EClearance = EClearance.Automatic)
             m_zExpectedParagraphs.Add(New CExpectedParagraph(EExpectaionType.View, sExpected, 0, pc, Clearance))
         End Sub
 
@@ -1449,7 +1447,7 @@ Namespace UI_Clause
         ''' re-created after the rename appears in the same place. The default Automatic clearance
         ''' drops it after the next successful UpdateDesign_try.
         ''' </summary>
-        Public Sub PrepareForFieldSubstitution(ByVal sFieldOldName As Strings, ByVal sFieldNewName As Strings)
+        Public Sub PrepareForFieldSubstitution(ByVal sFieldOldName As String, ByVal sFieldNewName As String)
             Dim para As CPara_Clause
             para = GetClauseFormFieldName(sFieldOldName)
             If Not para Is Nothing Then
@@ -1458,7 +1456,7 @@ Namespace UI_Clause
 
         End Sub
 
-        Friend Function GetClauseFormFieldName(ByVal sFieldName As strings) As CPara_Clause
+        Friend Function GetClauseFormFieldName(ByVal sFieldName As String) As CPara_Clause
             Dim pc As CPara_Clause
             For Each pc In p_zParas
                 If pc.p_pdHardBoundChild IsNot Nothing Then
@@ -1674,7 +1672,7 @@ Namespace UI_Clause
 
 #Region "EnsureHelpLines"
         Public Sub EnsureHelpLines()
-            Dim strUIName As Strings
+            Dim strUIName As String
             If m_etContext IsNot Nothing Then
                 If m_etContext IsNot m_store.p_etUserObjectRoot Then strUIName = m_etContext.p_sName
             End If
@@ -1740,7 +1738,7 @@ Namespace UI_Clause
                 Me.SetViewBtnVisibility(True)
             End If
         End Sub
-        Public Sub New(ByVal store As CStore, ByVal env As calc.IEnv, ByVal etHost As CElementType, ByVal sName As Strings, ByVal sHint As Strings, ByVal DisplayStyle As EDisplayStyle, ByVal sheetParent As WSheet)
+        Public Sub New(ByVal store As CStore, ByVal env As calc.IEnv, ByVal etHost As CElementType, ByVal sName As String, ByVal sHint As String, ByVal DisplayStyle As EDisplayStyle, ByVal sheetParent As WSheet)
             MyBase.New(store, sName, sHint, BorderStyle.None)
 
             Me.p_bClearSelectionOnLeaving = False
@@ -2079,7 +2077,7 @@ Namespace UI_Clause
                         Dim psdc As CPara_Clause_Sparse_Edit
                         Dim SparseDesc As CSparseDesc_Edit
                         Dim fd As CFieldDef
-                        Dim sManagedCell As Strings
+                        Dim sManagedCell As String
                         fd = Me.m_etContext.p_FieldDef(vip.p_sBoundManagedField)
                         sManagedCell = vip.p_sBoundManagedCell
 

@@ -1,5 +1,3 @@
-Imports SSS = System.Single
-Imports DD = System.Double
 Namespace modRtf
 
 Partial Module modScale
@@ -33,7 +31,7 @@ Partial Module modScale
   ''' Scale +1 followed by -1 gives 1.1 * 0.9 = 0.99, not 1. Scale 2 gives 1.21 and scale -2 gives
   ''' 0.81.
   ''' </summary>
-  Public Function ScaleToMultiplier(ByVal iScale As Integer) As DD
+  Public Function ScaleToMultiplier(ByVal iScale As Integer) As Double
     If iScale > 0 Then
       Return 1.0 * 1.1 ^ iScale
     ElseIf iScale < 0 Then
@@ -42,14 +40,14 @@ Partial Module modScale
       Return 1.0
     End If
   End Function
-  Public Function DtoR(ByVal d As Integer, ByVal iScale As Integer) As DD
+  Public Function DtoR(ByVal d As Integer, ByVal iScale As Integer) As Double
     Return d * ScaleToMultiplier(iScale)
   End Function
   ''' <summary>
   ''' This multiplies by the scale factor, the same as DtoR. The only difference is that the result
   ''' is rounded to Integer. For display-to-storage use SCToLC.
   ''' </summary>
-  Public Function RtoD(ByVal r As DD, ByVal iScale As Integer) As Integer
+  Public Function RtoD(ByVal r As Double, ByVal iScale As Integer) As Integer
     Return CInt(r * ScaleToMultiplier(iScale))
   End Function
   Public Function RptToDpt(ByVal rPt As Drawing.PointF, ByVal iScale As Integer) As Point
@@ -78,7 +76,7 @@ Partial Module modScale
 
   Public Function MakeFont(ByVal fd As CFontDesc, ByVal iNetScale As Integer, ByVal sKey As String) As CFont
 
-    Dim d As DD = LCtoSCdbl(fd.m_chr.m_pxHeight, iNetScale)
+    Dim d As Double = LCtoSCdbl(fd.m_chr.m_pxHeight, iNetScale)
     ' The pixel size is rounded with CInt. A scaled height under 0.5 gives 0, and Font rejects
     ' sizes of 0 or less with an ArgumentException.
     Dim f As New Font(New FontFamily(fd.m_sFamily), CInt(d), fd.m_chr.m_fontStyle, GraphicsUnit.Pixel)
@@ -120,7 +118,7 @@ Partial Module modScale
 
 #Region "'LCtoSC"
 
-  Friend Function LCtoSCdbl(ByVal lc As Integer, ByVal iScale As Integer) As DD
+  Friend Function LCtoSCdbl(ByVal lc As Integer, ByVal iScale As Integer) As Double
     Return lc * ScaleToMultiplier(iScale)
   End Function
 
@@ -144,7 +142,7 @@ Partial Module modScale
   ''' <param name="sc"></param>
   ''' <param name="iScale"></param>
   ''' <returns></returns>
-  Friend Function SCToLC(ByVal sc As DD, ByVal iScale As Integer) As Integer
+  Friend Function SCToLC(ByVal sc As Double, ByVal iScale As Integer) As Integer
     ' Dividing by the multiplier undoes LCtoSC only up to rounding. At scale -5 the multiplier is
     ' 0.59049, so 1 becomes CInt(0.59) = 1 and converts back to CInt(1.69) = 2.
     Return CInt(sc / ScaleToMultiplier(iScale))
