@@ -1845,7 +1845,7 @@ Namespace MyRtf_NodeView
                         ' Render --------- aline by aline
 
                         scHeight = 0
-                        Dim zChops1olo As New Collection(Of IBlock)
+                        Dim zLineBlocks As New Collection(Of IBlock)
 
 
                         Dim scdWidthTotal As Integer
@@ -1874,7 +1874,7 @@ Namespace MyRtf_NodeView
 
                             scWidthTotal += Block.p_scWidth
 
-                            zChops1olo.Add(Block)
+                            zLineBlocks.Add(Block)
                             If Block.p_bIsLastOnLine = True Then
                                 ' A line is drawn only if it ends above the clip bottom or partial
                                 ' last lines are allowed. Otherwise the result tells the caller to
@@ -1897,7 +1897,7 @@ Namespace MyRtf_NodeView
                                         g.FillRectangle(Brushes.Blue, New Rectangle(ptScd.X - scBigCaretWidth, ptScd.Y, scBigCaretWidth, Block.p_LineInfo.m_scHeight))
                                     End If
 
-                                    For Each bCh As IBlock In zChops1olo
+                                    For Each bCh As IBlock In zLineBlocks
 
 
                                         ptScd.Y = scdFaceTop + (c1 - bCh.p_scDrop)
@@ -1924,7 +1924,7 @@ Namespace MyRtf_NodeView
                                     scWidth = 0
                                     ' Starts a fresh block list and drop maximum for the next
                                     ' line. Blocks from different lines must not share a baseline.
-                                    zChops1olo = New Collection(Of IBlock)
+                                    zLineBlocks = New Collection(Of IBlock)
                                     c1 = 0
 
                                 Else

@@ -388,7 +388,7 @@ Partial Class CTree
                         Dim zCompleteText As Collection(Of IXTETO.Myrtf_NoteTree.IContent)
                         Dim zBefore As Collection(Of IXTETO.Myrtf_NoteTree.IContent)
                         Dim zAfter As Collection(Of IXTETO.Myrtf_NoteTree.IContent) 'Selected =('delted'). not here
-                        Dim zMATCustody As Collection(Of IXTETO.Myrtf_NoteTree.IContent)
+                        Dim zMerged As Collection(Of IXTETO.Myrtf_NoteTree.IContent)
 
                         'TextContent Changes
                         zCompleteText = noteFirst.CopyContent
@@ -396,9 +396,9 @@ Partial Class CTree
                         zAfter = noteLast.CopyContentAfterCe(currChar, IXTETO.Myrtf_NoteTree.CNote.EEnsureNotEmpty.No)
                         ' At least one block is kept, so the note is not left without content when
                         ' all of its text is deleted.
-                        zMATCustody = MergeContentLists(zBefore, zAfter, EEnsureAlleastOneBlock.Yes)
+                        zMerged = MergeContentLists(zBefore, zAfter, EEnsureAlleastOneBlock.Yes)
                         ctrr = New CContentChange
-                        ctrr.m_zNewContent = zMATCustody
+                        ctrr.m_zNewContent = zMerged
                         ctrr.m_zOldContent = zCompleteText
                         ctrr.m_keyNoteTarget = nFirst.p_sKey
 

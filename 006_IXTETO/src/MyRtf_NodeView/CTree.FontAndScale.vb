@@ -109,15 +109,15 @@ Partial Friend Class CTree
     Public Sub TimerScroll()
 
         If p_bVScrollVisible Then
-            Dim __iScrollAptToYBug As Int32 = 0
+            Dim iScrollDelta As Int32 = 0
             If m_scMouseLastAt.Y < 0 Then
-                __iScrollAptToYBug = CInt(m_scMouseLastAt.Y / 50) * c_vscroll.SmallChange
+                iScrollDelta = CInt(m_scMouseLastAt.Y / 50) * c_vscroll.SmallChange
             ElseIf m_scMouseLastAt.Y > p_ViewRect.Height Then ' we are below the view area
-                __iScrollAptToYBug = CInt((m_scMouseLastAt.Y - p_ViewRect.Height) / 50) * c_vscroll.SmallChange
+                iScrollDelta = CInt((m_scMouseLastAt.Y - p_ViewRect.Height) / 50) * c_vscroll.SmallChange
             End If
 
-            If __iScrollAptToYBug <> 0 Then
-                ApplyPossibleVScollDelta(__iScrollAptToYBug)
+            If iScrollDelta <> 0 Then
+                ApplyPossibleVScollDelta(iScrollDelta)
                 DoOnMouseMove(m_scMouseLastAt, MouseButtons)
             End If
         End If

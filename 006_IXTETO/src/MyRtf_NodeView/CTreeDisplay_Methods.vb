@@ -476,7 +476,7 @@ Partial Class CTree
         ' Delete the seconbd note (Merge left note with right note)
         zeDelete.Add(New CDeletion(noteAt, EDeletionType.Delete))
 
-        Dim _4merge_NoteChildren_BackImproving_As_ParaList As New Collection(Of CMover)
+        Dim zMover As New Collection(Of CMover)
         Dim priorLenght As Integer = 0
 
         ' Creation record as a result for the action:
@@ -487,7 +487,7 @@ Partial Class CTree
         zActionRecord = New CRecord_Complex(
             Me, Me, skeyDeletedEntry,
             znContentChange,
-            _4merge_NoteChildren_BackImproving_As_ParaList, Nothing,
+            zMover, Nothing,
             zeDelete, selrecBefore, zSelAfter
             )
 

@@ -183,25 +183,25 @@ Namespace MyRtf_NodeView
 
                 m_FeatureFlags = m_FeatureFlags Or RegVerLib.Questionaire.FWaspPadFeatureFlags.SortByList
 
-                Dim volsnt As Myrtf_NoteTree.CNote = ntn.m_noteBoundTo
+                Dim note As Myrtf_NoteTree.CNote = ntn.m_noteBoundTo
 
-                Dim rnod As Myrtf_NoteTree.CNote() = volsnt.p_notesParent.Sort(SortDirection)
+                Dim rnod As Myrtf_NoteTree.CNote() = note.p_notesParent.Sort(SortDirection)
                 Dim selrecBefore As ISelectionRecord
                 Dim sBlank As String = ""
-                Dim Movelod As New Collections.ObjectModel.Collection(Of CMover)
+                Dim zMover As New Collections.ObjectModel.Collection(Of CMover)
 
                 Dim i As Int32
                 ' There is one mover per note, aimed at its place in the sorted array. For
                 ' example, a sort returning [C, A, B] moves C to 0, A to 1 and B to 2.
                 For i = 0 To rnod.Length - 1
-                    Movelod.Add(New CMover(rnod(i), Nothing, i, CMover.EDelayFromIndex.Yes))
+                    zMover.Add(New CMover(rnod(i), Nothing, i, CMover.EDelayFromIndex.Yes))
                 Next
 
                 ' The selection is captured before the action so undo can restore it.
                 selrecBefore = MakeSelRecFromCurrentSelection(EIndexType.Block)
 
                 Dim rec As CRecord_Complex
-                rec = New CRecord_Complex(Me, Me, sBlank, Nothing, Movelod, Nothing, Nothing, selrecBefore, New CSelectionRecord_None)
+                rec = New CRecord_Complex(Me, Me, sBlank, Nothing, zMover, Nothing, Nothing, selrecBefore, New CSelectionRecord_None)
                 ' The record is applied first and only then added to m_RecordCenter.
                 rec.DoAction(central.ERecActions.UpdateAndSelect)
 
@@ -248,25 +248,25 @@ Namespace MyRtf_NodeView
             Dim ntn As CNode = GetSoloIndicatedNode()
             If (ntn IsNot Nothing) Then
 
-                Dim volsnt As Myrtf_NoteTree.CNote = ntn.m_noteBoundTo
-                Dim iCurrentIndex As Int32 = volsnt.p_index
+                Dim note As Myrtf_NoteTree.CNote = ntn.m_noteBoundTo
+                Dim iCurrentIndex As Int32 = note.p_index
                 Dim iNewIndex As Int32
                 iNewIndex = iCurrentIndex + iDelta
 
                 ' Moves outside 0 to Count - 1 are ignored. For example, the first note moved up
                 ' (0 - 1 = -1) stays put.
-                If (iNewIndex >= 0) And (iNewIndex < volsnt.p_notesParent.Count) Then
+                If (iNewIndex >= 0) And (iNewIndex < note.p_notesParent.Count) Then
                     Dim rec As CRecord_Complex
                     Dim selrecAfter As CSelectionRecord_Nodes
                     Dim selrecBefore As ISelectionRecord
                     Dim sBlank As String = ""
-                    Dim Movelod As New Collections.ObjectModel.Collection(Of CMover)
-                    Movelod.Add(New CMover(volsnt, Nothing, iNewIndex, CMover.EDelayFromIndex.Yes))
+                    Dim zMover As New Collections.ObjectModel.Collection(Of CMover)
+                    zMover.Add(New CMover(note, Nothing, iNewIndex, CMover.EDelayFromIndex.Yes))
 
                     selrecBefore = MakeSelRecFromCurrentSelection(EIndexType.Block)
                     selrecAfter = New CSelectionRecord_Nodes(sBlank, iNewIndex)
 
-                    rec = New CRecord_Complex(Me, Me, sBlank, Nothing, Movelod, Nothing, Nothing, selrecBefore, selrecAfter)
+                    rec = New CRecord_Complex(Me, Me, sBlank, Nothing, zMover, Nothing, Nothing, selrecBefore, selrecAfter)
                     rec.DoAction(central.ERecActions.UpdateAndSelect)
                     m_RecordCenter.AddAction(rec)
                 End If

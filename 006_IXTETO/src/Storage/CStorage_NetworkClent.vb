@@ -234,10 +234,10 @@ Namespace Storage
 
         Dim sError As String = ""
         'Logging on cannot be full on as another user might be logged on.
-        Dim iRet3 As EOpenResult = dbAttached.ConnectToInfrastructure(sError)
+        Dim eor As EOpenResult = dbAttached.ConnectToInfrastructure(sError)
         ' Any error text rejects the attach even with an OK result, and dbAttached is cleared so
         ' the caller never gets a half-connected database.
-        If iRet3 <> EOpenResult.OK Or sError <> "" Then
+        If eor <> EOpenResult.OK Or sError <> "" Then
           dbAttached = Nothing
           atachstateRet = EAttachState.NotAttached
         End If

@@ -397,16 +397,16 @@ Friend Class CDBAttachment
             info.m_SideRec.Log()
         End If
 
-        Dim Dahm As CDataEtReply
+        Dim der As CDataEtReply
         If et IsNot Nothing Then
 
-            Dahm = New CDataEtReply(info.m_uidEt)
-            zerr.Add(Dahm)
+            der = New CDataEtReply(info.m_uidEt)
+            zerr.Add(der)
             If info.m_SideRec IsNot Nothing Then
-                info.m_SideRec.AddDirtyItems_io(Dahm, m_db.p_ReadbleSession, et, 1000000)
+                info.m_SideRec.AddDirtyItems_io(der, m_db.p_ReadbleSession, et, 1000000)
             End If
             If General.g_Log.IsLevel("Coms", IXTETO.general.ell.Verbose) Then
-                Dahm.Log()
+                der.Log()
             End If
 
             r = New CInfo_RequestData_Ret(zerr)

@@ -737,9 +737,9 @@ Partial Friend Class CStore
                         zImgs = ReadElementImgListFromClipboard(m_dbs)
                         If Not zImgs Is Nothing Then
                             ' Each clipboard image asserts its own stored strength.
-                            For Each ella As Element.CElementImg In zImgs
-                                ella.AssertImageStrength(ella.m_ImgStength)
-                            Next ella
+                            For Each eimgClip As Element.CElementImg In zImgs
+                                eimgClip.AssertImageStrength(eimgClip.m_ImgStength)
+                            Next eimgClip
                         End If
                         NewContent = New CNewContent(zImgs)
                     Case GenericUI.ECreationMode.Ref

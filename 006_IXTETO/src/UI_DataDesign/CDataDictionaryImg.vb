@@ -1156,22 +1156,22 @@ found1:
 								bHasCompositeRef = True
 							End If
 						Next
-						Dim sFinalCaho As String
-						sFinalCaho = ""
+						Dim sLossWarning As String
+						sLossWarning = ""
 						If sNonCacheProps <> "" Then
-							sFinalCaho += "ALL data stored in the following column(s) will be lost." + vbNewLine + vbNewLine
-							sFinalCaho += sNonCacheProps
+							sLossWarning += "ALL data stored in the following column(s) will be lost." + vbNewLine + vbNewLine
+							sLossWarning += sNonCacheProps
 						End If
 						If sCacheProps <> "" Then
-							If sFinalCaho <> "" Then
-								sFinalCaho += vbNewLine
+							If sLossWarning <> "" Then
+								sLossWarning += vbNewLine
 							End If
-							sFinalCaho += "Frozen values in the following derived column(s) will be lost." + vbNewLine + vbNewLine
-							sFinalCaho += sCacheProps
+							sLossWarning += "Frozen values in the following derived column(s) will be lost." + vbNewLine + vbNewLine
+							sLossWarning += sCacheProps
 						End If
-						sFinalCaho += (vbNewLine + "This action can not be undone. Is it OK to proceed?")
+						sLossWarning += (vbNewLine + "This action can not be undone. Is it OK to proceed?")
 
-						If MyMsgBox(sFinalCaho, MsgBoxStyle.YesNo, "Warning. Data may be lost!", GetWarningImage) = MsgBoxResult.No Then
+						If MyMsgBox(sLossWarning, MsgBoxStyle.YesNo, "Warning. Data may be lost!", GetWarningImage) = MsgBoxResult.No Then
 							eor = EOpenResult.CancelledByUser
 							bCancelledbuUser = True
 						End If

@@ -787,38 +787,38 @@ Namespace UI_Table
         End Property
         Friend Function Update_try(ByVal ua As calc.CUpdateArgs, ByVal RenderDataUpdatePolicy As Datagrid.ERenderDataUpdatePolicy) As IXTETO.general.ETryOpenResult
             Dim v As Object
-            Dim RiCrd As ETryOpenResult
+            Dim tor As ETryOpenResult
             Dim bCycleIdRequiresResolution As Boolean
-            RiCrd = ETryOpenResult.OK
+            tor = ETryOpenResult.OK
             'if the update cycle has progressed, then we need to re-evaluate all cells.
             bCycleIdRequiresResolution = ((ua.m_idCycle <> m_idCycleCache) And (ua.m_idCycle <> 0)) Or ua.m_idCycle = -1
 
             v = p_value
-            RiCrd = p_EvParent.Resolve_try(p_RowElementParent, v, bCycleIdRequiresResolution, ua)
+            tor = p_EvParent.Resolve_try(p_RowElementParent, v, bCycleIdRequiresResolution, ua)
 
             ' These statuses are passed on to the caller. Any other failure is turned into OK with
             ' an empty value, so the cell shows blank instead of failing the whole update.
-            Select Case RiCrd
+            Select Case tor
                 Case ETryOpenResult.OK, ETryOpenResult.NoReadableSession, ETryOpenResult.Disconnected, ETryOpenResult.CancelledByUser
                 Case Else
-                    RiCrd = ETryOpenResult.OK
+                    tor = ETryOpenResult.OK
                     v = Nothing
             End Select
-            If RiCrd = ETryOpenResult.OK Then
+            If tor = ETryOpenResult.OK Then
                 ' The value can only be stored while the panel has a graphics object. Without one
                 ' the update reports GeneralFailure.
                 If m_colParent.m_pnl.m_graphics IsNot Nothing Then
-                    RiCrd = SetValue_try(v, RenderDataUpdatePolicy)
+                    tor = SetValue_try(v, RenderDataUpdatePolicy)
                 Else
-                    RiCrd = ETryOpenResult.GeneralFailure
+                    tor = ETryOpenResult.GeneralFailure
                 End If
             End If
 
             ' The cache only records positive cycle ids after a successful update, so a failed
             ' update is retried on the next cycle.
-            If RiCrd = ETryOpenResult.OK And ua.m_idCycle > 0 Then m_idCycleCache = ua.m_idCycle
+            If tor = ETryOpenResult.OK And ua.m_idCycle > 0 Then m_idCycleCache = ua.m_idCycle
 
-            Return RiCrd
+            Return tor
         End Function
 
         Friend Function Resolve_try(ByRef value As Object, ByVal ua As calc.CUpdateArgs) As IXTETO.general.ETryOpenResult

@@ -725,7 +725,7 @@ Partial Friend Class WElementGrid
 
             If v.p_etContext Is m_etSetAsRowType Then
 
-                Dim iSuspend9 As Integer = SuspendDisplayUpdates()
+                Dim iSuspendDisplay As Integer = SuspendDisplayUpdates()
                 ClearColumns()
                 v.SetObjIdSupplier(New CObjDefIdSupplier_Env(m_env))
 
@@ -803,7 +803,7 @@ Partial Friend Class WElementGrid
                 End If
                 ReviewCommandEnabling()
                 p_iRowHeaderWidth = v.m_iRowHeaderWidth
-                ResumeDisplayUpdates(iSuspend9, EResumeAtZeroPolicy.IfMissed)
+                ResumeDisplayUpdates(iSuspendDisplay, EResumeAtZeroPolicy.IfMissed)
 
             End If
         End If

@@ -425,9 +425,9 @@ Partial Class WDropDown
                     Dim wMenu As WDropDown = m_listbox.p_DropDownMenu
 
                     If wMenu IsNot Nothing Then
-                        Dim sMoreIneOui As String = wMenu(sSeparator)
-                        If Not String.IsNullOrEmpty(sMoreIneOui) Then
-                            sPath &= sSeparator & sMoreIneOui
+                        Dim sMenuPath As String = wMenu(sSeparator)
+                        If Not String.IsNullOrEmpty(sMenuPath) Then
+                            sPath &= sSeparator & sMenuPath
                         End If
                     End If
                 Else
