@@ -39,7 +39,7 @@ Public Class SysTray
 		ReviewMenuItemEnabling()
 	End Sub
 
-	Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+	Private Sub SysTray_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Dim AppData As New CAppData
 
 		AppData.ExecutablePath = Application.ExecutablePath
