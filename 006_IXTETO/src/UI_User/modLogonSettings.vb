@@ -1,5 +1,5 @@
 Namespace UI_User
-Module modUser2
+Module modLogonSettings
     ''' <summary>
     ''' Stored setting names. Changing a value orphans settings saved under the old one.
     ''' </summary>
