@@ -67,8 +67,7 @@ Friend Class CSession_NetClientWrite
     ''' <summary>
     ''' Closes the write session. It returns True only when the commit and the server call finish
     ''' without an IOException or a disconnection and the server reports OK. On any of those failures
-    ''' it disconnects the database
-    ''' and returns False.
+    ''' it disconnects the database and returns False.
     ''' </summary>
     Protected Overrides Function Att_DoClose(ByRef sError As String) As Boolean
         Dim eReturnCode As EOpenResult = EOpenResult.OK

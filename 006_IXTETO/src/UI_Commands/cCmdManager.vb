@@ -312,8 +312,8 @@ Friend Class CToolBar
         Me.Divider = False
         Me.ImageList = il
         m_sId = sId
-        ' A click leaves the focus where it is, as a Windows tool bar does: under Mono the bar took it,
-        ' and the control whose commands it shows lost it and hid the bar before the click landed.
+        ' A click leaves the focus where it is, as a Windows tool bar does. A bar that took the focus
+        ' would make the control whose commands it shows lose it and hide the bar before the click lands.
         SetStyle(ControlStyles.Selectable, False)
 
     End Sub
