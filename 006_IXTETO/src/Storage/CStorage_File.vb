@@ -289,7 +289,7 @@ Friend Class CStorage_File
                 ' The semaphore file starts with one Int32, which is 0 unless i32Data is given.
                 FilePut(iFile, i32Data)
                 general.CloseFile_io(iFile)
-                iFile = CType(-1, Int32)
+                iFile = -1
             End If
 
         Catch ex As ArgumentException
