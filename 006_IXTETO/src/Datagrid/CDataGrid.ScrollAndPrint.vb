@@ -701,8 +701,6 @@ Namespace Datagrid
                         'add subsequent rows while they fit on the page
                         Do While iCurRow <= m_zPrintableRows.Count And Not pra.p_bPageFinished
                             rownewdet = CType(m_zPrintableRows.Item(iCurRow), CPrintableRow)
-                            'bug fix 212 previously this printrow could throw things off
-                            Dim iPrintRow3 As Integer = pra.m_iPrintRow
                             ' Later rows are never at the page top, so a row that does not fit is
                             ' left out rather than cut off.
                             prres = rownewdet.RedoToPrintability(EPageTop.No, pra, iHeightRemaining)
