@@ -9,7 +9,7 @@ Imports IXTETO.UI_Commands
 Imports IXTETO.UI_Page
 Imports System.Windows.Forms
 Imports IXTETO.UI_Search
-Imports CmdMessenging
+Imports CmdMessaging
 Imports IXTETO.backbone
 Imports IXTETO.GenericUI_BusinessLogic
 Imports CustomActions
