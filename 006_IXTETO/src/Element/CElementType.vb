@@ -128,7 +128,7 @@ Namespace Element
         Public ReadOnly Property p_bHasCaption() As Boolean
             Get
                 ' The type has a caption only when a field with this fixed id exists.
-                Return Me.p_FieldDef(948347333) IsNot Nothing
+                Return Me.p_FieldDef(k_fidCaption) IsNot Nothing
             End Get
         End Property
 

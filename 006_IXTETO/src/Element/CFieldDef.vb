@@ -125,7 +125,7 @@ Friend Class CFieldDef
     End Property
     Public ReadOnly Property p_bIsCaption() As Boolean
         Get
-            Return m_fid = 948347333
+            Return m_fid = k_fidCaption
         End Get
     End Property
 

@@ -708,7 +708,7 @@ Namespace Store
             ff.AddNullTag("Tag_System")
             ff.AddNullTag("HiddenField")
 
-            ff = etUserObjectRoot.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("Caption", EDataType.Str, 32), 948347333))
+            ff = etUserObjectRoot.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("Caption", EDataType.Str, 32), k_fidCaption))
             ff.AddNullTag("NotDeletable")
             ff.AddNullTag("Tag_System")
             ff.AddNullTag("HiddenField")
@@ -743,7 +743,7 @@ Namespace Store
             ' Field id 948347333 is the Caption field defined in
             ' CreateDBInfoAndUserObjectRootTypes, and the two ids must stay equal. If the field is
             ' missing, the title text is silently not set.
-            Dim fUserObjectRootTitle As CField = eUserObjectRoot.p_field(948347333)
+            Dim fUserObjectRootTitle As CField = eUserObjectRoot.p_field(k_fidCaption)
             If fUserObjectRootTitle IsNot Nothing Then
                 fUserObjectRootTitle.SetValue(modNodes.k_sUserObjectRoot_Title)
             End If

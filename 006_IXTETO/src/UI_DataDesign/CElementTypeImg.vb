@@ -75,7 +75,7 @@ Friend Class CElementTypeImg
         If Me.p_FieldOrCalcDefImg(998989899) IsNot Nothing Then
             Return 998989899
         End If
-        If Me.p_FieldOrCalcDefImg(948347333) IsNot Nothing Then Return 948347333
+        If Me.p_FieldOrCalcDefImg(Element.k_fidCaption) IsNot Nothing Then Return Element.k_fidCaption
         Return 123000000  ' default Field ID
     End Function
 
@@ -134,8 +134,8 @@ Friend Class CElementTypeImg
         Me.AddNullTag("Enumeration")
 
         ' Ensure that there is no 'Title' Column
-        If Me.p_FieldDefImg(948347333) IsNot Nothing Then
-            Me.RemoveFieldDefImg(Me.p_FieldDefImg(948347333).p_sName)
+        If Me.p_FieldDefImg(Element.k_fidCaption) IsNot Nothing Then
+            Me.RemoveFieldDefImg(Me.p_FieldDefImg(Element.k_fidCaption).p_sName)
         End If
 
         ' Ensure that there is at least a 'Name' column

@@ -439,7 +439,7 @@ Namespace UI_IntegralDd
                                                 'Fundamental format change enough to specify a data dict change.
                                                 If m_fdOriginal.m_iFixedDataLen <> PFD.p_iMaxStringLength Then
                                                     bChanged = True
-                                                ElseIf PFD.p_bIsCaption <> (m_fdOriginal.p_id = 948347333) Then
+                                                ElseIf PFD.p_bIsCaption <> (m_fdOriginal.p_id = Element.k_fidCaption) Then
                                                     bChanged = True
                                                 End If
                                         End Select
@@ -665,9 +665,9 @@ Namespace UI_IntegralDd
                             etiRef.RemoveFieldDefImg(etiRef(998989899).p_sName)
                         End If
 
-                        If etiRef(948347333) Is Nothing Then
+                        If etiRef(Element.k_fidCaption) Is Nothing Then
                             Dim FDesc As IXTETO.UI_DataDesign.CFieldDescImg = New IXTETO.UI_DataDesign.CFieldDescImg("Name", calc.EDataType.Str, 64)
-                            etiRef.AddFieldDefImg(New IXTETO.UI_DataDesign.CFieldDefImg(FDesc, 948347333))
+                            etiRef.AddFieldDefImg(New IXTETO.UI_DataDesign.CFieldDefImg(FDesc, Element.k_fidCaption))
                         End If
 
                     End If
@@ -706,7 +706,7 @@ Namespace UI_IntegralDd
                                 If pfd.p_bIsCaption Then
                                     FDI = New IXTETO.UI_DataDesign.CFieldDescImg(pfd.p_sFieldMarker, pfd.p_dt, pfd.p_iMaxStringLength)
                                     'For the moment arbitrary.
-                                    sortID = 948347333
+                                    sortID = Element.k_fidCaption
                                     If etiCalcView.m_fidSortedBy = 0 Then
                                         etiCalcView.m_fidSortedBy = sortID
                                     End If
@@ -763,8 +763,8 @@ Namespace UI_IntegralDd
                                         EnsureEtiEnumerationStatus(etiRef, True, IXTETO.UI_DataDesign.ECreating.Yes)
                                     Else
                                         Dim FDesc As IXTETO.UI_DataDesign.CFieldDescImg = New IXTETO.UI_DataDesign.CFieldDescImg("Name", calc.EDataType.Str, 64)
-                                        etiRef.AddFieldDefImg(New IXTETO.UI_DataDesign.CFieldDefImg(FDesc, 948347333))
-                                        etiRef.m_fidSortedBy = 948347333
+                                        etiRef.AddFieldDefImg(New IXTETO.UI_DataDesign.CFieldDefImg(FDesc, Element.k_fidCaption))
+                                        etiRef.m_fidSortedBy = Element.k_fidCaption
                                     End If
 
 

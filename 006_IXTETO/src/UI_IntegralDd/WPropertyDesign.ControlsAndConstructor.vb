@@ -401,7 +401,7 @@ Namespace UI_IntegralDd
               Case EDataType.Str
                 ' Only the field with this exact id is shown as Caption. Every other string field
                 ' is shown as Text, and both load the fixed length.
-                If fd.p_id = 948347333 Then
+                If fd.p_id = k_fidCaption Then
                   c_rbCaption.Checked = True
                   c_rbCaption.Enabled = True
                   c_tbFixedTextLength.Text = fd.p_iFixedDataLen.ToString

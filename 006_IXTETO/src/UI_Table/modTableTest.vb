@@ -28,7 +28,7 @@ Friend Module modTableTest
 		Dim etFile As CElementTypeImg = ddi.p_ElementTypeDefImg(11123563769849L)
 		Dim etDocText As CElementTypeImg = ddi.p_ElementTypeDefImg(2200438839020L)
         
-		eti.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("Name", EDataType.Str, 64), 948347333))
+		eti.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("Name", EDataType.Str, 64), k_fidCaption))
 		eti.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("dateTest", EDataType.D8), 99001))
 		eti.AddFieldDefImg(New CFieldDefImg(New CFieldDescImg("durationTest", EDataType.Duration), 99002))
 		' The format is set on the field def that AddFieldDefImg returns.
