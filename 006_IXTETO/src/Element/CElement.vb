@@ -2788,7 +2788,7 @@ Namespace Element
 
       Public ReadOnly Property p_fKey() As CField
          Get
-            Return Me.p_field(998989899)
+            Return Me.p_field(k_fidKey)
          End Get
       End Property
 
@@ -2806,7 +2806,7 @@ Namespace Element
          End Get
          Set(ByVal Value As String)
             ' Direct key writes are limited to the field's fixed length, which is asserted.
-            Dim f As CField = Me.GetFieldCheckedForChange(998989899)
+            Dim f As CField = Me.GetFieldCheckedForChange(k_fidKey)
 
             If f IsNot Nothing Then
 

@@ -91,7 +91,7 @@ Namespace Element
             Get
                 p_sKey = ""
                 ' Without a field under this id, the key stays an empty string.
-                Dim fimg As CFieldImg = Me.[p_fimg](998989899)
+                Dim fimg As CFieldImg = Me.[p_fimg](k_fidKey)
                 If Not fimg Is Nothing Then
                     p_sKey = fimg.m_s
                 End If

@@ -51,7 +51,7 @@ Namespace Element
         Public ReadOnly Property p_fdKey() As CFieldDef
             Get
                 ' This is the field that AddKeyProperty creates under the same fixed id.
-                Return Me.p_FieldDef(998989899)
+                Return Me.p_FieldDef(k_fidKey)
             End Get
         End Property
 
@@ -1802,7 +1802,7 @@ Namespace Element
 
         Friend Function AddKeyProperty(Optional ByVal sMarker As String = "") As CFieldDef
             If sMarker = "" Then sMarker = "Title"
-            Return Me.AddProperty(New CFieldDesc(sMarker, EDataType.Str, 32), 998989899)
+            Return Me.AddProperty(New CFieldDesc(sMarker, EDataType.Str, 32), k_fidKey)
         End Function
 
         Friend Function AddProperty(ByVal fd As CFieldDef) As CFieldDef

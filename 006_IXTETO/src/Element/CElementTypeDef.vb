@@ -72,7 +72,7 @@ Namespace Element
         Friend ReadOnly Property p_bIsKeyed() As Boolean
             Get
                 ' True only when a field def with this fixed id exists on the type.
-                Return (p_FieldDef(998989899) Is Nothing) = False
+                Return (p_FieldDef(k_fidKey) Is Nothing) = False
             End Get
         End Property
         Friend Function IsFidVallid(ByVal fid As Integer) As Boolean

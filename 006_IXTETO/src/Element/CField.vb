@@ -485,7 +485,7 @@ Namespace Element
         Friend Function bIsKeyInUse(ByVal sKey As String) As Boolean
             gAssert(p_st = EStorageType.EiidCompRef, "")
             Dim etRef As CElementType = m_pd.p_etRefType
-            If Not etRef Is Nothing AndAlso Not etRef.p_FieldDef(998989899) Is Nothing Then
+            If Not etRef Is Nothing AndAlso Not etRef.p_FieldDef(k_fidKey) Is Nothing Then
                 For Each eiid As CEIID In m_zeiidList
                     If eiid.p_e.p_fval_Key = sKey Then
                         Return True
@@ -642,7 +642,7 @@ Namespace Element
 
         Friend ReadOnly Property p_bIsKey() As Boolean
             Get
-                Return m_pd.m_fid = 998989899
+                Return m_pd.m_fid = k_fidKey
             End Get
         End Property
 

@@ -120,7 +120,7 @@ Friend Class CFieldDef
     ''' </summary>
     Public ReadOnly Property p_bIsKey() As Boolean
         Get
-            Return m_fid = 998989899
+            Return m_fid = k_fidKey
         End Get
     End Property
     Public ReadOnly Property p_bIsCaption() As Boolean

@@ -703,7 +703,7 @@ Namespace Store
 
             Dim ff As UI_DataDesign.CFieldDefImg
 
-            ff = etUserObjectRoot.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("Title", EDataType.Str, 32), 998989899))
+            ff = etUserObjectRoot.AddFieldDefImg(New UI_DataDesign.CFieldDefImg(New UI_DataDesign.CFieldDescImg("Title", EDataType.Str, 32), k_fidKey))
             ff.AddNullTag("NotDeletable")
             ff.AddNullTag("Tag_System")
             ff.AddNullTag("HiddenField")

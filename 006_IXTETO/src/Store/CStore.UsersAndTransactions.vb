@@ -217,11 +217,11 @@ Namespace Store
             If sMarker = "" Then sMarker = "Title"
             ' Both overloads use the same fid and defaults, so a key field added to a type and one
             ' added to its image match. An empty marker becomes "Title".
-            Return AddSystemField(et, 998989899, sMarker, EDataType.Str, 100)
+            Return AddSystemField(et, k_fidKey, sMarker, EDataType.Str, 100)
         End Function
         Friend Function AddSystemKeyField(ByVal eti As CElementTypeImg, Optional ByVal sMarker As String = "") As CFieldDefImg
             If sMarker = "" Then sMarker = "Title"
-            Return AddSystemField(eti, 998989899, sMarker, EDataType.Str, 100)
+            Return AddSystemField(eti, k_fidKey, sMarker, EDataType.Str, 100)
         End Function
         Friend Function AddSystemField(ByVal et As CElementType, ByVal fid As Integer, ByVal sField As String, ByVal dt As EDataType, ByVal iMeta As Long) As CFieldDef
             AddSystemField = et.AddProperty(New CFieldDesc(sField, dt, iMeta), fid)

@@ -72,8 +72,8 @@ Friend Class CElementTypeImg
     ''' 123000000, which p_Prop answers as the built-in "id" property.
     ''' </summary>
     Public Function GetDefaulSortField() As Integer
-        If Me.p_FieldOrCalcDefImg(998989899) IsNot Nothing Then
-            Return 998989899
+        If Me.p_FieldOrCalcDefImg(Element.modElement.k_fidKey) IsNot Nothing Then
+            Return Element.modElement.k_fidKey
         End If
         If Me.p_FieldOrCalcDefImg(Element.k_fidCaption) IsNot Nothing Then Return Element.k_fidCaption
         Return 123000000  ' default Field ID
@@ -139,7 +139,7 @@ Friend Class CElementTypeImg
         End If
 
         ' Ensure that there is at least a 'Name' column
-        If Me.p_FieldDefImg(998989899) Is Nothing Then
+        If Me.p_FieldDefImg(Element.modElement.k_fidKey) Is Nothing Then
             Dim fdi As CFieldDefImg = Me.AddKeyFieldDefImg( _
                 "Name")
             fdi.p_FieldDefFlags = fdi.p_FieldDefFlags Or Element.FFieldDefFlags.LockedDesign
@@ -172,7 +172,7 @@ Friend Class CElementTypeImg
         If Me.p_FieldOrCalcDefImg(m_fidSortedBy) Is Nothing Or _
             Creating = ECreating.Yes Then
 
-            m_fidSortedBy = 998989899
+            m_fidSortedBy = Element.modElement.k_fidKey
         End If
     End Sub
 
@@ -755,7 +755,7 @@ Friend Class CElementTypeImg
         If sMarker = "" Then sMarker = "Title"
         Dim fdi As CFieldDefImg = _
             New CFieldDefImg(New CFieldDescImg(sMarker, IXTETO.Calc.EDataType.Str, 100), _
-                998989899)
+                Element.modElement.k_fidKey)
         Return AddFieldDefImg(fdi)
     End Function
     Friend Function AddFieldDefImg(ByVal fdi As CFieldDefImg) As CFieldDefImg

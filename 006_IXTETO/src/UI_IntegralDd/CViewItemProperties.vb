@@ -661,8 +661,8 @@ Namespace UI_IntegralDd
                     If etiRef.IsTag("Enumeration") Then
                         '#registration
                         etiRef.RemoveTag("Enumeration")
-                        If Not etiRef(998989899) Is Nothing Then
-                            etiRef.RemoveFieldDefImg(etiRef(998989899).p_sName)
+                        If Not etiRef(Element.modElement.k_fidKey) Is Nothing Then
+                            etiRef.RemoveFieldDefImg(etiRef(Element.modElement.k_fidKey).p_sName)
                         End If
 
                         If etiRef(Element.k_fidCaption) Is Nothing Then

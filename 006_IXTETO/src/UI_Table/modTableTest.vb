@@ -373,7 +373,7 @@ Friend Sub Change_Table_DataDesign_two (ByVal store As CStore)
 		etNT_A_.RemoveFieldDefImg("intTest")
 	ElseIf etNT_A_("strTest") IsNot Nothing Then
 		etNT_A_.RemoveFieldDefImg("strTest")
-	ElseIf etNT_A_(998989899) IsNot Nothing Then
+	ElseIf etNT_A_(k_fidKey) IsNot Nothing Then
 		etNT_A_.RemoveFieldDefImg("Title")
 	ElseIf etNT_A_("agrTest_B") IsNot Nothing Then
 		etNT_A_.RemoveFieldDefImg("agrTest_B")
