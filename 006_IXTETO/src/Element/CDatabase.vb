@@ -919,7 +919,7 @@ Friend Class CDataBase
                 etRefContainer = m_DataDictionary.AddNewElementType("RefContainer", 456765656654564545L)
                 etRefContainer.AddNullTag("Tag_System")
 
-                etRefContainer.AddProperty(New CFieldDesc("Shortcut", IXTETO.calc.EDataType.AggReference, 0), 1676565665)
+                etRefContainer.AddProperty(New CFieldDesc("Shortcut", IXTETO.calc.EDataType.AggReference, 0), k_fidRef_Ref)
 
                 Dim etNullElementType As CElementType
                 etNullElementType = m_DataDictionary.AddNewElementType("NullElementType", 346796364L)

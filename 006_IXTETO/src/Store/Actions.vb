@@ -86,7 +86,7 @@ Namespace Store
             ' first child per referenced id is recorded, so later children pointing at the same
             ' element are not deleted.
             For Each eiid As CEIID In f.m_zeiidList
-                eiidExisting = eiid.p_e.p_fval_AgrRef(1676565665)
+                eiidExisting = eiid.p_e.p_fval_AgrRef(k_fidRef_Ref)
                 If eiidExisting IsNot Nothing Then
                     If Not colEiidsToDelete.Contains(eiidExisting.p_iUniqueID.ToString) Then
                         colEiidsToDelete.Add(eiid, eiidExisting.p_iUniqueID.ToString)
@@ -115,7 +115,7 @@ Namespace Store
 
             For Each eiidToAdd As CEIID In colEiidNewAdditions
                 eiNew = New CElementImg(m_fdTarget.p_etRefType)
-                fiRac = eiNew.p_fimg(1676565665)
+                fiRac = eiNew.p_fimg(k_fidRef_Ref)
                 ' If the new image has no such field, this addition is skipped without any error.
                 If fiRac IsNot Nothing Then
                     fiRac.SetAgrRef(eiidToAdd)

@@ -323,7 +323,7 @@ Partial Friend Class CStore
                                                     Dim ftMetRef As Element.CElementType = p_db.p_etMetRef
                                                     If Not (ftMetRef Is Nothing) Then
                                                         eimg = New Element.CElementImg(ftMetRef)
-                                                        Dim fimg As Element.CFieldImg = eimg(1676565665)
+                                                        Dim fimg As Element.CFieldImg = eimg(Element.modElement.k_fidRef_Ref)
                                                         eimg.m_ImgStength = Element.EImgStength.Stronge
                                                         fimg.m_ImgStength = Element.EImgStength.Stronge
                                                         fimg.SetAgrRef(eiid)
@@ -389,7 +389,7 @@ Partial Friend Class CStore
                                         Dim ftMetRef As Element.CElementType = p_db.p_etMetRef
                                         If Not (ftMetRef Is Nothing) Then
                                             eimg = New Element.CElementImg(ftMetRef)
-                                            Dim fimg As Element.CFieldImg = eimg(1676565665)
+                                            Dim fimg As Element.CFieldImg = eimg(Element.modElement.k_fidRef_Ref)
                                             eimg.m_ImgStength = Element.EImgStength.Stronge
                                             fimg.m_ImgStength = Element.EImgStength.Stronge
                                             fimg.SetAgrRef(eiidTarget)

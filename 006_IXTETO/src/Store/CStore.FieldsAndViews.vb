@@ -764,7 +764,7 @@ Partial Friend Class CStore
                             etRef = p_db.p_etMetRef
                             If Not etRef Is Nothing Then
                                 eimg = New Element.CElementImg(etRef)
-                                fimgRef = eimg(1676565665)
+                                fimgRef = eimg(Element.modElement.k_fidRef_Ref)
                                 fimgRef.SetAgrRef(eiidAgrTarget)
                                 ' The element image and its reference field image are both marked
                                 ' Stronge.

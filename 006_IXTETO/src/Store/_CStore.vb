@@ -744,7 +744,7 @@ Class CActionElement
                 Dim eip As Element.CElementImg = p_eiPutBack
 
                 If eip IsNot Nothing Then
-                    Dim ip As Element.CFieldImg = eip(1676565665)
+                    Dim ip As Element.CFieldImg = eip(k_fidRef_Ref)
                     If ip IsNot Nothing Then
                         If TargetField.p_FieldDef.p_uidMetaRef <> ip.m_Agr_uidType Then
                             Return New CResult("Can not add shortcut because it refers a different row type to that of the table in which it is being placed.")

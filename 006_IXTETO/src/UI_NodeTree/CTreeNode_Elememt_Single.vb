@@ -73,7 +73,7 @@ Namespace UI_NodeTree
                 If IsEiidLoaded(m_eiidHost) Then
                     If m_eiidHost.p_e IsNot Nothing Then
                         ' The reference held in this field is the shortcut's target.
-                        Return m_eiidHost.p_e.p_field(1676565665).p_eiidRef
+                        Return m_eiidHost.p_e.p_field(k_fidRef_Ref).p_eiidRef
                     End If
                     Return Nothing
                 End If

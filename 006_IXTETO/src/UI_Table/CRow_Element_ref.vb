@@ -34,7 +34,7 @@ Namespace UI_Table
             ' The host is only resolved from an occupied container. Otherwise it stays Nothing
             ' until EnsureLoaded_try runs.
             If m_eiidContainer.p_bIsOccupied Then
-                p_eiidRowHost = m_eiidContainer.p_e.p_field(1676565665).p_eiidRef
+                p_eiidRowHost = m_eiidContainer.p_e.p_field(IXTETO.Element.modElement.k_fidRef_Ref).p_eiidRef
             End If
         End Sub
 
@@ -56,7 +56,7 @@ Namespace UI_Table
             If e = general.ETryOpenResult.OK Then
                 ' The host is read again on each load, so the row follows the container's current
                 ' reference rather than the one seen in the constructor.
-                p_eiidRowHost = m_eiidContainer.p_e.p_field(1676565665).p_eiidRef
+                p_eiidRowHost = m_eiidContainer.p_e.p_field(IXTETO.Element.modElement.k_fidRef_Ref).p_eiidRef
                 If Not IXTETO.Element.modElement.IsEiidEmptyOrNothing(p_eiidRowHost) Then
                     e = p_eiidRowHost.EnsureLoaded_try(IXTETO.Storage.ECacheOlderSiblngs.No, Nothing, Nothing)
                 Else
