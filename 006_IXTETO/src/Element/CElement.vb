@@ -3405,13 +3405,13 @@ Namespace Element
 
             ' cannit oversriede member... but we can preopertie it
             If ret Is Nothing Then
-               If fid = 123000000 Then
+               If fid = k_fid_ElementType_Index Then
                   ret = New CField_Pseudo(Me.p_et.m_propdefIndex, Me.p_Eiid)
                End If
             End If
 
             If ret Is Nothing Then
-               If fid = 123000001 Then
+               If fid = k_fid_ElementType_ParentList Then
                   ret = New CField_Pseudo(Me.p_et.p_pdParentList, Me.p_Eiid)
                End If
             End If

@@ -577,8 +577,8 @@ Namespace Element
                 ' calculated and parent properties. A field with either fixed id would hide them.
                 Dim pd As IPropDef = Me.p_FieldDef(fid)
                 ' 123000000 is the id that New(env) gives m_propdefIndex.
-                If pd Is Nothing And fid = 123000000 Then pd = m_propdefIndex
-                If pd Is Nothing And fid = 123000001 Then pd = p_pdParentList
+                If pd Is Nothing And fid = k_fid_ElementType_Index Then pd = m_propdefIndex
+                If pd Is Nothing And fid = k_fid_ElementType_ParentList Then pd = p_pdParentList
 
                 If pd Is Nothing Then pd = Me.p_CalcPropDef(fid)
                 If pd Is Nothing Then pd = Me.p_ParentPropDef(fid)
@@ -1019,7 +1019,7 @@ Namespace Element
             MyBase.New()
             m_CalcPropertyEnv = env
             Me.m_propdefIndex = New CPropDef(env, _
-                123000000, _
+                k_fid_ElementType_Index, _
                 "Id", _
                 New CDataType(EDataType.Int), _
                 "The unique numeric ID of the row.", _

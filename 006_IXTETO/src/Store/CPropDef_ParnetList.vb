@@ -15,7 +15,7 @@ Friend Class CPropDef_ParnetList
     Public Sub New(ByVal odRef As calc.IObjDef)
 
         ' Fixed id 123000001. odRef must not be Nothing, because its p_id is read here.
-        MyBase.New(123000001, "ParentList", New calc.CDataType(calc.EDataType.ObjCollection, odRef.p_id), "The table which contains this row.", calc.modCalc.EPropertyHardness.Hard)
+        MyBase.New(Element.modElement.k_fid_ElementType_ParentList, "ParentList", New calc.CDataType(calc.EDataType.ObjCollection, odRef.p_id), "The table which contains this row.", calc.modCalc.EPropertyHardness.Hard)
         Me.m_odRef = odRef
 
         Me.m_imgindIcon = EImageList.Table

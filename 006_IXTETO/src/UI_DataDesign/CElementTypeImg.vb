@@ -76,7 +76,7 @@ Friend Class CElementTypeImg
             Return Element.modElement.k_fidKey
         End If
         If Me.p_FieldOrCalcDefImg(Element.k_fidCaption) IsNot Nothing Then Return Element.k_fidCaption
-        Return 123000000  ' default Field ID
+        Return Element.modElement.k_fid_ElementType_Index  ' default Field ID
     End Function
 
     Private m_bSearchingRoute As Boolean = False
@@ -827,13 +827,13 @@ Friend Class CElementTypeImg
         Get
             ' The two built-in ids are answered before any lookup, so a column with either id is
             ' never returned here. A new CPropDef is built on every call.
-            If id = 123000000 Then
-                Return New IXTETO.Calc.CPropDef(Me.m_ddiParent, 123000000, _
+            If id = Element.modElement.k_fid_ElementType_Index Then
+                Return New IXTETO.Calc.CPropDef(Me.m_ddiParent, Element.modElement.k_fid_ElementType_Index, _
                     "id", _
                     New IXTETO.Calc.CDataType(IXTETO.Calc.EDataType.Int), "", IXTETO.Calc.EPropertyHardness.Hard, _
                     IXTETO.Calc.EPropDefFlags.OnList Or IXTETO.Calc.EPropDefFlags.LockedDesign)
-            ElseIf id = 123000001 Then
-                Return New IXTETO.Calc.CPropDef(Me.m_ddiParent, 123000001, _
+            ElseIf id = Element.modElement.k_fid_ElementType_ParentList Then
+                Return New IXTETO.Calc.CPropDef(Me.m_ddiParent, Element.modElement.k_fid_ElementType_ParentList, _
                     "ParentList", _
                     New IXTETO.Calc.CDataType(IXTETO.Calc.EDataType.CompRefCol, Me.m_uid), "", IXTETO.Calc.EPropertyHardness.Hard, _
                     IXTETO.Calc.EPropDefFlags.OnList Or IXTETO.Calc.EPropDefFlags.LockedDesign)

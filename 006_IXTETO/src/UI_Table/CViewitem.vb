@@ -678,7 +678,7 @@ Namespace UI_Table
         Public Overrides Function GetVip(ByVal env As calc.IEnv, ByVal ceParent As CColumn_Element, ByVal SubstiutionHandler As UI_IntegralDd.mod_IntegralDD.PrepareForFieldSubstitution) As UI_IntegralDd.CViewItemProperties
             ' No properties panel is offered when unbound or bound to property id 123000000; the
             ' caller gets Nothing.
-            If m_pdBound IsNot Nothing AndAlso m_pdBound.p_id <> 123000000 Then
+            If m_pdBound IsNot Nothing AndAlso m_pdBound.p_id <> Element.modElement.k_fid_ElementType_Index Then
                 Dim Used As Collection = ceParent.m_egParent.MakeListOfUsedMarkers(p_sName)
                 Return New UI_IntegralDd.CViewItemProperties_Storage(m_store, env, ceParent.m_egParent.m_ObjDef_RowContext.p_etHost, ceParent.m_egParent.m_ObjDef_RowContext, Used, m_pdBound, UI_IntegralDd.EVisibleAs.Column, SubstiutionHandler)
             End If

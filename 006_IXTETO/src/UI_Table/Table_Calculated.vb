@@ -822,7 +822,7 @@ Friend Class CObjDef_RowContext : Inherits CObjDef
         For Each pd In m_etSubContext.p_zPropDefs
           ' This one id is left out of the listing, though p_Prop(id) can still return it from the
           ' element type.
-          If Not pd.p_id = 123000001 Then
+          If Not pd.p_id = Element.modElement.k_fid_ElementType_ParentList Then
             z.Add(pd)
           End If
         Next

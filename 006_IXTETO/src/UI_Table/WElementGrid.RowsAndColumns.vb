@@ -379,7 +379,7 @@ Namespace UI_Table
                   m_bNonDefaultColumnAdded = True
 
                   'here I was trying to detect when the user had suceeded in adding columns that are not the default columns.
-               ElseIf ce.p_pdBound.p_id <> 123000000 And ce.p_pdBound.p_id <> k_fidKey And ce.p_pdBound.p_id <> k_fidCaption Then 'Only shut off the right click if we see that they have added columns.
+               ElseIf ce.p_pdBound.p_id <> k_fid_ElementType_Index And ce.p_pdBound.p_id <> k_fidKey And ce.p_pdBound.p_id <> k_fidCaption Then 'Only shut off the right click if we see that they have added columns.
                   m_bNonDefaultColumnAdded = True
                End If
             End If
