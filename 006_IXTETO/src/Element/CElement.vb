@@ -65,14 +65,14 @@ Namespace Element
          ' Fills two fixed field ids only while still blank: the string one from the database
          ' identifier, the integer one from this element's unique id. Types lacking these fields
          ' are skipped.
-         Dim fID As CField = Me.p_field(299494833)
+         Dim fID As CField = Me.p_field(k_fidEnum_InitialDb)
          If fID IsNot Nothing Then
             If fID.p_flstr = "" Then
                fID.p_flstr = p_et.p_db.p_sIdentifier
             End If
          End If
 
-         Dim fUniqueID As CField = Me.p_field(299494834)
+         Dim fUniqueID As CField = Me.p_field(k_fidEnum_InitialId)
          If fUniqueID IsNot Nothing Then
             If fUniqueID.p_int64 = 0 Then
                fUniqueID.p_int64 = Me.p_Eiid.p_iUniqueID

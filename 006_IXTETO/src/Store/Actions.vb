@@ -331,7 +331,7 @@ Namespace Store
 
         Public Shared Sub InitializeEnumElement(ByVal e As CElement)
             With e
-                Dim fType As CField = .p_field(299494833)
+                Dim fType As CField = .p_field(k_fidEnum_InitialDb)
                 If fType IsNot Nothing Then
                     ' Fields that already hold a value are kept. Only an empty type or a zero enum
                     ' value is filled in.
@@ -339,7 +339,7 @@ Namespace Store
                         fType.p_flstr = .p_et.p_db.p_sIdentifier
                     End If
                 End If
-                Dim fEnumValue As CField = .p_field(299494834)
+                Dim fEnumValue As CField = .p_field(k_fidEnum_InitialId)
                 If fEnumValue IsNot Nothing Then
                     If fEnumValue.p_int64 = 0 Then
                         ' The enum value defaults to the element's own unique id.

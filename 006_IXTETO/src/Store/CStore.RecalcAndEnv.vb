@@ -544,13 +544,13 @@ Partial Friend Class CStore
         Dim bOk As Boolean = True
         If eVal IsNot Nothing Then
 
-            Dim fDbID As CField = eVal.p_field(299494833)
+            Dim fDbID As CField = eVal.p_field(k_fidEnum_InitialDb)
             If fDbID IsNot Nothing Then
                 sidDbOriginal = fDbID.p_flstr
             Else
                 bOk = False
             End If
-            Dim fidOriginal As CField = eVal.p_field(299494834)
+            Dim fidOriginal As CField = eVal.p_field(k_fidEnum_InitialId)
             If fidOriginal IsNot Nothing Then
                 idOriginal = fidOriginal.p_int32
             Else

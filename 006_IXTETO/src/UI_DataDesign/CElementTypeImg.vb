@@ -147,10 +147,10 @@ Friend Class CElementTypeImg
 
         ' Ensure that there is a 'InitialDb' column.
         If Me.p_FieldDefImg( _
-            299494833) Is Nothing Then
+            Element.modElement.k_fidEnum_InitialDb) Is Nothing Then
 
             Dim fdi As CFieldDefImg = Me.AddFieldDefImg(New CFieldDefImg(New IXTETO.UI_DataDesign.CFieldDescImg( _
-                "InitialDb", IXTETO.Calc.EDataType.Str, 32), 299494833))
+                "InitialDb", IXTETO.Calc.EDataType.Str, 32), Element.modElement.k_fidEnum_InitialDb))
             fdi.p_FieldDefFlags = fdi.p_FieldDefFlags Or Element.FFieldDefFlags.LockedDesign
             ' Don't need to set the flag explicitly since the tag setter takes care of it.
             fdi.AddNullTag("HiddenField")
@@ -159,10 +159,10 @@ Friend Class CElementTypeImg
 
         ' Ensure that there is a 'InitialId' column.
         If Me.p_FieldDefImg( _
-            299494834) Is Nothing Then
+            Element.modElement.k_fidEnum_InitialId) Is Nothing Then
 
             Dim fdi As CFieldDefImg = Me.AddFieldDefImg(New CFieldDefImg(New IXTETO.UI_DataDesign.CFieldDescImg( _
-                "InitialId", IXTETO.Calc.EDataType.Int), 299494834))
+                "InitialId", IXTETO.Calc.EDataType.Int), Element.modElement.k_fidEnum_InitialId))
             fdi.p_FieldDefFlags = fdi.p_FieldDefFlags Or Element.FFieldDefFlags.LockedDesign
             fdi.AddNullTag("HiddenField")
             fdi.AddNullTag("InitToDbId")
