@@ -1361,7 +1361,7 @@ Namespace Element
             Try
                 Dim iMarker As Short
                 Dim st As EStorageType = m_pd.p_st
-                iMarker = 6996
+                iMarker = k_i16RecordFieldCorruptionCheck
                 File.Write_io(iMarker)
                 Select Case st
                     Case EStorageType.EiidAgrRef

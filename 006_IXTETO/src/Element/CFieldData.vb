@@ -33,7 +33,7 @@ Friend Class CFieldData
   Public Overridable Sub ReadFromDisk_io(ByVal EiidManager As IEiidManager, ByVal file As IXTETO.general.CAccessor, ByVal zeCompromized As Collection, ByVal Verify As EVerify)
     Dim iortid As Short
     file.Read_io(iortid)
-    gAssert(iortid = 6996, "FileCorruption")
+    gAssert(iortid = k_i16RecordFieldCorruptionCheck, "FileCorruption")
     ' m_eiidRef is WithEvents, so assigning it moves the event handlers to the new reference.
     Dim eiidOLD As CEIID = m_eiidRef
     Select Case m_pd.p_st
