@@ -1743,9 +1743,9 @@ Namespace Element
             ' Only the two markers are recognised. 4321 is the one io_WriteDeletedElementRecordd
             ' writes for a free record. Any other value calls gStop.
             Select Case ud
-                Case 4321
+                Case k_i16RecordTypeCheck_Free
                     Return ERecType.Empty
-                Case 12345
+                Case k_i16RecordTypeCheck_Occupied
                     Return ERecType.Loaded
                 Case Else
                     gStop()
@@ -1760,7 +1760,7 @@ Namespace Element
             ' A free record header holds the empty marker followed by its younger link and then
             ' its older link. io_GetRecType_AssumeRead and ReadRec_io read them back in that
             ' order.
-            file.Write_io(CShort(4321))
+            file.Write_io(k_i16RecordTypeCheck_Free)
             file.Write_io(irecYounger)
             file.Write_io(irecOlder)
         End Sub

@@ -215,7 +215,7 @@ Friend Class CElementHeader
         ' Loaded record layout: a Short marker of 12345, the Integer unique id, then the header
         ' data. GetLoadedRecInfoFromCurrentPosition__io reads the marker and id in this same
         ' order.
-        file.Write_io(CShort(12345))
+        file.Write_io(k_i16RecordTypeCheck_Occupied)
         file.Write_io(iUniqueid)
         hd.WriteToFile_io(file)
     End Sub
@@ -247,9 +247,9 @@ Friend Class CElementHeader
         Select Case id
             ' 4321 marks an empty (deleted) record. Any other marker is treated as disk
             ' corruption.
-            Case 4321
+            Case k_i16RecordTypeCheck_Free
                 RecType = ERecType.Empty
-            Case 12345
+            Case k_i16RecordTypeCheck_Occupied
                 RecType = ERecType.Loaded
             Case Else
                 Throw New System.IO.IOException("corruption on disk")
