@@ -11,7 +11,7 @@ Friend Class CPropDef_Index
     Inherits CPropDef
 
     Public Sub New()
-        MyBase.New(Nothing, -300006, "RowIndex", New CDataType(EDataType.Int), "Index of the row within its grid.", EPropertyHardness.Hard, EPropDefFlags.NonPersist Or EPropDefFlags.ReadOnly)
+        MyBase.New(Nothing, Element.modElement.k_fid_Grid_RowContext_Index, "RowIndex", New CDataType(EDataType.Int), "Index of the row within its grid.", EPropertyHardness.Hard, EPropDefFlags.NonPersist Or EPropDefFlags.ReadOnly)
     End Sub
 End Class
 End Namespace

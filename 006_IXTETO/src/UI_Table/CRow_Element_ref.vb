@@ -412,12 +412,12 @@ Namespace UI_Table
                         Else
                             Dim bIsRange As Boolean = False
 
-                            If idPropDef = -300004 Then
+                            If idPropDef = IXTETO.Element.modElement.k_fid_Grid_RowContext_Page Then
                                 value = m_elementgridParent.m_objPageContainer
                                 bIsRange = True
                             End If
 
-                            If idPropDef = -300003 Then
+                            If idPropDef = IXTETO.Element.modElement.k_fid_Grid_RowContext_Grid Then
                                 Dim coll As IXTETO.calc.ZObj
                                 If m_elementgridParent IsNot Nothing Then
                                     e = m_elementgridParent.GetFilteredListOfRows_try(ua, coll)
@@ -434,7 +434,7 @@ Namespace UI_Table
                             ' visible row. For example, at index 5 with rows 4 and 3 hidden, row 2
                             ' is returned. The first row, or one with only hidden rows above, gets
                             ' Nothing.
-                            If idPropDef = -300005 Then
+                            If idPropDef = IXTETO.Element.modElement.k_fid_Grid_RowContext_RowAbove Then
                                 Dim prev As IXTETO.Datagrid.CRow
                                 Dim ip As Integer = Me.m_index - 1
                                 value = Nothing
@@ -448,7 +448,7 @@ Namespace UI_Table
                                 bIsRange = True
                             End If
 
-                            If idPropDef = -300006 Then
+                            If idPropDef = IXTETO.Element.modElement.k_fid_Grid_RowContext_Index Then
                                 If m_elementgridParent IsNot Nothing Then
                                     value = p_index
                                 End If

@@ -917,7 +917,7 @@ Namespace UI_Table
         Public ReadOnly Property p_id() As Integer Implements IXTETO.calc.IPropDef.p_id
             Get
                 ' The same fixed id for every grid, so it cannot tell grids apart.
-                Return -300003
+                Return k_fid_Grid_RowContext_Grid
             End Get
         End Property
 

@@ -719,7 +719,7 @@ Friend Class CObjDef_RowContext : Inherits CObjDef
 
     m_egParent = egParent
     m_WholeProp_GridList = New CWholeProp_GridList(egParent)
-    m_WholeProp_RowAbove = New IXTETO.calc.CPropDef_ObjRef(-300005, "RowAbove", Me, EColumnGroup.ListProps, _
+    m_WholeProp_RowAbove = New IXTETO.calc.CPropDef_ObjRef(Element.modElement.k_fid_Grid_RowContext_RowAbove, "RowAbove", Me, EColumnGroup.ListProps, _
                                                "This is the row above this one.", calc.EPropDefFlags.NotInObjectList)
     m_WholeProp_RowIndex = New CPropDef_Index
   End Sub
