@@ -476,7 +476,7 @@ Namespace UI_Clause
         ''' </summary>
         Friend Function GetObjDef(ByVal idObjDef As Long) As IObjDef
             Dim pc As CPara_Clause
-            If idObjDef = -200000 Then Return Me
+            If idObjDef = k_idObjDef_Page Then Return Me
             For Each pc In Me.p_zParas
                 GetObjDef = pc.GetObjDef(idObjDef)
                 If Not GetObjDef Is Nothing Then Exit For
@@ -544,7 +544,7 @@ Namespace UI_Clause
 
         ReadOnly Property p_id() As Long Implements calc.IObjDef.p_id
             Get
-                Return -200000
+                Return k_idObjDef_Page
             End Get
         End Property
 
