@@ -43,7 +43,7 @@ Friend Class CDbLocator : Implements IXTETO.general.IPrevious
     End Sub
     Public Sub New(ByVal sPath As String, ByVal sName As String, ByVal iPort As Integer, ByVal sPassword As String)
         ' For an Integer, Nothing is 0, so a port of 0 falls back to 11000.
-        If iPort = Nothing Then iPort = 11000
+        If iPort = Nothing Then iPort = k_iServerPort_Default
         m_GrandPath = New CGrandPath(sPath, sPassword, iPort)
         m_sName = sName
     End Sub

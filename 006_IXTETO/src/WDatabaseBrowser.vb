@@ -137,23 +137,23 @@ Friend Partial Class WDatabaseBrowser ' Functions
         Get
             ' 11000 is the port used for the default choice, for blank text and for text CInt
             ' cannot convert.
-            If c_rbDefaultPort.Checked Then Return 11000
+            If c_rbDefaultPort.Checked Then Return k_iServerPort_Default
             Dim sPort As String = c_tbPort.Text.Trim
-            If sPort = "" Then Return 11000
+            If sPort = "" Then Return k_iServerPort_Default
             Dim iPort As Integer
             Try
                 ' CInt rounds numeric text rather than rejecting it, so "11000.6" gives 11001.
                 ' Text that is not a number throws and falls back to 11000.
                 iPort = CInt(sPort)
             Catch ex As Exception ' CInt already gives syntax errors.
-                iPort = 11000
+                iPort = k_iServerPort_Default
             End Try
             Return iPort
         End Get
         Set(ByVal iPort As Integer)
             ' Both 0 and 11000 select the default choice with an empty box. A GrandPath set to
             ' Nothing passes 0 here, and an explicit 11000 reads back the same as the default.
-            If iPort = 11000 Or iPort = 0 Then
+            If iPort = k_iServerPort_Default Or iPort = 0 Then
                 c_rbDefaultPort.Checked = True
                 c_tbPort.Text = ""
                 c_tbPort.Enabled = False

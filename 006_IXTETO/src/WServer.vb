@@ -127,7 +127,7 @@ Public Class WServer
                     swAutoStartScript.WriteLine("pswd=" & p_sPassword)
                 End If
                 ' 11000 is the default port, so it is not written to the script.
-                If p_iPort <> 11000 Then
+                If p_iPort <> k_iServerPort_Default Then
                     swAutoStartScript.WriteLine("port=" & p_iPort.ToString)
                 End If
 
@@ -190,12 +190,12 @@ Public Class WServer
     Public Property p_iPort() As Integer
         Get
             If c_rbDefaultPort.Checked Then
-                Return 11000
+                Return k_iServerPort_Default
             End If
             Dim sPort As String = c_tbPort.Text.Trim
             Dim iPort As Integer
             If sPort = "" Then
-                Return 11000
+                Return k_iServerPort_Default
             Else
                 Try
                     ' Text that CInt cannot convert gives 0. For example, "abc" gives 0, "" gives
@@ -210,7 +210,7 @@ Public Class WServer
         End Get
         Set(ByVal Value As Integer)
             ' A value of 0 is shown as the default port as well, so reading it back gives 11000.
-            If Value = 11000 Or Value = 0 Then
+            If Value = k_iServerPort_Default Or Value = 0 Then
                 c_rbDefaultPort.Checked = True
                 c_tbPort.Text = ""
                 c_tbPort.Enabled = False

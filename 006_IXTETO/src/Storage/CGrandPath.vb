@@ -15,7 +15,7 @@ Namespace Storage
     ''' </summary>
     Friend m_GrandPathType As EStorage = EStorage.None
     Friend m_sPath As String = ""
-    Friend m_iPort As Integer = 11000
+    Friend m_iPort As Integer = k_iServerPort_Default
     Friend m_sPassword As String = ""
 
 
@@ -67,7 +67,7 @@ Namespace Storage
     ''' <summary>
     ''' This overload always makes a Server path.
     ''' </summary>
-    Public Sub New(ByVal sPath As String, ByVal sPassword As String, Optional ByVal iPort As Integer = 11000)
+    Public Sub New(ByVal sPath As String, ByVal sPassword As String, Optional ByVal iPort As Integer = k_iServerPort_Default)
       m_GrandPathType = EStorage.Server
       m_sPath = sPath
       m_iPort = iPort

@@ -217,7 +217,7 @@ Public Class CServer
             If sArg.Length > 5 Then
                 Select Case sArg.Substring(0, 5).ToLower()
                     Case "port="
-                        Dim iPort As Integer = 11000
+                        Dim iPort As Integer = k_iServerPort_Default
                         Try
                             iPort = CInt(sArg.Substring(5))
                         Catch ex As Exception
@@ -307,7 +307,7 @@ Public Class CServer
                                          ByRef sError As String) As Boolean
         ' Defaults are the application database folder, an empty password and port 11000.
         ' Arguments only override these.
-        Dim ServerSetup As New CServerSetup(GetApplicaitonDatabaseFolder(), "", 11000)
+        Dim ServerSetup As New CServerSetup(GetApplicaitonDatabaseFolder(), "", k_iServerPort_Default)
 
         ' Element 0 is never parsed; only elements 1 onward are.
         If sCmdLineArgs.Length > 1 Then

@@ -25,7 +25,7 @@ Namespace Storage
             End Set
         End Property
 
-        Private m_iPort As Integer = 11000
+        Private m_iPort As Integer = k_iServerPort_Default
         Public Property p_iPort() As Integer
             Get
                 Return m_iPort
