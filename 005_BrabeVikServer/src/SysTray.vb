@@ -76,13 +76,13 @@ Public Class SysTray
             g_server.StartListning("")
 		Else
 			Dim sPassword As String = ""
-			Dim nPort As Integer = 11000
+			Dim nPort As Integer = k_iServerPort_Default
 			Dim sSystemFolder As String = ""
 
 			sSystemFolder = GetSetting(k_sServerAppName, k_sServerGeneral, k_sServerKey_SystemFolder, "")
 			' A missing key yields the 11000 default; a stored value that is not numeric makes
 			' CInt throw inside Load.
-			nPort = CInt(GetSetting(k_sServerAppName, k_sServerGeneral, k_sServerKey_Port, 11000.ToString))
+			nPort = CInt(GetSetting(k_sServerAppName, k_sServerGeneral, k_sServerKey_Port, k_iServerPort_Default.ToString))
 			sPassword = GetSetting(k_sServerAppName, k_sServerGeneral, k_sServerKey_Password, "")
 
 			g_server.Setup(sSystemFolder, sPassword, nPort)
