@@ -442,7 +442,7 @@ Friend Class CDataBase
 
     Friend ReadOnly Property p_etMetRef() As CElementType
         Get
-            Return m_DataDictionary.GetElementType(456765656654564545L)
+            Return m_DataDictionary.GetElementType(k_uidEt_Ref)
         End Get
     End Property
     Friend Function GetNextSessionNumber() As Integer
@@ -916,7 +916,7 @@ Friend Class CDataBase
                 etFolder.AddProperty(New CFieldDesc("contents", IXTETO.calc.EDataType.CompRefCol, 0), 1)
                 Dim etRefContainer As CElementType
                 ' p_etMetRef looks this type up by the same uid, so the two must change together.
-                etRefContainer = m_DataDictionary.AddNewElementType("RefContainer", 456765656654564545L)
+                etRefContainer = m_DataDictionary.AddNewElementType("RefContainer", k_uidEt_Ref)
                 etRefContainer.AddNullTag("Tag_System")
 
                 etRefContainer.AddProperty(New CFieldDesc("Shortcut", IXTETO.calc.EDataType.AggReference, 0), k_fidRef_Ref)

@@ -358,7 +358,7 @@ Public Class CFieldDesc
 
 	Public ReadOnly Property p_bIsRefList() As Boolean
 		Get
-			Return (m_edt = EDataType.CompRefCol And m_uidRefElementType = 456765656654564545)
+			Return (m_edt = EDataType.CompRefCol And m_uidRefElementType = k_uidEt_Ref)
 		End Get
 	End Property
 

@@ -1363,7 +1363,7 @@ found1:
 			If etiColumn Is Nothing Then Return False
 
 			' For this uid, the feeder's column type is taken from its meta reference.
-			If etiColumn.m_uid = 456765656654564545L Then
+			If etiColumn.m_uid = k_uidEt_Ref Then
 				etiColumn = p_ElementTypeDefImg(fdiTyped.m_FieldDesc.m_uidMetaRef)
 			End If
 			If etiColumn Is Nothing Then Return False

@@ -257,8 +257,8 @@ Friend Class CFieldDescImg
     Public Sub New(ByVal ddi As CDataDictionaryImg, ByVal sMarker As String, ByVal etiMetRef As CElementTypeImg)
         m_sMarker = sMarker
         m_edt = EDataType.CompRefCol
-        m_etiRef = ddi.p_ElementTypeDefImg(456765656654564545L)
-        m_uidRefElementType = 456765656654564545L
+        m_etiRef = ddi.p_ElementTypeDefImg(k_uidEt_Ref)
+        m_uidRefElementType = k_uidEt_Ref
         SetMetRef(etiMetRef)
     End Sub
     ''' <summary>

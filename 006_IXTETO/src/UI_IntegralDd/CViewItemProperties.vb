@@ -746,7 +746,7 @@ Namespace UI_IntegralDd
                                     ' A ref list always refers to element type
                                     ' 456765656654564545L. Its meta-ref type is found by name. A
                                     ' term helper is kept only for self-populating lists.
-                                    etiRef = m_ddi.p_ElementTypeDefImg(456765656654564545L)
+                                    etiRef = m_ddi.p_ElementTypeDefImg(Element.modElement.k_uidEt_Ref)
                                     mdt = m_ddi.p_ElementTypeDefImg(pfd.p_sMetaRefType)
                                     If pfd.p_bIsRefListSelfPopulating Then
                                         tHelper = (pfd.p_term.Clone)

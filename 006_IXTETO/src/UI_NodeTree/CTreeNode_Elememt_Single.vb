@@ -58,7 +58,7 @@ Namespace UI_NodeTree
                 If Not IsEiidEmptyOrNothing(m_eiidHost) Then
                     ' A node counts as a shortcut exactly when the host's element type carries
                     ' this fixed uid.
-                    Return m_eiidHost.p_et.m_uid = 456765656654564545L
+                    Return m_eiidHost.p_et.m_uid = k_uidEt_Ref
                 End If
 
                 ' A missing or empty host halts in debug and is then treated as not being a

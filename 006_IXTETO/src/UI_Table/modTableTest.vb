@@ -143,7 +143,7 @@ Friend Module modTableTest
 		
 		If Not aEiidBBBs Is Nothing Then
 			'add rows to list
-			Dim et As CElementType = store.p_dd.GetElementType(456765656654564545L)
+			Dim et As CElementType = store.p_dd.GetElementType(k_uidEt_Ref)
 			' This loop reuses i, and every value that depends on the row index is already set
 			' above. aEiidBBBs is read at indexes 1 to 7.
 			For i = 1 To 7
