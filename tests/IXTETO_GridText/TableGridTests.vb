@@ -324,6 +324,24 @@ Public Class TableGridTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The table's sheet drawn at its place inside another drawing, as a print draws it, leaves
+    ''' that drawing's origin where it found it.
+    ''' </summary>
+    <Fact>
+    Public Sub SheetDrawnAtItsPlaceLeavesTheOriginWhereItWas()
+        Using AnswerDialogs()
+            Connect()
+            Dim sheet As UI_Clause.WSheet_List = CType(m_w.c_DbMain.MakeDocumentForPrinting(New Drawing.Printing.PrintDocument, 800), UI_Clause.WSheet_List)
+            sheet.Location = New Point(5, 7)
+            Using bmp As New Bitmap(100, 100), g As Graphics = Graphics.FromImage(bmp)
+                sheet.Rennder(g, EOffset.Location)
+                Assert.True(g.Transform.IsIdentity)
+            End Using
+            CloseMain()
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ColumnFiltersButtonClickedWithTheMouseDeploysTheFilters()
         Using AnswerDialogs()

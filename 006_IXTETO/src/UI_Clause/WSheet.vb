@@ -860,7 +860,7 @@ Namespace UI_Clause
             If offset = EOffset.Location Then g.TranslateTransform(Location.X, Location.Y, MatrixOrder.Append)
             RenderNameAndHint(g, EOffset.None)
             DoRender(g, EOffset.Location)
-            If offset = EOffset.Location Then g.TranslateTransform(Location.X, Location.Y, MatrixOrder.Append)
+            If offset = EOffset.Location Then g.TranslateTransform(-Location.X, -Location.Y, MatrixOrder.Append)
         End Sub
 
         Public Overridable Sub DoRender(ByVal g As Graphics, ByVal offset As EOffset)
