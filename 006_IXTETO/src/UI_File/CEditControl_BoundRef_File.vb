@@ -1448,8 +1448,8 @@ Friend Class CEditControl_BoundRef_File
                 Try
                     FileOpen(iFh, sPath, OpenMode.Random, OpenAccess.Read, OpenShare.LockReadWrite)
                     CloseFile_io(iFh)
-                Catch ex As Exception
                     bFileClosed = True
+                Catch ex As Exception
                 End Try
             End While
         End If
