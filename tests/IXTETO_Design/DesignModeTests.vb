@@ -201,4 +201,17 @@ Public Class DesignModeTests
         Assert.Equal("Jobs", CType(w.g_store.p_etUserObjectRoot.FindPathToFirstCompositeTableOf(7740001)(1), CFieldDef).m_sName)
         CloseMain(w)
     End Sub
+
+    ''' <summary>
+    ''' Tab in an expression box is heard by a host that knows the box as an editable control.
+    ''' </summary>
+    <Fact>
+    Public Sub ExpressionBoxTellsItsEditableHostOfATab()
+        Dim te As New UI_calc.CTermEdit(Nothing, Nothing, Nothing, BorderStyle.None)
+        Dim zNav As New List(Of ENavType)
+        AddHandler CType(te, IEditable).Event_Navigate, Sub(sender, e) zNav.Add(e.m_NavType)
+        Dim tb As CText = Descendants(Of CText)(te).First()
+        GetType(CText).GetMethod("ProcessCmdKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tb, New Object() {New Message, Keys.Tab})
+        Assert.Equal(ENavType.Tab, Assert.Single(zNav))
+    End Sub
 End Class

@@ -482,6 +482,7 @@ Namespace UI_calc
 		End Sub
 		Public Overloads Sub OnNavigate(ByVal e As CEventArgs_Navigate)
 			RaiseEvent Event_Navigate(Me, e)
+			RaiseEvent Event_Navigate1(Me, e)
 		End Sub
 		Public ReadOnly Property p_control() As Control Implements IMyControl.p_control
 			Get
