@@ -140,4 +140,19 @@ Partial Public Class DesignModeTests
         Assert.False(w.g_store.p_bIsGarbageCollectionSuspended)
         CloseMain(w)
     End Sub
+
+    ''' <summary>
+    ''' The analysis table page: a new page lists a count's arguments, its summary button a
+    ''' summary's.
+    ''' </summary>
+    <Fact>
+    Public Sub AnalysisTablePageListsTheArgumentsOfItsType()
+        Dim w As GenericUI.WMain = StartMain(EEditMode.StorageAndView)
+        Dim store As Store.CStore = w.g_store
+        Dim page As New GenericUI.ViewManagement.WProps_Table(store, store.p_etUserObjectRoot, "Table", Nothing, Nothing)
+        Assert.Equal(3, page.GetArgumentList().Count)
+        Click(page.c_rbtnSummarize)
+        Assert.Equal(5, page.GetArgumentList().Count)
+        CloseMain(w)
+    End Sub
 End Class

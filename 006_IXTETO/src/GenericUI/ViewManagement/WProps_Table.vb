@@ -130,14 +130,14 @@ Namespace GenericUI.ViewManagement
 
                 col.Add(New CArgument(New CDataType(EDataType.Enumeration, g_uidEnumListSummaryType), "Treatment", "An integer which selects how the list of item expression results will be summarized."))
                 col.Add(New CArgument(New CDataType(EDataType.Obj), "Root", "The row where the list is. A value of 'this' means the context row will be used.", , New CDefault("this", "Reset root.")))
-                col.Add(New CArgument(EDataType.ObjCollection, "List", "The composite field or chain of fields which defines the list.", 2))
-                col.Add(New CArgument(New CDataType(EDataType.Bool), "Filter", "This is an expression which will be evaluated for each item on the list.  Only those which produce a 'true' result will be included in the summary.", 3, New CDefault("TRUE", "Reset 'Filter' to inlcude all.")))
-                col.Add(New CArgument(EDataType.Number, "ItemExpresion", "The expression which will be used to get a value from each item in the filtered list.", 3))
+                col.Add(New CArgument(EDataType.ObjCollection, "List", "The composite field or chain of fields which defines the list.", 1))
+                col.Add(New CArgument(New CDataType(EDataType.Bool), "Filter", "This is an expression which will be evaluated for each item on the list.  Only those which produce a 'true' result will be included in the summary.", 2, New CDefault("TRUE", "Reset 'Filter' to inlcude all.")))
+                col.Add(New CArgument(EDataType.Number, "ItemExpresion", "The expression which will be used to get a value from each item in the filtered list.", 2))
             ElseIf m_TableType = ETableType.Count Then
 
                 col.Add(New CArgument(New CDataType(EDataType.Obj), "Root", "The element where the list is. A value of 'This' means the context row will be used.", , New CDefault("this", "Reset root.")))
-                col.Add(New CArgument(EDataType.ObjCollection, "List", "The composite field or chain of fields which defines the list.", 1))
-                col.Add(New CArgument(New CDataType(EDataType.Bool), "Filter", "This is an expression which will be evaluated for each item on the list.  Only those which produce a 'true' result will be included in the summary.", 2, New CDefault("TRUE", "Reset 'Filter' to inlcude all.")))
+                col.Add(New CArgument(EDataType.ObjCollection, "List", "The composite field or chain of fields which defines the list.", 0))
+                col.Add(New CArgument(New CDataType(EDataType.Bool), "Filter", "This is an expression which will be evaluated for each item on the list.  Only those which produce a 'true' result will be included in the summary.", 1, New CDefault("TRUE", "Reset 'Filter' to inlcude all.")))
 
             Else
                 gStop()
@@ -146,6 +146,7 @@ Namespace GenericUI.ViewManagement
         End Function
         Private Sub SetArguments(ByVal TableType As ETableType)
             m_TableType = TableType
+            c_ArgList.SetArgumentList(MakeArgumentList(TableType), Nothing)
         End Sub
         ''' <summary>
         ''' With no definition, the page defaults to a Count table.
@@ -154,8 +155,8 @@ Namespace GenericUI.ViewManagement
             If std Is Nothing Then
                 SetArguments(ETableType.Count)
             Else
-                m_TableType = std.m_TableType
-                ' A definition without a root term leaves only the table type set.
+                SetArguments(std.m_TableType)
+                ' A definition without a root term starts the arguments of its type afresh.
                 If Not std.m_termHost Is Nothing Then
                     Dim colArguments As New Collection
                     If m_TableType = ETableType.Summary Then
@@ -178,14 +179,15 @@ Namespace GenericUI.ViewManagement
         End Sub
 
         ''' <summary>
-        ''' Only the table type changes here, and the argument list is not touched.
+        ''' Another table type starts its own empty argument list; a click on the type already
+        ''' chosen keeps the arguments.
         ''' </summary>
         Private Sub c_rbtnCount_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbtnCount.Click
-            SetArguments(ETableType.Count)
+            If m_TableType <> ETableType.Count Then SetArguments(ETableType.Count)
         End Sub
 
         Private Sub c_rbtnSummarize_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_rbtnSummarize.Click
-            SetArguments(ETableType.Summary)
+            If m_TableType <> ETableType.Summary Then SetArguments(ETableType.Summary)
         End Sub
 
         Private Sub c_ArgList_Event_ArgumentsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles c_ArgList.Event_ArgumentsChanged
