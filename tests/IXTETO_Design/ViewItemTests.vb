@@ -143,7 +143,7 @@ Partial Public Class DesignModeTests
 
     ''' <summary>
     ''' The analysis table page: a new page lists a count's arguments, its summary button a
-    ''' summary's.
+    ''' summary's, and a given count definition shows its own terms.
     ''' </summary>
     <Fact>
     Public Sub AnalysisTablePageListsTheArgumentsOfItsType()
@@ -153,6 +153,10 @@ Partial Public Class DesignModeTests
         Assert.Equal(3, page.GetArgumentList().Count)
         Click(page.c_rbtnSummarize)
         Assert.Equal(5, page.GetArgumentList().Count)
+        Dim std As New GenericUI.CSummaryTableDef With {.m_TableType = GenericUI.ViewManagement.ETableType.Count, .m_termHost = New calc.CTermThis(store, store.p_etUserObjectRoot.m_uid), .m_termList = New calc.CTermNull(store), .m_termFilterCond = New calc.CTermLiteral(store, True)}
+        page = New GenericUI.ViewManagement.WProps_Table(store, store.p_etUserObjectRoot, "Table", std, Nothing)
+        Dim zArgs As Collection = page.GetArgumentList()
+        Assert.Equal({std.m_termHost, std.m_termList, std.m_termFilterCond}, zArgs.Cast(Of calc.CTerm)())
         CloseMain(w)
     End Sub
 End Class

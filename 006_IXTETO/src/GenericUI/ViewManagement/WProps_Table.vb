@@ -158,7 +158,7 @@ Namespace GenericUI.ViewManagement
                 SetArguments(std.m_TableType)
                 ' A definition without a root term starts the arguments of its type afresh.
                 If Not std.m_termHost Is Nothing Then
-                    Dim colArguments As New Collection
+                    Dim colArguments As New System.Collections.ObjectModel.Collection(Of CTerm)
                     If m_TableType = ETableType.Summary Then
                         ' Treatment is wrapped as a literal enum term so that position 1 holds a
                         ' term, just as in the argument list.
@@ -174,6 +174,7 @@ Namespace GenericUI.ViewManagement
                     Else
                         gStop()
                     End If
+                    c_ArgList.SetArgumentList(MakeArgumentList(m_TableType), colArguments)
                 End If
             End If
         End Sub
