@@ -468,6 +468,7 @@ Namespace UI_calc
 
         Public Sub OnNavigate(ByVal e As UI_General.CEventArgs_Navigate)
             RaiseEvent Event_Navigate(Me, e)
+            RaiseEvent Event_Navigate1(Me, e)
         End Sub
 
         Public ReadOnly Property p_control() As System.Windows.Forms.Control Implements IXTETO.general.IControl.p_control

@@ -470,6 +470,7 @@ Namespace UI_calc
 
         Public Sub OnNavigate(ByVal e As CEventArgs_Navigate)
             RaiseEvent Event_Navigate(Me, e)
+            RaiseEvent Event_Navigate1(Me, e)
         End Sub
 
 #End Region
