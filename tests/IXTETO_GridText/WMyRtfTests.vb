@@ -228,6 +228,34 @@ Public Class WMyRtfTests
         Assert.Equal("Picture" & "http://example.com/", rtf.p_PlainText)
     End Sub
 
+    ''' <summary>
+    ''' The note that the selection's first node shows, once the nodes follow the notes again.
+    ''' </summary>
+    Private Shared Function SelectedNote(ByVal tree As CTree) As CNote
+        tree.Reformat()
+        Return tree.m_Selection.m_rnSelectParent(tree.m_Selection.m_zNodeSelectiongBits(0).m_indexTop).m_noteBoundTo
+    End Function
+
+    ''' <summary>
+    ''' Tab on a note selected as a whole node keeps that note selected, after undo and redo too.
+    ''' </summary>
+    <Fact>
+    Public Sub TabOnASelectedNodeKeepsItSelectedThroughUndoAndRedo()
+        InitAppData()
+        Dim rtf As New WMyRtf
+        rtf.p_PlainText = "A" & vbCrLf & "B" & vbCrLf & "C"
+        Dim tree As CTree = TreeOf(rtf)
+        Dim noteB As CNote = tree.Nodes(1).m_noteBoundTo
+        tree.SetNodesSelection(tree.Nodes, 1, 1)
+        tree.TabSelectedSiblingNotesWithRecord()
+        Assert.Same(noteB, SelectedNote(tree))
+        rtf.Cmd_Undo()
+        Assert.Equal("A" & vbCrLf & "B" & vbCrLf & "C", rtf.p_PlainText)
+        Assert.Same(noteB, SelectedNote(tree))
+        rtf.Cmd_Redo()
+        Assert.Same(noteB, SelectedNote(tree))
+    End Sub
+
     <Fact>
     Public Sub SaveAndReadBinary()
         InitAppData()

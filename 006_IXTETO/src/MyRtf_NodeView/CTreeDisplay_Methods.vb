@@ -233,8 +233,8 @@ Partial Class CTree
             ' Just select what was selected indirectly
             If Me.m_Selection IsNot Nothing Then
 
-                Dim __parent As CRackOfNodes = Nothing
                 Dim nodeKeep As CNode = Me.FindNodeFromKey(noteAboveNewChild.p_sKey)
+                Dim __parent As CRackOfNodes = nodeKeep.p_nodesParent
                 Dim zGrp As New Collection(Of CNodeSelectiongBit)()
                 ' The post selection spans as many entries as the first group moved, starting at
                 ' index 0.
