@@ -256,6 +256,29 @@ Public Class WMyRtfTests
         Assert.Same(noteB, SelectedNote(tree))
     End Sub
 
+    ''' <summary>
+    ''' Text loaded as a stored value, then edited, is handed on as a finished edit when the editor
+    ''' is left.
+    ''' </summary>
+    <Fact>
+    Public Sub AnEditOfLoadedTextIsFinishedOnLeaving()
+        InitAppData()
+        Dim source As New IXTETO.UI_DocText.CRichTextEditor(Nothing)
+        source.p_PlainText = "One"
+        Dim editor As New IXTETO.UI_DocText.CRichTextEditor(Nothing)
+        editor.SetValue(source.p_Value)
+        Dim abFinished() As Byte = Nothing
+        AddHandler editor.EditFinished, Sub(sender As Object, e As IXTETO.UI_General.CEventArgs_EditFinished) abFinished = CType(e.m_valueProposed, Byte())
+        Dim rtf As WMyRtf = FindDescendants(editor).OfType(Of WMyRtf).First()
+        TreeOf(rtf).InsertContentAtSelectionWithRecord(New CContent_Text("First "))
+        GetType(IXTETO.UI_DocText.CRichTextEditor).GetMethod("OnValidated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(editor, {EventArgs.Empty})
+
+        Assert.NotNull(abFinished)
+        Dim rtfRead As New WMyRtf
+        rtfRead.SetBinary(abFinished)
+        Assert.Equal("First One", rtfRead.p_PlainText)
+    End Sub
+
     <Fact>
     Public Sub SaveAndReadBinary()
         InitAppData()

@@ -703,9 +703,10 @@ Friend Class CRichTextEditor
     End Function
     Private Sub c_te_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles c_te.Validating
         Dim iTrueLen As Integer = 0
-        If iTrueLen <> Me.m_iOldBinaryTrueLen Then
+        Dim buf As Byte() = Me.c_te.GetBinary(iTrueLen)
+        ' Only text that differs from the last accepted binary, in length or in bytes, is handed on.
+        If iTrueLen <> Me.m_iOldBinaryTrueLen OrElse (Me.m_OldBinary IsNot Nothing AndAlso Not CompareBinaries(buf, Me.m_OldBinary)) Then
             If Me.c_te.HasBeenEditedByUser Then
-                Dim buf As Byte() = Me.c_te.GetBinary(iTrueLen)
                 Dim ea As New UI_General.CEventArgs_EditFinished(UI_General.EFinality.Validating, buf)
                 Me.OnEditFinished(ea)
                 ' A rejected edit puts the editor back to the last accepted binary.
@@ -719,9 +720,9 @@ Friend Class CRichTextEditor
     Protected Overrides Sub OnValidated(ByVal e As System.EventArgs)
         MyBase.OnValidated(e)
         Dim iTrueLen As Integer = 0
-        If iTrueLen <> Me.m_iOldBinaryTrueLen Then
+        Dim buf As Byte() = Me.c_te.GetBinary(iTrueLen)
+        If iTrueLen <> Me.m_iOldBinaryTrueLen OrElse (Me.m_OldBinary IsNot Nothing AndAlso Not CompareBinaries(buf, Me.m_OldBinary)) Then
             If Me.c_te.HasBeenEditedByUser Then
-                Dim buf As Byte() = Me.c_te.GetBinary(iTrueLen)
                 Dim ea As New UI_General.CEventArgs_EditFinished(UI_General.EFinality.Final, buf)
                 Me.OnEditFinished(ea)
                 ' Only an accepted final edit becomes the new baseline. A rejection leaves
