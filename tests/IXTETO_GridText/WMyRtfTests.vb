@@ -279,6 +279,26 @@ Public Class WMyRtfTests
         Assert.Equal("First One", rtfRead.p_PlainText)
     End Sub
 
+    ''' <summary>
+    ''' A text with a link is drawn on past the link: the line below it gets ink too.
+    ''' </summary>
+    <Fact>
+    Public Sub TextIsDrawnOnPastALink()
+        Dim tr As New IXTETO.general.CTextRender()
+        Using bmp As New Bitmap(300, 100), g As Graphics = Graphics.FromImage(bmp), f As New Font(FontFamily.GenericSansSerif, 10)
+            g.Clear(Color.White)
+            tr.SetText(IXTETO.general.CTextRender.MakeLink("here", "t1") & vbCr & "Next", g, f, f.Height, 300)
+            tr.LayoutText(g, True, f, f.Height, Brushes.Black, 0, 0, 300, 0, 0)
+            Dim iInked As Integer = 0
+            For y As Integer = f.Height To 2 * f.Height - 1
+                For x As Integer = 0 To 99
+                    If bmp.GetPixel(x, y).R < 128 Then iInked += 1
+                Next
+            Next
+            Assert.True(iInked > 0)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub SaveAndReadBinary()
         InitAppData()

@@ -556,9 +556,6 @@ Namespace general
 													g_penLink = New Pen(Color.Blue, iPenWidth)
 												End If
 												g.DrawLine(g_penLink, x, yBottom, x + iTextWidthWithoutTrailingSpaces, yBottom)
-
-												Return ""
-
 											End If
 										End If
 
