@@ -188,6 +188,7 @@ Public Class CalcTests
     Public Sub Factorial_OfZeroIsOne()
         Assert.Equal(1, Calc("Factorial(0)"))
         Assert.Equal(6, Calc("Factorial(3)"))
+        Assert.Equal(6227020800L, Calc("Factorial(13)"))
     End Sub
 
     <Fact>

@@ -52,10 +52,10 @@ Namespace calc.functions
                     objectRet = 1
                 Else
                     'Else calculate.
-                    Dim lngTotal As Integer = 1
+                    Dim lngTotal As Long = 1
                     Dim i As Integer = 1
-                    ' The Integer total only holds magnitudes up to 12: 12! is 479001600, but 13!
-                    ' is 6227020800, which is above Integer.MaxValue (2147483647).
+                    ' The Long total, as an Int field stores it, holds magnitudes up to 20: 21!
+                    ' overflows, and the term then resolves to Nothing.
                     For i = 1 To lng
                         lngTotal = lngTotal * i
                     Next i
