@@ -191,6 +191,73 @@ Public Class CalcTests
         Assert.Equal(6227020800L, Calc("Factorial(13)"))
     End Sub
 
+    ''' <summary>
+    ''' A row of the grid cell type whose every field holds m_value; with no value, reading it fails.
+    ''' </summary>
+    Private Class CRow
+        Implements IObj
+        Private ReadOnly m_value As Object
+        Public Sub New(ByVal value As Object)
+            m_value = value
+        End Sub
+        Public Function GetPropertyValue_try(ByVal idPropDef As Integer, ByVal ua As CUpdateArgs, ByRef value As Object) As ETryOpenResult Implements IObj.GetPropertyValue_try
+            If m_value Is Nothing Then Throw New Exception_TermResolutionError("No value.")
+            value = m_value
+            Return ETryOpenResult.OK
+        End Function
+        Public Function EnsureOpen_try() As ETryOpenResult Implements IObj.EnsureOpen_try
+            Return ETryOpenResult.OK
+        End Function
+        Public Sub MarkAsNonGarbage(ByVal ua As CUpdateArgs) Implements IObj.MarkAsNonGarbage
+        End Sub
+        Public Function p_IsFlagSet(ByVal ObjFlags As EObjFlags) As Boolean Implements IObj.p_IsFlagSet
+            Return False
+        End Function
+        Public ReadOnly Property p_ObjDef As IObjDef Implements IObj.p_ObjDef
+            Get
+                Return New IXTETO.UI_Sparse.CCalcGridContextObjDef(Nothing, New CNullEnv, Nothing, Nothing)
+            End Get
+        End Property
+        Public ReadOnly Property p_objGhost As IObj Implements IObj.p_objGhost
+            Get
+                Return Me
+            End Get
+        End Property
+        Public ReadOnly Property p_sInstanceTitle As String Implements IObj.p_sInstanceTitle
+            Get
+                Return ""
+            End Get
+        End Property
+        Public ReadOnly Property p_sUniqueKey As String Implements IObj.p_sUniqueKey
+            Get
+                Return ""
+            End Get
+        End Property
+        Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
+            Return 0
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' A row whose expression fails is passed over: the row picked before it stays picked.
+    ''' </summary>
+    <Fact>
+    Public Sub MemberHighest_PassesOverARowThatFails()
+        Dim env As New CNullEnv
+        Dim zRows As New ZObj(120020006)
+        Dim rowHighest As New CRow(5.0)
+        zRows.Add(rowHighest)
+        zRows.Add(New CRow(Nothing))
+        zRows.Add(New CRow(3.0))
+        Dim zArgs As New System.Collections.ObjectModel.Collection(Of CTerm)
+        zArgs.Add(New CTermLiteral(env, zRows))
+        zArgs.Add(New CTermDotField(env, New CTermPassThru(env), New CFieldRef(1, 120020006)))
+        Dim term As New CTermFunction(env, New functions.CFunc_MemberHighest, zArgs)
+        Dim value As Object = Nothing
+        Assert.Equal(ETryOpenResult.OK, term.Resolve_try(Nothing, New CResAssist(Nothing), New CUpdateArgs(modCalc.GetResolveCycleId(), EUpdateFlags.OpAlloc_Calc_Bind, Nothing), "", value))
+        Assert.Same(rowHighest, value)
+    End Sub
+
     <Fact>
     Public Sub DataType_CastRules()
         Dim dtInt As New CDataType(EDataType.Int)

@@ -278,12 +278,11 @@ Namespace calc.functions
                                 End If
 
                                 fResult = uctermExpression.Transact_try(rowRowCurrent, valThis, ua, "", objectExpressionResult, TransType)
-                                ' A general failure on one row clears the row picked so far. The
-                                ' result is turned back into OK so the loop carries on with the
-                                ' remaining rows.
+                                ' A general failure on one row passes that row over and keeps the
+                                ' row picked so far. The result is turned back into OK so the loop
+                                ' carries on with the remaining rows.
                                 If fResult = ETryOpenResult.GeneralFailure Then
                                     'General failure always just does nothing.
-                                    objectRet = Nothing
                                     fResult = ETryOpenResult.OK
                                 ElseIf fResult <> ETryOpenResult.OK Then
                                     Exit For
