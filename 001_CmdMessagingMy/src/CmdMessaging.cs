@@ -446,8 +446,8 @@ namespace CmdMessaging
                 }
                 else
                 {
-                    if (((idCmdWaitingForAck == cmdAck.m_id) 
-                                | (cmdAck.m_sText != "")))
+                    if (((cmdAck.m_sCmd == "ack") & ((idCmdWaitingForAck == cmdAck.m_id) 
+                                | (cmdAck.m_sText != ""))))
                     {
                         ackBuffer = cmdAck.m_buffer;
                         sAck = cmdAck.m_sText;

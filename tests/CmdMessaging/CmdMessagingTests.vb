@@ -75,6 +75,11 @@ Public Class CmdMessagingTests
         Dim buffer As Byte() = Nothing
         Assert.Equal("done", CmdMessaging.CmdMessaging.SendCmdAndWaitForAck(New CCmdMsg(k_sSelf, "TestPeer", "DoAct", "", Nothing), buffer))
         tPeer.Join()
+        ' Another command that reaches this instance while it waits is no ack.
+        CmdMessaging.CmdMessaging.SendCmdMsg(New CCmdMsg("Other", k_sSelf, "RecAct", "some text", Nothing))
+        tPeer = StartPeer("done again")
+        Assert.Equal("done again", CmdMessaging.CmdMessaging.SendCmdAndWaitForAck(New CCmdMsg(k_sSelf, "TestPeer", "DoAct", "", Nothing), buffer))
+        tPeer.Join()
     End Sub
 
     ''' <summary>
