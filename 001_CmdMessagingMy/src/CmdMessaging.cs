@@ -461,7 +461,7 @@ namespace CmdMessaging
         
         public static bool AddressAndSendStrAndWaitForAck(string sAddress, string sCmd, string sText, byte[] buffer, double secsMaxWait = 5)
         {
-            CCmdMsg cm = new CCmdMsg(modReceiver.g_sLocalAddress, sAddress, sCmd, "", buffer, -1);
+            CCmdMsg cm = new CCmdMsg(modReceiver.g_sLocalAddress, sAddress, sCmd, sText, buffer, -1);
             g_iNextCmdId = (g_iNextCmdId + 1);
             local.g_MessageQueue.Send(cm);
             // wait for reply

@@ -30,8 +30,11 @@ Public Class CmdMessagingTests
         Loop
     End Function
 
+    Private Shared m_sTextPeerGot As String
+
     ''' <summary>
-    ''' Acks the first command sent to "TestPeer" with sAck, as another instance would.
+    ''' Acks the first command sent to "TestPeer" with sAck, as another instance would, and keeps
+    ''' its text in m_sTextPeerGot.
     ''' </summary>
     Private Shared Function StartPeer(ByVal sAck As String) As Thread
         Dim t As New Thread(Sub()
@@ -47,6 +50,7 @@ Public Class CmdMessagingTests
                                         End Try
                                         If cm IsNot Nothing AndAlso cm.m_sTo = "TestPeer" Then
                                             q.Receive()
+                                            m_sTextPeerGot = cm.m_sText
                                             CmdMessaging.CmdMessaging.SendAck(cm.m_id, cm.m_sFrom, sAck, Nothing)
                                             Exit Do
                                         End If
@@ -116,6 +120,14 @@ Public Class CmdMessagingTests
             peer.DoCallBack(AddressOf StopOtherInstance)
             AppDomain.Unload(peer)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub AddressAndSendStrSendsItsText()
+        Dim tPeer As Thread = StartPeer("done")
+        Assert.True(CmdMessaging.CmdMessaging.AddressAndSendStrAndWaitForAck("TestPeer", "DoAct", "some text", Nothing))
+        tPeer.Join()
+        Assert.Equal("some text", m_sTextPeerGot)
     End Sub
 
     <Fact>
