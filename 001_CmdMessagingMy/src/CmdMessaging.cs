@@ -466,7 +466,7 @@ namespace CmdMessaging
             local.g_MessageQueue.Send(cm);
             // wait for reply
             CCmdMsg serverMsg;
-            serverMsg = modReceiver.WaitForNextIncommingCmdMsg(secsMaxWait);
+            serverMsg = modReceiver.WaitForNextIncommingCmdMsg(secsMaxWait, cm.m_id);
             if ((serverMsg.m_sCmd == "timeout"))
             {
                 return false;

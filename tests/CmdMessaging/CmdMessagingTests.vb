@@ -123,11 +123,14 @@ Public Class CmdMessagingTests
     End Sub
 
     <Fact>
-    Public Sub AddressAndSendStrSendsItsText()
+    Public Sub AddressAndSendStrSendsItsTextAndWaitsForTheAck()
         Dim tPeer As Thread = StartPeer("done")
         Assert.True(CmdMessaging.CmdMessaging.AddressAndSendStrAndWaitForAck("TestPeer", "DoAct", "some text", Nothing))
         tPeer.Join()
         Assert.Equal("some text", m_sTextPeerGot)
+        ' Another command that reaches this instance while it waits is no ack.
+        CmdMessaging.CmdMessaging.SendCmdMsg(New CCmdMsg("Other", k_sSelf, "RecAct", "", Nothing))
+        Assert.False(CmdMessaging.CmdMessaging.AddressAndSendStrAndWaitForAck("Nobody", "DoAct", "", Nothing, 1))
     End Sub
 
     <Fact>
