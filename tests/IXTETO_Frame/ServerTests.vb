@@ -175,4 +175,30 @@ Public Class ServerTests
             End Try
         End Using
     End Sub
+    ''' <summary>
+    ''' A sequence on its way takes memory for the bytes come so far, not for the whole length its
+    ''' header gives.
+    ''' </summary>
+    <Fact>
+    Public Sub SequenceOnItsWay_TakesMemoryForTheBytesCome()
+        modTestApp.InitAppData()
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Using client As New TcpClient
+            client.Connect(IPAddress.Loopback, CType(l.LocalEndpoint, IPEndPoint).Port)
+            Dim conn As New CSequenceConnection("Test", l.AcceptSocket())
+            l.Stop()
+            Dim lMemory As Long = GC.GetTotalMemory(True)
+            Assert.True(conn.Start())
+            Dim bw As New IO.BinaryWriter(client.GetStream())
+            bw.Write(CShort(1234)) : bw.Write(200000000) : bw.Write(CShort(4321)) : bw.Write(New Byte(8 + 1000 - 1) {})
+            Dim dtEnd As Date = Date.Now.AddSeconds(10)
+            Do While conn.m_iNumBytesReceivedInSequence < 16 + 1000 And Date.Now < dtEnd
+                Threading.Thread.Sleep(50)
+            Loop
+            Assert.Equal(16 + 1000, conn.m_iNumBytesReceivedInSequence)
+            Assert.True(GC.GetTotalMemory(False) - lMemory < 100000000)
+            conn.Quit()
+        End Using
+    End Sub
 End Class

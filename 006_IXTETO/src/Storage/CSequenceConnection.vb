@@ -19,6 +19,7 @@ Friend Class CSequenceConnection
     Friend m_iNumBytesReceivedInSequence As Integer = 0
     Friend m_bufferSequenceHeader As Byte() = New Byte(k_iSequenceHeaderLen) {}
     Friend m_bufferUnfinishedSequence As Byte() = Nothing
+    Friend m_iMsgLen As Integer = 0
 
     Friend m_ThreadCmdQue As CThreadCmdQue
     Private m_mutexQuiting As New System.Threading.Mutex
@@ -117,7 +118,9 @@ Friend Class CSequenceConnection
                                 iMsgLen = iTotalLen - k_iSequenceHeaderLen
                             End If
                             If Not (bConnectionError) Then
-                                Me.m_bufferUnfinishedSequence = DirectCast(Array.CreateInstance(GetType(Byte), iMsgLen), Byte())
+                                ' The buffer grows as the bytes come, up to the length the header gives.
+                                Me.m_iMsgLen = iMsgLen
+                                Me.m_bufferUnfinishedSequence = DirectCast(Array.CreateInstance(GetType(Byte), Math.Min(iMsgLen, BufferSize)), Byte())
                             End If
                         End If
                     End If
@@ -125,12 +128,15 @@ Friend Class CSequenceConnection
                     If Not (Me.m_bufferUnfinishedSequence Is Nothing) And ((iLen - ms.Position) > 0) And Not (bConnectionError) Then
                         'We have an Length count read copy into growing Sequence
                         Dim iStartWriteIndex As Integer = Me.m_iNumBytesReceivedInSequence - k_iSequenceHeaderLen
-                        Dim iNumLeftToCopy As Integer = Me.m_bufferUnfinishedSequence.Length - iStartWriteIndex
+                        Dim iNumLeftToCopy As Integer = Me.m_iMsgLen - iStartWriteIndex
                         Dim iCountCopy As Integer = iNumLeftToCopy
                         If (iCountCopy > (iLen - ms.Position)) Then
                             iCountCopy = CInt(CInt(iLen) - ms.Position)
                         End If
                         If (iCountCopy > 0) Then
+                            If (iStartWriteIndex + iCountCopy > Me.m_bufferUnfinishedSequence.Length) Then
+                                Array.Resize(Me.m_bufferUnfinishedSequence, CInt(Math.Min(CLng(Me.m_iMsgLen), 2L * (iStartWriteIndex + iCountCopy))))
+                            End If
                             ms.Read(Me.m_bufferUnfinishedSequence, iStartWriteIndex, iCountCopy)
                             iNumLeftToCopy -= iCountCopy
                             iStartWriteIndex += iCountCopy
