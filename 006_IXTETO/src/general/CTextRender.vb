@@ -431,9 +431,12 @@ Namespace general
 							Else
 								' A CR that directly follows a soft wrap, with nothing yet on the
 								' new line, is stepped over so that no extra blank line appears.
+								' A CR that ends the text ends the layout.
 								iWordIndex += 1
 								If (iWordIndex >= m_iLenText) Then
 									iWordIndex = -1
+									bFinishedLine = True
+									bFinishedMainLoop = True
 								End If
 							End If
 							eNewLineKind = ENewLine.Hard
