@@ -300,6 +300,21 @@ Public Class WMyRtfTests
     End Sub
 
     ''' <summary>
+    ''' A shorter text set without a layout is laid out whole at the next layout, without reading
+    ''' past its end.
+    ''' </summary>
+    <Fact>
+    Public Sub AShorterTextSetUnformattedIsLaidOut()
+        Dim tr As New IXTETO.general.CTextRender()
+        Using bmp As New Bitmap(300, 100), g As Graphics = Graphics.FromImage(bmp), f As New Font(FontFamily.GenericSansSerif, 10)
+            tr.SetText("One Two", g, f, f.Height, 300)
+            tr.SetTextUnformatted("One")
+            tr.LayoutText(g, False, f, f.Height, Nothing, 0, 0, 300, 0, 0)
+            Assert.Equal(f.Height, tr.p_iPreferedHeight)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' A word wider than the width, then a Return that ends the text, is laid out as one line.
     ''' </summary>
     <Fact>

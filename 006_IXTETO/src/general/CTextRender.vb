@@ -125,8 +125,8 @@ Namespace general
 		End Property
 
 		''' <summary>
-		''' The scanning helpers bound their index by this value, not by m_sText.Length. Only
-		''' SetText keeps the two in step.
+		''' The scanning helpers bound their index by this value, not by m_sText.Length. SetText
+		''' and SetTextUnformatted keep the two in step.
 		''' </summary>
 		Private m_iLenText As Integer
 		Private m_sText As String = ""
@@ -171,9 +171,10 @@ Namespace general
 
 		Friend Sub SetTextUnformatted(ByVal sText As String)
 			' -1 marks the height as unknown until the next layout, and p_iPreferedHeight asserts
-			' on it. m_iLenText is left unchanged here.
+			' on it.
 			m_iPreferedHeight = -1
 			m_sText = sText
+			m_iLenText = sText.Length
 		End Sub
 
 		Friend ReadOnly Property p_iTextLen() As Integer
