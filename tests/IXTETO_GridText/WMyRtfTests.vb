@@ -315,13 +315,16 @@ Public Class WMyRtfTests
     End Sub
 
     ''' <summary>
-    ''' A word wider than the width, then a Return that ends the text, is laid out as one line.
+    ''' A word wider than the width, then a Return that ends the text, spaces or no, is laid out as
+    ''' one line.
     ''' </summary>
     <Fact>
     Public Sub AReturnAfterAWrappedWordEndsTheText()
         Dim tr As New IXTETO.general.CTextRender()
         Using bmp As New Bitmap(300, 100), g As Graphics = Graphics.FromImage(bmp), f As New Font(FontFamily.GenericSansSerif, 10)
             tr.SetText("Overlong" & vbCr, g, f, f.Height, 10)
+            Assert.Equal(f.Height, tr.p_iPreferedHeight)
+            tr.SetText("Overlong" & vbCr & " ", g, f, f.Height, 10)
             Assert.Equal(f.Height, tr.p_iPreferedHeight)
         End Using
     End Sub

@@ -497,7 +497,7 @@ Namespace general
 									' // Move forward a single character to force a wordindex even if
 									' // the work is a link, or a space.
 									iILineEnd = EndOfNextWord(iWordIndex)
-									If (iWordIndex < 0) Then
+									If (iILineEnd < 0) Then
 										bFinishedLine = True
 										bFinishedMainLoop = True
 									End If
