@@ -117,6 +117,18 @@ Public Class CStoreDiskTests
     End Sub
 
     <Fact>
+    Public Sub ApplyingImageChildrenWithoutAUserObjectRootEndsItsWriteSession()
+        Dim store As CStore = CreateStore("TestDb")
+        ' The system element is read through a field name that it lacks, so no root is found.
+        modNodes.k_sField_System_UserObjectRoot = "NoSuchField"
+        Dim eor As EOpenResult = store.ApplyImageChilrenToRootAndEnsureCalcs(Nothing, New ObjectModel.Collection(Of CCreatedImg))
+        modNodes.k_sField_System_UserObjectRoot = "Tables"
+        Assert.Null(store.m_dbs.m_writesession)
+        Assert.Equal(EOpenResult.OK, eor)
+        store.LogOffAndDisconect_val(EVolume.Quiet)
+    End Sub
+
+    <Fact>
     Public Sub BackupThenRestoreBringsBackTheBackedUpRows()
         Dim store As CStore = CreateStore("TestDb")
         Dim DbLocator As CDbLocator = store.p_DbLocator

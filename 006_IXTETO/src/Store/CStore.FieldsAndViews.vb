@@ -528,9 +528,9 @@ Partial Friend Class CStore
         If res = general.EOpenResult.OK Then
             If Not (p_eUserObjectRoot Is Nothing) Then
                 res = ApplyImageChildrenToRoot_AW(eimgRoot, zCreatedImgs)
-                If Not p_db.EndWriteSession(idSession) Then
-                    res = general.EOpenResult.Disconnected
-                End If
+            End If
+            If Not p_db.EndWriteSession(idSession) Then
+                res = general.EOpenResult.Disconnected
             End If
         End If
         ' Calculations and the merge run after the write session has ended, and only if the
