@@ -254,8 +254,14 @@ namespace CmdMessaging
         public static string GetAckFromQueue(ref byte[] bufferAck, ref int idCmdAcked)
         {
             string sAck = null;
-            CCmdMsg cm;
-            cm = GetWaitingCmdMsg();
+            CCmdMsg cm = null;
+            // only an ack is taken; another command stays waiting in its place for its reader
+            m_semaphore.WaitOne();
+            if ((m_queueCmdMsgs.Count > 0) && (((CCmdMsg)(m_queueCmdMsgs.Peek())).m_sCmd == "ack"))
+            {
+                cm = GetWaitingCmdMsg();
+            }
+            m_semaphore.ReleaseMutex();
             if ((cm != null))
             {
                 if ((cm.m_sCmd == "ack"))

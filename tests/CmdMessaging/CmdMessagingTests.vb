@@ -134,6 +134,18 @@ Public Class CmdMessagingTests
     End Sub
 
     <Fact>
+    Public Sub AckPollLeavesAnotherCommandWaiting()
+        CmdMessaging.CmdMessaging.SendCmdMsg(New CCmdMsg("Other", k_sSelf, "RecAct", "some text", Nothing))
+        Dim buffer As Byte() = Nothing
+        Dim idAcked As Integer = -1
+        For i As Integer = 1 To 20
+            Assert.Null(modReceiver.GetAckFromQueue(buffer, idAcked))
+            Thread.Sleep(100)
+        Next
+        Assert.Equal("some text", WaitForCmdMsg().m_sText)
+    End Sub
+
+    <Fact>
     Public Sub WaitWithNobodyAnsweringTimesOut()
         Dim buffer As Byte() = Nothing
         Assert.Equal("Timed out waiting for Cmd Ack", CmdMessaging.CmdMessaging.SendCmdAndWaitForAck(New CCmdMsg(k_sSelf, "Nobody", "DoAct", "", Nothing), buffer, 1))
