@@ -27,6 +27,12 @@ Public Class FormatTests
         Assert.True(Format_StringToBool_fe("yes", "Yes No", EErrorResponse.ThrowError))
     End Sub
 
+    ' A date typed as its field shows it is read by that format, not by the culture alone.
+    <Fact>
+    Public Sub TypedDateReadsBackThroughItsFormat()
+        Assert.Equal(New Date(2003, 7, 1), Format_StringToDateTime_fe("Jul/03", "MMM/yy", EErrorResponse.ThrowError))
+    End Sub
+
     <Fact>
     Public Sub BadTypedText_IsAFormattingError()
         Assert.Throws(Of CException_FormatingError)(Function() Format_StringToNumber_fe("1.2.3", "", EErrorResponse.ThrowError))

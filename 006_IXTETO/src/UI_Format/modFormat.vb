@@ -620,7 +620,11 @@ Namespace UI_Format
 
 
             Try
-                d = CDate(sDate)
+                ' Text in the format it is shown in is read by that format first, so "Jul/03" in
+                ' "MMM/yy" is July 2003, not the 3rd of July of this year.
+                If Not DateTime.TryParseExact(sDate, sFormat, Nothing, Globalization.DateTimeStyles.AllowWhiteSpaces, d) Then
+                    d = CDate(sDate)
+                End If
             Catch ex As Exception
                 If er = general.EErrorResponse.ThrowError Then
                     Throw New general.CException_FormatingError(general.modGeneral.SafeExMsg(ex, "Internal Error."))
