@@ -110,6 +110,22 @@ Public Class ElementGridTests
     End Sub
 
     ''' <summary>
+    ''' A list supplier set to another list field of the same, unchanged root reads its list anew.
+    ''' </summary>
+    <Fact>
+    Public Sub AnotherListFieldOfTheSameRootIsReadAnew()
+        Dim store As CStore = Nothing
+        MakeSheet(store)
+        Dim ls As New UI_Table.CListSupplier_Field(store, store)
+        ls.SetFdList(store.p_eUserObjectRoot.p_et.p_FieldDef("AAAs"))
+        ls.SetRootEiid(store.p_eiidUserObjectRoot, store.p_eiidUserObjectRoot)
+        ls.Event_CacheUpdated(MakeUpdateArgs(store))
+        Assert.False(ls.p_bCacheNeedsUpdate(Nothing))
+        ls.SetFdList(store.p_eUserObjectRoot.p_et.p_FieldDef("BBBs"))
+        Assert.True(ls.p_bCacheNeedsUpdate(Nothing))
+    End Sub
+
+    ''' <summary>
     ''' Adds a calculated column, as Add Column does, and updates the grid; False when the update
     ''' hangs.
     ''' </summary>

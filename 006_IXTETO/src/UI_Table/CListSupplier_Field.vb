@@ -11,11 +11,12 @@ Friend Class CListSupplier_Field
 
     ''' <summary>
     ''' Setting a different list field drops the current root when the root's element type is not
-    ''' the field's parent type.
+    ''' the field's parent type, and marks the list as not synced, as SetRootEiid does.
     ''' </summary>
     Public Sub SetFdList(ByVal fdList As CFieldDef)
         If m_fdList IsNot fdList Then
             m_fdList = fdList
+            m_iRootElementLocalUpdateVersion = -1
             If fdList IsNot Nothing And m_eiidRoot IsNot Nothing Then
                 If m_eiidRoot.p_et IsNot fdList.p_etParent Then m_eiidRoot = Nothing
             End If
