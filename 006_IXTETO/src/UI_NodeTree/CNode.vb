@@ -705,8 +705,8 @@ Partial Friend MustInherit Class CNode
 
     If m_treeParent Is Nothing = False Then
       If m_treeParent.SelectedNode Is Nothing = False Then
-        ' Only a selected node that was a direct child is deselected.
-        If m_treeParent.SelectedNode.p_nodeParent Is Me Then
+        ' A selected node that went with the cleared children, at any depth, is deselected.
+        If m_treeParent.SelectedNode.p_treeParent Is Nothing Then
           m_treeParent.SelectedNode = Nothing
         End If
       End If

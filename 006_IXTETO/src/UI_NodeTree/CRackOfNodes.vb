@@ -111,11 +111,14 @@ Namespace UI_NodeTree
     End Property
 
     ''' <summary>
-    ''' Nodes are not torn down and no per-node Event_NodeRemoved is raised. The cleared event fires
-    ''' only if something was held.
+    ''' Nodes are not torn down and no per-node Event_NodeRemoved is raised, but each is taken out
+    ''' of the tree with its subtree. The cleared event fires only if something was held.
     ''' </summary>
     Friend Sub Clear()
       If Count() > 0 Then
+        For Each node As CNode In m_ArrayList
+          node.p_treeParent = Nothing
+        Next
         m_Hashtable.Clear()
         m_ArrayList.Clear()
         m_Parent.Event_SubNodesCleared()
