@@ -280,6 +280,33 @@ Public Class WMyRtfTests
     End Sub
 
     ''' <summary>
+    ''' Loaded text cleared with the Clear command, answered Yes, is handed on as a final edit of
+    ''' empty text by the time the editor is left.
+    ''' </summary>
+    <Fact>
+    Public Sub ClearedTextIsFinishedOnLeaving()
+        InitAppData()
+        Dim source As New IXTETO.UI_DocText.CRichTextEditor(Nothing)
+        source.p_PlainText = "One"
+        Dim editor As New IXTETO.UI_DocText.CRichTextEditor(New IXTETO.Store.CStore)
+        editor.SetValue(source.p_Value)
+        Dim eaFinished As IXTETO.UI_General.CEventArgs_EditFinished = Nothing
+        AddHandler editor.EditFinished, Sub(sender As Object, e As IXTETO.UI_General.CEventArgs_EditFinished) eaFinished = e
+        Using t As New Timer With {.Interval = 100}
+            AddHandler t.Tick, Sub() Application.OpenForms.OfType(Of IXTETO.UI_General.WGenericDlg_MsgBox)().FirstOrDefault(Function(f) f.Visible)?.DoOkClicked()
+            t.Start()
+            editor.DoCommand_Val("RTF3", CInt(IXTETO.UI_General.ECmdsRTF3.Clear), Nothing)
+        End Using
+        GetType(IXTETO.UI_DocText.CRichTextEditor).GetMethod("OnValidated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(editor, {EventArgs.Empty})
+
+        Assert.NotNull(eaFinished)
+        Assert.Equal(IXTETO.UI_General.EFinality.Final, eaFinished.m_Finality)
+        Dim rtfRead As New WMyRtf
+        rtfRead.SetBinary(CType(eaFinished.m_valueProposed, Byte()))
+        Assert.Equal("", rtfRead.p_PlainText)
+    End Sub
+
+    ''' <summary>
     ''' A text with a link is drawn on past the link: the line below it gets ink too.
     ''' </summary>
     <Fact>

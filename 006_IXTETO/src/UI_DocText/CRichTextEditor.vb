@@ -587,10 +587,19 @@ Friend Class CRichTextEditor
             Case "RTF3"
                 Select Case CType(CmdId, UI_General.ECmdsRTF3)
                     Case UI_General.ECmdsRTF3.Clear
-                        ' This sets the editor's text directly rather than Me.p_PlainText, so
-                        ' m_OldBinary still holds the content from before the clear.
+                        ' Setting the editor's text drops its undo records, so leaving would not
+                        ' count the clear as an edit. It is handed on here as a final edit, and an
+                        ' accepted clear becomes the new m_OldBinary, as in OnValidated.
                         If UI_General.modUI_General.MyMsgBox("This action will clear everything in the text control and can not be undone.  Do you want to proceed?", MsgBoxStyle.YesNo, "Warning", Nothing) = MsgBoxResult.Yes Then
                             c_te.p_PlainText = ""
+                            Dim iTrueLen As Integer = 0
+                            Dim buf As Byte() = Me.c_te.GetBinary(iTrueLen)
+                            Dim ea As New UI_General.CEventArgs_EditFinished(UI_General.EFinality.Final, buf)
+                            Me.OnEditFinished(ea)
+                            If ea.m_bOK Then
+                                Me.m_OldBinary = buf
+                                Me.m_iOldBinaryTrueLen = iTrueLen
+                            End If
                         End If
                 End Select
             Case "Edit"
